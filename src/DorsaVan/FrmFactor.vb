@@ -1,0 +1,101 @@
+Imports ExcelReporting
+Imports App.Runtime
+
+Namespace DorsaVan
+Public Class FrmFactor
+    Shared Sub New()
+        ' Runs once per type, before the first form is built; an invalid licence throws here.
+        System.ComponentModel.LicenseManager.Validate(GetType(FrmFactor))
+    End Sub
+
+    Private Sub BtnCancel_Click(ByVal e As System.Object, ByVal o As System.EventArgs) Handles BtnCancel.Click
+        ExcelReport.IsExporting = False
+        Me.Close()
+    End Sub
+
+    Private Sub BtnOK_Click(ByVal e As System.Object, ByVal o As System.EventArgs) Handles BtnOK.Click
+        On Error GoTo HandleErr
+        Dim X As Integer, Msg As String, DblTemp As String
+        Dim StrLabel As String
+
+        Dim NeedSecMort As Boolean = (ExcelReport.ColumnCount = 2 Or ExcelReport.ColumnCount = 3)
+        Dim NeedSecAge As Boolean = (ExcelReport.ColumnCount = 3 Or ExcelReport.ColumnCount = 5)
+
+        Msg = ""
+        StrLabel = IIf(NeedSecAge, "from", "end valuation data")
+
+        ' Primary Mortality
+        X = CmbPrmMort.SelectedIndex
+        ' SelectedIndex is zero-based while Records is read from 1, so the first entry in the list
+        ' maps to Records(1).
+        If X < 0 Then Msg = Msg & "Select a primary mortality" & StrLabel & vbCrLf _
+        Else ExcelReport.Layout.PrimaryMortality = GlobalState.Records(X + 1).NumCols
+
+        ' Secondary Mortality
+        If NeedSecAge Then
+            X = CmbSecMort.SelectedIndex
+            If X < 0 Then Msg = Msg & "Select a secondary mortality" & vbCrLf _
+            Else ExcelReport.Layout.SecondaryMortality = GlobalState.Records(X + 1).NumCols
+        End If
+
+        ' Interest Rate
+        DblTemp = Trim(TbIntRate.Text)
+        If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
+            Msg = Msg & "You must specify an interest rate..." & vbCrLf
+        Else
+            ' The rate is typed as a percentage and stored as a fraction, so 5 becomes 0.05.
+            ExcelReport.Layout.InterestRate = (CDbl(DblTemp)) / 100
+        End If
+
+        ' Ages
+        If ExcelReport.ColumnCount <> 6 And ExcelReport.ColumnCount <> 7 Then
+            DblTemp = Trim(TbPrmAge.Text)
+            If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
+                Msg = Msg & "Select a primary age" & StrLabel & vbCrLf
+            Else
+                ExcelReport.Layout.PrimaryAge = CSng(DblTemp)
+            End If
+        End If
+
+        If NeedSecAge Then
+            DblTemp = Trim(TbSecAge.Text)
+            If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
+                Msg = Msg & "Select a secondary age..." & vbCrLf
+            Else
+                ExcelReport.Layout.SecondaryAge = CSng(DblTemp)
+            End If
+        End If
+
+        If ExcelReport.ColumnCount <> 1 And ExcelReport.ColumnCount <> 7 And ExcelReport.ColumnCount <> 7 Then
+            DblTemp = Trim(TbToAge.Text)
+            If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
+                If NeedSecMort Then
+                    Msg = Msg & "Select a primary age to end valuation data..." & vbCrLf
+                Else
+                    Msg = Msg & "Select an age to end valuation data..." & vbCrLf
+                End If
+            Else
+                ' The end age goes to ToAge2 when a secondary mortality is needed, otherwise to
+                ' ToAge.
+                If NeedSecMort Then ExcelReport.Layout.ToAge2 = CSng(DblTemp) Else ExcelReport.Layout.ToAge = CSng(DblTemp)
+            End If
+        End If
+
+        ' Every problem is gathered before one message is shown. Fields that passed are already
+        ' written to Layout even when the dialog stays open.
+        If Len(Msg) > 0 Then
+            Msg = "Errors in dialog box" & vbCrLf & Msg
+            MsgBox(Msg, , "DorsaVan")
+            Exit Sub
+        End If
+
+        ' IsExporting is set True only here, after all checks pass; Cancel sets it False.
+        ExcelReport.IsExporting = True   ' Go ahead if no errors
+        Me.Close()
+        Exit Sub
+
+HandleErr:
+        If ExcelReport.P_ErCtrl Then MsgBox("Error loading interest rates & Mortality rates . Check and try again.", MsgBoxStyle.Critical, "DorsaVan")
+    End Sub
+End Class
+End Namespace
