@@ -76,7 +76,7 @@ Partial Public Class FrmAbout
 
 ErrorTrap:
         ' Errors are swallowed unless DeveloperMode is on.
-        If ExcelReport.DeveloperMode Then MsgBox(Err.Description, MsgBoxStyle.Critical, Globals.ERROR_TITLE)
+        If ExcelReport.ShowErrors Then MsgBox(Err.Description, MsgBoxStyle.Critical, Globals.ERROR_TITLE)
         Exit Sub
 
     End Sub
@@ -108,7 +108,7 @@ ErrorTrap:
         Exit Sub
 
 ErrorTrap:
-        If ExcelReport.DeveloperMode Then MsgBox(Err.Description, MsgBoxStyle.Critical, Globals.ERROR_TITLE)
+        If ExcelReport.ShowErrors Then MsgBox(Err.Description, MsgBoxStyle.Critical, Globals.ERROR_TITLE)
         Exit Sub
     End Sub
 

@@ -29,13 +29,13 @@ Public Class FrmFactor
         ' SelectedIndex is zero-based while Records is read from 1, so the first entry in the list
         ' maps to Records(1).
         If X < 0 Then Msg = Msg & "Select a primary mortality" & StrLabel & vbCrLf _
-        Else ExcelReport.Layout.PrimaryMortality = GlobalState.Records(X + 1).NumCols
+        Else ExcelReport.Layout.TableName = GlobalState.Records(X + 1).Name
 
         ' Secondary Mortality
         If NeedSecAge Then
             X = CmbSecMort.SelectedIndex
             If X < 0 Then Msg = Msg & "Select a secondary mortality" & vbCrLf _
-            Else ExcelReport.Layout.SecondaryMortality = GlobalState.Records(X + 1).NumCols
+            Else ExcelReport.Layout.JointTableName = GlobalState.Records(X + 1).Name
         End If
 
         ' Interest Rate
@@ -44,7 +44,7 @@ Public Class FrmFactor
             Msg = Msg & "You must specify an interest rate..." & vbCrLf
         Else
             ' The rate is typed as a percentage and stored as a fraction, so 5 becomes 0.05.
-            ExcelReport.Layout.InterestRate = (CDbl(DblTemp)) / 100
+            ExcelReport.Layout.Rate = (CDbl(DblTemp)) / 100
         End If
 
         ' Ages
@@ -53,7 +53,7 @@ Public Class FrmFactor
             If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
                 Msg = Msg & "Select a primary age" & StrLabel & vbCrLf
             Else
-                ExcelReport.Layout.PrimaryAge = CSng(DblTemp)
+                ExcelReport.Layout.Age = CSng(DblTemp)
             End If
         End If
 
@@ -62,7 +62,7 @@ Public Class FrmFactor
             If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
                 Msg = Msg & "Select a secondary age..." & vbCrLf
             Else
-                ExcelReport.Layout.SecondaryAge = CSng(DblTemp)
+                ExcelReport.Layout.JointAge = CSng(DblTemp)
             End If
         End If
 
@@ -77,7 +77,7 @@ Public Class FrmFactor
             Else
                 ' The end age goes to ToAge2 when a secondary mortality is needed, otherwise to
                 ' ToAge.
-                If NeedSecMort Then ExcelReport.Layout.ToAge2 = CSng(DblTemp) Else ExcelReport.Layout.ToAge = CSng(DblTemp)
+                If NeedSecMort Then ExcelReport.Layout.Term = CSng(DblTemp) Else ExcelReport.Layout.StartYear = CSng(DblTemp)
             End If
         End If
 
@@ -95,7 +95,7 @@ Public Class FrmFactor
         Exit Sub
 
 HandleErr:
-        If ExcelReport.P_ErCtrl Then MsgBox("Error loading interest rates & Mortality rates . Check and try again.", MsgBoxStyle.Critical, "DorsaVan")
+        If ExcelReport.ShowErrors Then MsgBox("Error loading interest rates & Mortality rates . Check and try again.", MsgBoxStyle.Critical, "DorsaVan")
     End Sub
 End Class
 End Namespace

@@ -99,22 +99,22 @@ Public Class FrmIntAndMort
 
                 If .Loaded Then
 
-                    If .MortalityType = 2 Then
-                        If Not .Deleted Then
+                    If .Standard = 2 Then
+                        If Not .ExistingRange Then
                             MortalityModule.SheetNameEntryCount += 1
                             ReDim Preserve MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount)
                             MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).Index = 2
-                            MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).Name = .ImmTable
+                            MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).Name = .NewRangeName
                             MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).IsWritten = False
                             MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).IsMarked = False
                         End If
 
-                    ElseIf .MortalityType = 3 Then
-                        If Not .DefTable Then
+                    ElseIf .Standard = 3 Then
+                        If Not .ExistingQxRange Then
                             MortalityModule.SheetNameEntryCount += 1
                             ReDim Preserve MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount)
                             MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).Index = 3
-                            MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).Name = .DefTable_Name
+                            MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).Name = .NewQxRangeName
                             MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).IsWritten = False
                             MortalityModule.SheetNameEntries(MortalityModule.SheetNameEntryCount).IsMarked = False
                         End If
@@ -175,8 +175,8 @@ Public Class FrmIntAndMort
 
         For i = 1 To 4
             If MortalityModule.ReportOptionsList(i).Loaded And _
-               MortalityModule.ReportOptionsList(i).MortalityType = 3 _
-                  And Not MortalityModule.ReportOptionsList(i).DefTable Then
+               MortalityModule.ReportOptionsList(i).Standard = 3 _
+                  And Not MortalityModule.ReportOptionsList(i).ExistingQxRange Then
 
                 hasT3 = True
                 TCulc += 1

@@ -22,7 +22,7 @@ Public Class FrmStdMortality
 
 
         On Error GoTo ErrorHandler
-        App.Runtime.GlobalState.PasteInNewBook = Me.ObNewBook.Checked
+        App.Runtime.GlobalState.UseNewWorkbook = Me.ObNewBook.Checked
 
         App.Runtime.GlobalState.LastUpdate = Me.LbQxTables.SelectedItems.Count
 
@@ -93,7 +93,7 @@ ErrorHandler:
 
         If ExcelReporting.ExcelReport.EndRow <> 2 And ExcelReporting.ExcelReport.EndRow <> 3 And ExcelReporting.ExcelReport.EndRow <> 4 Then Exit Sub
 
-        Call ExcelActuarial.ActuarialHelpers.ShowEntryDetails(ExcelMortality.MortalityModule.CurrentTableGroup, n)
+        Call ExcelActuarial.ActuarialHelpers.ShowEntryDetails(ExcelMortality.MortalityModule.TableKind, n)
 
         Exit Sub
 

@@ -49,7 +49,7 @@ Partial Public Class FrmTest
     '##########################################################################
 ErrHandler:
     ' Errors are shown only in debug mode; otherwise they are dropped silently.
-    If ExcelReport.b_Debug_Mode Then
+    If ExcelReport.ShowErrors Then
       MsgBox(SERVICE_MESSAGES_ARRAY(8), vbCritical, _
              SERVICE_MESSAGES_ARRAY(37))
     End If
@@ -85,7 +85,7 @@ ErrHandler:
     '*** Обработка ошибок
     '##########################################################################
 ErrHandler:
-    If ExcelReport.b_Debug_Mode Then
+    If ExcelReport.ShowErrors Then
       MsgBox(SERVICE_MESSAGES_ARRAY(9), vbCritical, _
              SERVICE_MESSAGES_ARRAY(37))
     End If
@@ -115,8 +115,8 @@ ErrHandler:
     ' StartRow is used as the count of estimate lines, and the array is read from index 1. If
     ' StartRow is 0, both loops are skipped and an empty list is shown.
     For i = 1 To ExcelReport.StartRow
-      iLenC = CInt(TextUtilities.Max(iLenC, Len(ExcelReport.r_Smr_Estimate_Array(i).sCipher)))
-      iLenK = CInt(TextUtilities.Max(iLenK, Len(ExcelReport.r_Smr_Estimate_Array(i).sKoeff)))
+      iLenC = CInt(TextUtilities.Max(iLenC, Len(ExcelReport.Entries(i).Label)))
+      iLenK = CInt(TextUtilities.Max(iLenK, Len(ExcelReport.Entries(i).Kind)))
     Next
     ' The width is the longest value plus 2, so the widest entry still gets two spaces. For
     ' example, a longest cipher of 8 chars gives width 10, and a 5-char cipher is padded with 5
@@ -136,17 +136,17 @@ ErrHandler:
 
     For i = 1 To ExcelReport.StartRow
       ' iLen can't be negative, because every cipher was counted in the width above.
-      iLen = iLenC - Len(ExcelReport.r_Smr_Estimate_Array(i).sCipher)
-      sLine = ExcelReport.r_Smr_Estimate_Array(i).sCipher & Space(iLen)
-      iLen = iLenK - Len(ExcelReport.r_Smr_Estimate_Array(i).sKoeff)
-      sLine = sLine & ExcelReport.r_Smr_Estimate_Array(i).sKoeff & Space(iLen)
-      sLine = sLine & ExcelReport.r_Smr_Estimate_Array(i).sJustification & Space(2)
-      sLine = sLine & Format(ExcelReport.r_Smr_Estimate_Array(i).dFixRes, "0.00") & Space(2)
+      iLen = iLenC - Len(ExcelReport.Entries(i).Label)
+      sLine = ExcelReport.Entries(i).Label & Space(iLen)
+      iLen = iLenK - Len(ExcelReport.Entries(i).Kind)
+      sLine = sLine & ExcelReport.Entries(i).Kind & Space(iLen)
+      sLine = sLine & ExcelReport.Entries(i).Amount & Space(2)
+      sLine = sLine & Format(ExcelReport.Entries(i).Basis, "0.00") & Space(2)
       ' The coefficient is shown with six decimals, e.g. 1.2345678 becomes "1.234568". The sums
       ' use two.
-      sLine = sLine & Format(ExcelReport.r_Smr_Estimate_Array(i).dK_Tr, "0.000000") & Space(2)
-      sLine = sLine & Format(ExcelReport.r_Smr_Estimate_Array(i).dCont_Cost, "0.00") & Space(2)
-      sLine = sLine & ExcelReport.r_Smr_Estimate_Array(i).sDescription
+      sLine = sLine & Format(ExcelReport.Entries(i).Source, "0.000000") & Space(2)
+      sLine = sLine & Format(ExcelReport.Entries(i).Status, "0.00") & Space(2)
+      sLine = sLine & ExcelReport.Entries(i).Remark
       FrmShowList.LbInfo.Items.Add(sLine)
     Next
 
@@ -165,7 +165,7 @@ ErrHandler:
     '*** Обработка ошибок
     '##########################################################################
 ErrHandler:
-    If ExcelReport.b_Debug_Mode Then
+    If ExcelReport.ShowErrors Then
       MsgBox(SERVICE_MESSAGES_ARRAY(10), vbCritical, _
              SERVICE_MESSAGES_ARRAY(37))
     End If
@@ -245,7 +245,7 @@ ErrHandler:
     '*** Обработка ошибок
     '##########################################################################
 ErrHandler:
-    If ExcelReport.b_Debug_Mode Then
+    If ExcelReport.ShowErrors Then
       MsgBox(SERVICE_MESSAGES_ARRAY(12), vbCritical, _
              SERVICE_MESSAGES_ARRAY(37))
     End If

@@ -1100,7 +1100,7 @@ ErrHandler:
                 Else
                     ' Years past the table's last year reuse that last year's column.
                     getYear = TextUtilities.Min(getYear, MortalityModule.SecondaryHeaders(tPtr).MaxYear)
-                    value = MortalityModule.SecondaryHeaders(tPtr).Rates2D(getAge, getYear)
+                    value = MortalityModule.SecondaryHeaders(tPtr).Matrix(getAge, getYear)
                 End If
                 Return value
             End If
@@ -1195,7 +1195,7 @@ ErrHandler:
 Handler:
 
             ' Startup failures are shown only in debug mode and are otherwise silent.
-            If ExcelReport.DebugMode Then MsgBox(ResourceStrings.StringTable.GetString(17952), MsgBoxStyle.Critical, ResourceStrings.StringTable.GetString(1182))
+            If ExcelReport.ShowErrors Then MsgBox(ResourceStrings.StringTable.GetString(17952), MsgBoxStyle.Critical, ResourceStrings.StringTable.GetString(1182))
         End Sub
 #End Region
     End Class

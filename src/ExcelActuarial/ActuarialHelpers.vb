@@ -224,23 +224,23 @@ ErrorHandler:
             Next i
             ' FindTableIndex counts from 1, while SelectedIndex counts from 0. A result of 0 gives
             ' -1, which leaves no table selected.
-            .CmbPrmMort.SelectedIndex = CurveSheetReader.FindTableIndex(ExcelReport.Layout.lmv1) - 1
+            .CmbPrmMort.SelectedIndex = CurveSheetReader.FindTableIndex(ExcelReport.Layout.TableName) - 1
             If wasLmv1 Then
                 .CmbSecMort.Items.Clear()
                 For i = 1 To GlobalState.RetryCount
                     .CmbSecMort.Items.Add(GlobalState.Records(i).Name)
                 Next i
-                .CmbSecMort.SelectedIndex = CurveSheetReader.FindTableIndex(ExcelReport.Layout.lmv2) - 1
+                .CmbSecMort.SelectedIndex = CurveSheetReader.FindTableIndex(ExcelReport.Layout.JointTableName) - 1
             End If
             ' The rate is held as a fraction and shown as a percentage: 0.035 is shown as 3.5.
-            .TbIntRate.Text = CStr(100 * ExcelReport.Layout.rp)
-            .TbPrmAge.Text = CStr(ExcelReport.Layout.age1)
-            .TbSecAge.Text = CStr(ExcelReport.Layout.age2)
+            .TbIntRate.Text = CStr(100 * ExcelReport.Layout.Rate)
+            .TbPrmAge.Text = CStr(ExcelReport.Layout.Age)
+            .TbSecAge.Text = CStr(ExcelReport.Layout.JointAge)
             If wasLmv2 Then
-                .TbToAge.Text = CStr(ExcelReport.Layout.n2)
+                .TbToAge.Text = CStr(ExcelReport.Layout.Term)
 
             Else
-                .TbToAge.Text = CStr(ExcelReport.Layout.maxAge)
+                .TbToAge.Text = CStr(ExcelReport.Layout.StartYear)
             End If
             .ShowDialog()
         End With
@@ -265,15 +265,15 @@ ErrorHandler:
         Select Case listKind
             Case 2
                 With MortalityModule.PrimaryHeaders(index)
-                    addr = .Name & StringTable.GetString(20272) & .Email & StringTable.GetString(21788) & .Code & StringTable.GetString(21862) & .Rank & StringTable.GetString(21886) & .Notes
+                    addr = .Name & StringTable.GetString(20272) & .Description & StringTable.GetString(21788) & .MinAge & StringTable.GetString(21862) & .MaxAge & StringTable.GetString(21886) & .Source
                 End With
             Case 3
                 With MortalityModule.SecondaryHeaders(index)
-                    addr = .Name & StringTable.GetString(20272) & .Email & StringTable.GetString(21918) & .Code & StringTable.GetString(21862) & .Rank & StringTable.GetString(21998) & .Step & StringTable.GetString(22024) & .Count & StringTable.GetString(21886) & .Notes
+                    addr = .Name & StringTable.GetString(20272) & .Description & StringTable.GetString(21918) & .MinAge & StringTable.GetString(21862) & .MaxAge & StringTable.GetString(21998) & .MinYear & StringTable.GetString(22024) & .MaxYear & StringTable.GetString(21886) & .Source
                 End With
             Case Else
                 With GlobalState.Records(index)
-                    addr = .Name & StringTable.GetString(20272) & .Email & StringTable.GetString(22050) & .Code & StringTable.GetString(21862) & .Rank & StringTable.GetString(21886) & .Notes
+                    addr = .Name & StringTable.GetString(20272) & .Description & StringTable.GetString(22050) & .MinAge & StringTable.GetString(21862) & .MaxAge & StringTable.GetString(21886) & .Source
                 End With
 
         End Select

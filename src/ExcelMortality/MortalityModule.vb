@@ -32,7 +32,7 @@ Namespace ExcelMortality
         Public RateNameCount As Long
         Public ScaleNameCount As Long
         Public SelectedIndex As Integer
-        Public PrimarySheetName As String
+        Public BaseTableName As String
         Public SecondarySheetName As String
         Public RangeTitle As String
         Public OutputSheetName As String
@@ -712,47 +712,47 @@ keyError:
             'Initialize key values used to drive process so
             'errant values are not attempted.
 
-            ThisPolicy.IsVisible = True
+            ThisPolicy.Loaded = True
 
-            ThisPolicy.Width = 1
-            ThisPolicy.Header = GlobalState.Records(1).Name
-            ThisPolicy.IsModified = False
-            ThisPolicy.Footer = ""
-            ThisPolicy.Caption = ""
-            ThisPolicy.IsSorted = False
-            ThisPolicy.Prefix = ""
-            ThisPolicy.Suffix = ""
-            ThisPolicy.Depth = 1
-            ThisPolicy.IsActive = True
+            ThisPolicy.Standard = 1
+            ThisPolicy.StandardTable = GlobalState.Records(1).Name
+            ThisPolicy.ExistingRange = False
+            ThisPolicy.RangeName = ""
+            ThisPolicy.NewRangeName = ""
+            ThisPolicy.ExistingQxRange = False
+            ThisPolicy.QxRangeName = ""
+            ThisPolicy.NewQxRangeName = ""
+            ThisPolicy.ProjType = 1
+            ThisPolicy.BaseStandard = True
 
             If GlobalState.RetryCount > 0 Then
-                ThisPolicy.Note = GlobalState.Records(1).Name
+                ThisPolicy.BaseTable = GlobalState.Records(1).Name
             Else
-                ThisPolicy.Note = ""
+                ThisPolicy.BaseTable = ""
             End If
-            ThisPolicy.Tag = ""
+            ThisPolicy.BaseRange = ""
 
-            ThisPolicy.IsHidden = True
+            ThisPolicy.MaleProj = True
 
             If PrimaryHeaderCount > 0 Then
-                ThisPolicy.Summary = PrimaryHeaders(1).Name
+                ThisPolicy.MaleProjTable = PrimaryHeaders(1).Name
             Else
-                ThisPolicy.Summary = ""
+                ThisPolicy.MaleProjTable = ""
             End If
 
-            ThisPolicy.Comment = ""
-            ThisPolicy.IsRequired = True
+            ThisPolicy.MaleProjRange = ""
+            ThisPolicy.ScaleStandard = True
             If SecondaryHeaderCount > 0 Then
-                ThisPolicy.Description = SecondaryHeaders(1).Name
+                ThisPolicy.ScaleTable = SecondaryHeaders(1).Name
             Else
-                ThisPolicy.Description = ""
+                ThisPolicy.ScaleTable = ""
             End If
 
-            ThisPolicy.Format = ""
-            ThisPolicy.Columns = 0
+            ThisPolicy.ScaleRange = ""
+            ThisPolicy.BaseYear = 0
             ' StartYear defaults to the current calendar year from the system clock.
-            ThisPolicy.StartYear = Year(Now)
-            ThisPolicy.Padding = 6
+            ThisPolicy.ProjYear = Year(Now)
+            ThisPolicy.Round = 6
 
             Exit Sub
 
@@ -882,7 +882,7 @@ keyError:
 
             ExcelReportWriter.LoadNamedRanges(xlWB, xlWS)
 
-            CurrentReportOptions.Suffix = ""
+            CurrentReportOptions.NewQxRangeName = ""
             GlobalState.Options = CurrentReportOptions
 
             Dim iCol As Integer
@@ -964,9 +964,9 @@ ErrorHandler:
 
             On Error GoTo ErrorHandler
 
-            If Not Lpt.IsVisible Then Exit Sub
-            If Not Lpt.Width = 3 Then Exit Sub
-            If Lpt.IsSorted Then Exit Sub
+            If Not Lpt.Loaded Then Exit Sub
+            If Not Lpt.Standard = 3 Then Exit Sub
+            If Lpt.ExistingQxRange Then Exit Sub
 
             Dim RangeName As String
             Dim DecrementType As String
@@ -974,7 +974,7 @@ ErrorHandler:
 
             'set the range name
 
-            RangeName = Lpt.Suffix
+            RangeName = Lpt.NewQxRangeName
 
             ' A name already recorded as written gets no new column, but Lpt is still marked done
             ' below.
@@ -986,35 +986,35 @@ ErrorHandler:
                 xlRange.Offset(0, iColOffet).Value = RangeName
                 xlRange.Offset(0, iColOffet).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
 
-                If Lpt.IsActive Then
-                    SuffixLetter = Lpt.Note
+                If Lpt.BaseStandard Then
+                    SuffixLetter = Lpt.BaseTable
                 Else
-                    SuffixLetter = Lpt.Tag
+                    SuffixLetter = Lpt.BaseRange
                 End If
 
                 ' Depth 2 takes the decrement from Description or Format; any other depth takes it
                 ' from Summary or Comment.
-                If Lpt.Depth = 2 Then
-                    If Lpt.IsRequired Then
-                        DecrementType = Lpt.Description
+                If Lpt.ProjType = 2 Then
+                    If Lpt.ScaleStandard Then
+                        DecrementType = Lpt.ScaleTable
                     Else
-                        DecrementType = Lpt.Format
+                        DecrementType = Lpt.ScaleRange
                     End If
                 Else
-                    If Lpt.IsHidden Then
-                        DecrementType = Lpt.Summary
+                    If Lpt.MaleProj Then
+                        DecrementType = Lpt.MaleProjTable
                     Else
-                        DecrementType = Lpt.Comment
+                        DecrementType = Lpt.MaleProjRange
                     End If
                 End If
 
                 ' Rows 1–6 must stay in step with the labels written by WriteRowLabels.
-                xlRange.Offset(1, iColOffet).Value = Lpt.Depth
+                xlRange.Offset(1, iColOffet).Value = Lpt.ProjType
                 xlRange.Offset(2, iColOffet).Value = SuffixLetter
                 xlRange.Offset(3, iColOffet).Value = DecrementType
-                xlRange.Offset(4, iColOffet).Value = Lpt.Columns
-                xlRange.Offset(5, iColOffet).Value = Lpt.StartYear
-                xlRange.Offset(6, iColOffet).Value = Lpt.Padding
+                xlRange.Offset(4, iColOffet).Value = Lpt.BaseYear
+                xlRange.Offset(5, iColOffet).Value = Lpt.ProjYear
+                xlRange.Offset(6, iColOffet).Value = Lpt.Round
 
                 ExcelReportWriter.ApplyOutlineBorders(xlWS, xlRange.Offset(1, iColOffet), xlRange.Offset(6, iColOffet))
                 ExcelReportWriter.FormatInputCells(xlWS, xlRange.Offset(1, iColOffet), xlRange.Offset(6, iColOffet))
@@ -1040,9 +1040,9 @@ ErrorHandler:
             End If
 
             ' Suffix is moved to Prefix and cleared, so the name is used once per pass.
-            Lpt.IsSorted = True
-            Lpt.Prefix = RangeName
-            Lpt.Suffix = ""
+            Lpt.ExistingQxRange = True
+            Lpt.QxRangeName = RangeName
+            Lpt.NewQxRangeName = ""
 
             Exit Sub
 

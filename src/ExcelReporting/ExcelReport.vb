@@ -40,29 +40,29 @@ Module ExcelReport
     End Structure
 
     Public Structure LayoutSettings
-        Public OffsetLeft As Single
-        Public OffsetTop As Single
+        Public Age As Single
+        Public JointAge As Single
 
-        Public OffsetRight As Single
-        Public OffsetBottom As Single
+        Public Term As Single
+        Public StartYear As Single
 
-        Public FontFamily As String
-        Public Alignment As String
+        Public TableName As String
+        Public JointTableName As String
 
-        Public Scale As Double
+        Public Rate As Double
         Public Rotation As Integer
     End Structure
 
     Public Structure ReportRow
         Public Name As String
-        Public Timestamp As Date
-        Public Description As String
-        Public Status As String
-        Public Owner As String
-        Public Sequence As Integer
-        Public Score As Integer
-        Public Amount As Integer
-        Public Reference As String
+        Public SavedOn As Date
+        Public Label As String
+        Public Kind As String
+        Public Amount As String
+        Public Basis As Double
+        Public Source As Double
+        Public Status As Double
+        Public Remark As String
     End Structure
 
 #End Region
@@ -92,7 +92,7 @@ Module ExcelReport
     Public HasHeader As Boolean
     Public IsCancelled As Boolean
     Public StartRow As Integer
-    Public ReportRows() As ReportRow
+    Public Entries() As ReportRow
     Public EndRow As Integer
     Public ReportTitle As String
     Public SourcePath As String
@@ -106,7 +106,7 @@ Module ExcelReport
     Public Notes As String
     Public IsPrinted As Boolean
     Public IsSaved As Boolean
-    Public CurrentIndex As Integer
+    Public Revision As Integer
     Public LastColumn As Integer
     Public IsProtected As Boolean
     Public CreatedAt As Date
@@ -122,18 +122,18 @@ Module ExcelReport
     Public Grid(,) As String
     Public Region As String
     Public Category As String
-    Public Subtitle As String
+    Public Description As String
     Public Footer As String
     Public Header As String
     Public Total As Integer
     Public IsDraft As Boolean
-    Public IsModified As Boolean
+    Public ShowErrors As Boolean
     Public RetryCount As Integer
     Public BatchSize As Integer
     Public StartDate As Date
     Public EndDate As Date
     Public LastModified As Date
-    Public ReportDate As Date
+    Public ExpiryDate As Date
     Public IsEnabled As Boolean
     Public IsVisible As Boolean
     Public HasErrors As Boolean

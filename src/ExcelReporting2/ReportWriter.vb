@@ -26,7 +26,7 @@ Namespace ExcelReporting2
     ''' check, the instance limit, storing shared report state, the parameter check, then the form.
     ''' Nothing is written unless GlobalState.IsDirty is True once the form returns.
     ''' </summary>
-    Public Sub WriteCommutationReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
+    Public Sub WritePresentValueReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
       On Error GoTo ErrorHandler
       If Not ExcelReport.IsEnabled Then
         ActuarialHelpers.ShowWelcomeMessage()
@@ -315,11 +315,11 @@ ErrorHandler:
       If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
       ' GlobalState.Config changes only after the range check passes, so a rejected range leaves
       ' it as it was.
-      GlobalState.Config.FunctionSwitch = 1
-      GlobalState.Config.IsProtected = False
+      GlobalState.Config.IntervalIndex = 1
+      GlobalState.Config.ExistRange = False
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(8342), StringTable.GetString(21670),
         StringTable.GetString(27652), StringTable.GetString(27772), StringTable.GetString(27854)})
-      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {GlobalState.Records(1).ShortName, 0, 0.045, 58, 65, 0, 4})
+      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {GlobalState.Records(1).Name, 0, 0.045, 58, 65, 0, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11144), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236)})
       Dim noteText As String = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(30680) & CStr(999L) & StringTable.GetString(30814)
@@ -340,7 +340,7 @@ ErrorHandler:
         Exit Sub
       End If
       ActuarialHelpers.CheckInstanceLimit()
-      GlobalState.Config.FunctionSwitch = 2
+      GlobalState.Config.IntervalIndex = 2
       GlobalState.BytesRead = 6
       WriteReportSection(workbook, worksheet, anchor, StringTable.GetString(30966))
     End Sub
@@ -354,7 +354,7 @@ ErrorHandler:
         Exit Sub
       End If
       ActuarialHelpers.CheckInstanceLimit()
-      GlobalState.Config.FunctionSwitch = 3
+      GlobalState.Config.IntervalIndex = 3
       GlobalState.BytesRead = 7
       WriteReportSection(workbook, worksheet, anchor, StringTable.GetString(31052))
     End Sub
@@ -369,7 +369,7 @@ ErrorHandler:
         Exit Sub
       End If
       ActuarialHelpers.CheckInstanceLimit()
-      GlobalState.Config.FunctionSwitch = 4
+      GlobalState.Config.IntervalIndex = 4
       GlobalState.BytesRead = 5
       WriteReportSection(workbook, worksheet, anchor, StringTable.GetString(31144))
     End Sub
@@ -392,10 +392,10 @@ ErrorHandler:
       ' BytesWritten is fixed at 1 here, giving a cleared width of 3 columns.
       GlobalState.BytesWritten = 1
       If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2 + GlobalState.BytesRead, 2 + GlobalState.BytesWritten) Then Exit Sub
-      GlobalState.Config.IsProtected = False
+      GlobalState.Config.ExistRange = False
       Dim textValue As String = ""
       ' Only values 2, 3 and 4 select a base name.
-      Select Case GlobalState.Config.FunctionSwitch
+      Select Case GlobalState.Config.IntervalIndex
         Case 2
           textValue = StringTable.GetString(31214)
         Case 3
@@ -408,13 +408,13 @@ ErrorHandler:
       ' unusedName is filled from the base name in textValue. The result is kept in
       ' Config.SheetName and written as the third value below.
       ExcelReportWriter.FindUnusedName(workbook, textValue, unusedName)
-      GlobalState.Config.SheetName = unusedName
+      GlobalState.Config.NewRangeName = unusedName
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(31302), StringTable.GetString(21670),
         StringTable.GetString(27652), StringTable.GetString(27772), StringTable.GetString(27854)})
-      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {GlobalState.Records(1).ShortName, 0, GlobalState.Config.SheetName, 58, 65, 0, 4})
+      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {GlobalState.Records(1).Name, 0, GlobalState.Config.NewRangeName, 58, 65, 0, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236)})
-      If GlobalState.Config.FunctionSwitch = 4 Then
+      If GlobalState.Config.IntervalIndex = 4 Then
         pageText = StringTable.GetString(31334)
       Else
         pageText = StringTable.GetString(31340)
@@ -454,8 +454,8 @@ ErrorHandler:
       If Not ExcelReport.IsExporting Then Exit Sub
       GlobalState.StartTicks = 6
       If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
-      GlobalState.Config.FunctionSwitch = 1
-      GlobalState.Config.IsProtected = False
+      GlobalState.Config.IntervalIndex = 1
+      GlobalState.Config.ExistRange = False
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(8342), StringTable.GetString(30542),
         StringTable.GetString(21704), StringTable.GetString(27854)})
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReport.Layout.TableName, 0, ExcelReport.Layout.Rate, ExcelReport.Layout.Age, ExcelReport.Layout.Term, 4})
@@ -492,8 +492,8 @@ ErrorHandler:
       If Not ExcelReport.IsExporting Then Exit Sub
       GlobalState.StartTicks = 9
       If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
-      GlobalState.Config.FunctionSwitch = 1
-      GlobalState.Config.IsProtected = False
+      GlobalState.Config.IntervalIndex = 1
+      GlobalState.Config.ExistRange = False
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(8190), StringTable.GetString(29820), StringTable.GetString(8264), StringTable.GetString(29894),
         StringTable.GetString(8342), StringTable.GetString(31778), StringTable.GetString(31822), StringTable.GetString(31870),
         StringTable.GetString(27854)})
@@ -532,8 +532,8 @@ ErrorHandler:
       If Not ExcelReport.IsExporting Then Exit Sub
       GlobalState.StartTicks = 6
       If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
-      GlobalState.Config.FunctionSwitch = 1
-      GlobalState.Config.IsProtected = False
+      GlobalState.Config.IntervalIndex = 1
+      GlobalState.Config.ExistRange = False
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(8342), StringTable.GetString(30542),
         StringTable.GetString(8564), StringTable.GetString(27854)})
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReport.Layout.TableName, 0, ExcelReport.Layout.Rate, ExcelReport.Layout.Age, ExcelReport.Layout.StartYear, 4})
@@ -569,8 +569,8 @@ ErrorHandler:
       If Not ExcelReport.IsExporting Then Exit Sub
       GlobalState.StartTicks = 9
       If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
-      GlobalState.Config.FunctionSwitch = 1
-      GlobalState.Config.IsProtected = False
+      GlobalState.Config.IntervalIndex = 1
+      GlobalState.Config.ExistRange = False
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(8190), StringTable.GetString(29820), StringTable.GetString(8264), StringTable.GetString(29894),
         StringTable.GetString(8342), StringTable.GetString(31778), StringTable.GetString(31822), StringTable.GetString(32600),
         StringTable.GetString(27854)})
@@ -589,7 +589,7 @@ ErrorHandler:
     ''' <summary>
     ''' Only runs the interest-rate form and the sheet build. No labels, values or note are written.
     ''' </summary>
-    Public Sub WriteIntroductionReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
+    Public Sub WriteInterestRateReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
       On Error GoTo ErrorHandler
       If Not ExcelReport.IsEnabled Then
         ActuarialHelpers.ShowWelcomeMessage()
@@ -659,7 +659,7 @@ ErrorHandler:
       ' 4-character name gets 5 spaces. The columns only line up in a fixed-width font. With no
       ' headers the list stays empty.
       For i = 1 To MortalityModule.ActiveHeaderCount
-        maxLength = CInt(TextUtilities.Max(maxLength, Len(MortalityModule.ActiveHeaders(i).ShortName)))
+        maxLength = CInt(TextUtilities.Max(maxLength, Len(MortalityModule.ActiveHeaders(i).Name)))
       Next i
       maxLength = maxLength + 3
       ' Only TableKind 1 to 3 set EndRow. Any other value leaves the previous EndRow in place.
@@ -677,8 +677,8 @@ ErrorHandler:
       With tableForm.LbQxTables
         .Items.Clear()
         For i = 1 To MortalityModule.ActiveHeaderCount
-          spaces = maxLength - Len(MortalityModule.ActiveHeaders(i).ShortName)
-          line = MortalityModule.ActiveHeaders(i).ShortName & Space(CInt(spaces)) & MortalityModule.ActiveHeaders(i).Description
+          spaces = maxLength - Len(MortalityModule.ActiveHeaders(i).Name)
+          line = MortalityModule.ActiveHeaders(i).Name & Space(CInt(spaces)) & MortalityModule.ActiveHeaders(i).Description
           .Items.Add(line)
         Next i
       End With
@@ -718,8 +718,8 @@ ErrorHandler:
           rowIndex = 2
           For i = 1 To MortalityModule.ActiveHeaderCount
             If GlobalState.Flags(i) Then
-              tableLength = MortalityModule.ActiveHeaders(i).LastAge - MortalityModule.ActiveHeaders(i).FirstAge + 1
-              tableWidth = MortalityModule.ActiveHeaders(i).MaxOffset - MortalityModule.ActiveHeaders(i).MinOffset + 1
+              tableLength = MortalityModule.ActiveHeaders(i).MaxAge - MortalityModule.ActiveHeaders(i).MinAge + 1
+              tableWidth = MortalityModule.ActiveHeaders(i).MaxYear - MortalityModule.ActiveHeaders(i).MinYear + 1
               Dim rowCount As Integer = CInt(tableLength + 4)
               columnCount = CInt(tableWidth + 1)
               ' Block layout, by array row: description, short name, a blank row, offset headings,
@@ -727,14 +727,14 @@ ErrorHandler:
               ' rates for each offset.
               tableValues = New Object(rowCount - 1, columnCount - 1) {}
               tableValues(0, 0) = MortalityModule.ActiveHeaders(i).Description
-              tableValues(1, 0) = MortalityModule.ActiveHeaders(i).ShortName
-              For age = MortalityModule.ActiveHeaders(i).FirstAge To MortalityModule.ActiveHeaders(i).LastAge
-                tableValues(age - MortalityModule.ActiveHeaders(i).FirstAge + 4, 0) = age
+              tableValues(1, 0) = MortalityModule.ActiveHeaders(i).Name
+              For age = MortalityModule.ActiveHeaders(i).MinAge To MortalityModule.ActiveHeaders(i).MaxAge
+                tableValues(age - MortalityModule.ActiveHeaders(i).MinAge + 4, 0) = age
               Next age
-              For offset = MortalityModule.ActiveHeaders(i).MinOffset To MortalityModule.ActiveHeaders(i).MaxOffset
-                tableValues(3, offset - MortalityModule.ActiveHeaders(i).MinOffset + 1) = offset
-                For age = MortalityModule.ActiveHeaders(i).FirstAge To MortalityModule.ActiveHeaders(i).LastAge
-                  tableValues(age - MortalityModule.ActiveHeaders(i).FirstAge + 4, offset - MortalityModule.ActiveHeaders(i).MinOffset + 1) = MortalityModule.ActiveHeaders(i).SelectRates(age, offset)
+              For offset = MortalityModule.ActiveHeaders(i).MinYear To MortalityModule.ActiveHeaders(i).MaxYear
+                tableValues(3, offset - MortalityModule.ActiveHeaders(i).MinYear + 1) = offset
+                For age = MortalityModule.ActiveHeaders(i).MinAge To MortalityModule.ActiveHeaders(i).MaxAge
+                  tableValues(age - MortalityModule.ActiveHeaders(i).MinAge + 4, offset - MortalityModule.ActiveHeaders(i).MinYear + 1) = MortalityModule.ActiveHeaders(i).Matrix(age, offset)
                 Next age
               Next offset
               destSheet.Range(destSheet.Cells(rowIndex + 1, 2), destSheet.Cells(rowIndex + tableLength + 4, 2 + tableWidth)).Value = tableValues
@@ -764,8 +764,8 @@ ErrorHandler:
               With destSheet
                 CType(destSheet, Excel._Worksheet).Activate()
                 rowIndex = 4
-                firstAge = MortalityModule.ActiveHeaders(i).FirstAge
-                lastAge = MortalityModule.ActiveHeaders(i).LastAge
+                firstAge = MortalityModule.ActiveHeaders(i).MinAge
+                lastAge = MortalityModule.ActiveHeaders(i).MaxAge
                 ageCount = lastAge - firstAge + 1
                 tableValues = New Object(ageCount - 1, 1) {}
                 Dim ageValue As Long
@@ -786,7 +786,7 @@ ErrorHandler:
                 .Columns(firstColumn + 2).ColumnWidth = Int(.Columns(firstColumn + 2).ColumnWidth) + 1
                 ' Only the top-left cell holds a value before Merge, so the merge keeps it and
                 ' Excel has no other contents to discard.
-                .Cells(4L, firstColumn).Value = MortalityModule.ActiveHeaders(i).ShortName
+                .Cells(4L, firstColumn).Value = MortalityModule.ActiveHeaders(i).Name
                 Dim titleRange As Excel.Range = destSheet.Range(.Cells(4L, firstColumn), .Cells(4L, firstColumn + 2))
                 titleRange.Merge()
                 titleRange.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
@@ -849,13 +849,13 @@ ErrorHandler:
       tableValues(CInt(rowIndex - 1), 6 + extraColumns - 1) = StringTable.GetString(33436)
       For i = 1 To MortalityModule.ActiveHeaderCount
         tableValues(CInt(rowIndex + i - 1), 0) = i
-        tableValues(CInt(rowIndex + i - 1), 1) = MortalityModule.ActiveHeaders(i).ShortName
+        tableValues(CInt(rowIndex + i - 1), 1) = MortalityModule.ActiveHeaders(i).Name
         tableValues(CInt(rowIndex + i - 1), 2) = MortalityModule.ActiveHeaders(i).Description
-        tableValues(CInt(rowIndex + i - 1), 3) = MortalityModule.ActiveHeaders(i).FirstAge
-        tableValues(CInt(rowIndex + i - 1), 4) = MortalityModule.ActiveHeaders(i).LastAge
+        tableValues(CInt(rowIndex + i - 1), 3) = MortalityModule.ActiveHeaders(i).MinAge
+        tableValues(CInt(rowIndex + i - 1), 4) = MortalityModule.ActiveHeaders(i).MaxAge
         If hasOffsets Then
-          tableValues(CInt(rowIndex + i - 1), 5) = MortalityModule.ActiveHeaders(i).MinOffset
-          tableValues(CInt(rowIndex + i - 1), 6) = MortalityModule.ActiveHeaders(i).MaxOffset
+          tableValues(CInt(rowIndex + i - 1), 5) = MortalityModule.ActiveHeaders(i).MinYear
+          tableValues(CInt(rowIndex + i - 1), 6) = MortalityModule.ActiveHeaders(i).MaxYear
         End If
         sourceLength = Len(MortalityModule.ActiveHeaders(i).Source)
         ' This drops the last four characters of Source. A Source shorter than four characters
@@ -868,8 +868,8 @@ ErrorHandler:
       rowIndex = rowIndex + MortalityModule.ActiveHeaderCount + 1
       For i = 1 To ExcelReport.StartRow
         rowIndex = rowIndex + 1
-        tableValues(CInt(rowIndex - 1), 1) = ExcelReport.Preferences(i).Name
-        tableValues(CInt(rowIndex - 1), 2) = ExcelReport.Preferences(i).SavedOn
+        tableValues(CInt(rowIndex - 1), 1) = ExcelReport.Entries(i).Name
+        tableValues(CInt(rowIndex - 1), 2) = ExcelReport.Entries(i).SavedOn
       Next i
 
       ' Two blank rows are left, and the stamp goes on the last array row.
@@ -946,8 +946,8 @@ ErrorHandler:
       Dim rowOffset As Long
       ' The table comes from the name picked in the form, and its age range sets the sheet height.
       Dim tableIndex As Integer = CurveSheetReader.FindTableIndex(ExcelReport.Layout.TableName)
-      firstAge = GlobalState.Records(tableIndex).FirstAge
-      lastAge = GlobalState.Records(tableIndex).LastAge
+      firstAge = GlobalState.Records(tableIndex).MinAge
+      lastAge = GlobalState.Records(tableIndex).MaxAge
       ageCount = lastAge - firstAge + 1
 
       GlobalState.StartTicks = 0
@@ -1212,7 +1212,7 @@ ErrorHandler:
     ''' <summary>
     ''' Single-table check report with four rows, matching StartTicks 4.
     ''' </summary>
-    Public Sub WriteCheckMortalityReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
+    Public Sub WriteLifeExpectancyReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
       On Error GoTo ErrorHandler
       If Not ExcelReport.IsEnabled Then
         ActuarialHelpers.ShowWelcomeMessage()

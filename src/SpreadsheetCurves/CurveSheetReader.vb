@@ -134,11 +134,11 @@ Module CurveSheetReader
             tableIndex = FindTableIndex(cellText)
             If tableIndex <= 0 Then GoTo L2
             ' Entries below LowerBound keep their default value.
-            i = Records(tableIndex).LowerBound
-            maxIndex = Records(tableIndex).UpperBound
+            i = Records(tableIndex).MinAge
+            maxIndex = Records(tableIndex).MaxAge
             ReDim values(maxIndex)
             For i = i To maxIndex
-                values(i) = Records(tableIndex).Values(i)
+                values(i) = Records(tableIndex).Rates(i)
             Next i
         ElseIf mode = 2 Then
             rng = source
@@ -149,12 +149,12 @@ Module CurveSheetReader
             ' A built-in table is tried first. Only when no table has that name is the name looked
             ' up as a named range in the workbook that owns the source range.
             If tableIndex > 0 Then
-                i = Records(tableIndex).LowerBound
-                input.MaxAge = Records(tableIndex).UpperBound
+                i = Records(tableIndex).MinAge
+                input.MaxAge = Records(tableIndex).MaxAge
                 maxIndex = input.MaxAge
                 ReDim input.BaseProbabilities(maxIndex)
                 For i = i To maxIndex
-                    input.BaseProbabilities(i) = Records(tableIndex).Values(i)
+                    input.BaseProbabilities(i) = Records(tableIndex).Rates(i)
                 Next i
             Else
                 If Not TryGetNamedRange(sourceRange.Parent.Parent, baseName, rng) Then GoTo L2
@@ -170,10 +170,10 @@ Module CurveSheetReader
 
             If tableIndex > 0 Then
                 If input.Method = 2 Then
-                    ageLow = SecondaryHeaders(tableIndex).LowerBound
-                    ageHigh = SecondaryHeaders(tableIndex).UpperBound
-                    colLow = SecondaryHeaders(tableIndex).ColumnLowerBound
-                    colHigh = SecondaryHeaders(tableIndex).ColumnUpperBound
+                    ageLow = SecondaryHeaders(tableIndex).MinAge
+                    ageHigh = SecondaryHeaders(tableIndex).MaxAge
+                    colLow = SecondaryHeaders(tableIndex).MinYear
+                    colHigh = SecondaryHeaders(tableIndex).MaxYear
                     ReDim input.RateMatrix(ageHigh, colHigh)
                     For i = ageLow To ageHigh
                         For j = colLow To colHigh
@@ -184,11 +184,11 @@ Module CurveSheetReader
                     input.Offset = colHigh
 
                 Else
-                    ageLow = PrimaryHeaders(tableIndex).LowerBound
-                    ageHigh = PrimaryHeaders(tableIndex).UpperBound
+                    ageLow = PrimaryHeaders(tableIndex).MinAge
+                    ageHigh = PrimaryHeaders(tableIndex).MaxAge
                     ReDim input.Rates(ageHigh)
                     For i = ageLow To ageHigh
-                        input.Rates(i) = PrimaryHeaders(tableIndex).Values(i)
+                        input.Rates(i) = PrimaryHeaders(tableIndex).Rates(i)
                     Next i
                 End If
 
@@ -611,7 +611,7 @@ L0:
     End Function
 
 
-    Public Function IsNonNegativeRate(ByVal value As Double) As Boolean
+    Public Function IsValidStartAge(ByVal value As Double) As Boolean
         Return value >= 0
     End Function
 

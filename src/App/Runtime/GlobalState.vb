@@ -4,28 +4,28 @@ Namespace App.Runtime
 ''' </summary>
 Module GlobalState
     Structure ReportOptions
-        Public IsVisible As Boolean
-        Public Width As Integer
-        Public Header As String
-        Public ShowHeader As Boolean
-        Public Footer As String
-        Public Caption As String
-        Public IsSorted As Boolean
-        Public Prefix As String
-        Public Suffix As String
-        Public Depth As Integer
-        Public IsActive As Boolean
-        Public Note As String
-        Public Tag As String
-        Public IsHidden As Boolean
-        Public Summary As String
-        Public Comment As String
-        Public IsRequired As Boolean
-        Public Description As String
-        Public Format As String
-        Public Columns As Integer
-        Public Rows As Integer
-        Public Padding As Integer
+        Public Loaded As Boolean
+        Public Standard As Integer
+        Public StandardTable As String
+        Public ExistingRange As Boolean
+        Public RangeName As String
+        Public NewRangeName As String
+        Public ExistingQxRange As Boolean
+        Public QxRangeName As String
+        Public NewQxRangeName As String
+        Public ProjType As Integer
+        Public BaseStandard As Boolean
+        Public BaseTable As String
+        Public BaseRange As String
+        Public MaleProj As Boolean
+        Public MaleProjTable As String
+        Public MaleProjRange As String
+        Public ScaleStandard As Boolean
+        Public ScaleTable As String
+        Public ScaleRange As String
+        Public BaseYear As Integer
+        Public ProjYear As Integer
+        Public Round As Integer
     End Structure
 
 
@@ -33,30 +33,30 @@ Module GlobalState
         ''' <summary>
         ''' Dim fields of a Structure are Public.
         ''' </summary>
-        Dim Id As Integer
-        Dim IsEnabled As Boolean
-        Dim Title As String
-        Dim Label As String
+        Dim IntervalIndex As Integer
+        Dim ExistRange As Boolean
+        Dim ExistRangeName As String
+        Dim NewRangeName As String
     End Structure
 
     Structure ProfileRecord
         Dim Name As String
-        Dim Email As String
-        Dim Code As Integer
-        Dim Rank As Integer
+        Dim Description As String
+        Dim MinAge As Integer
+        Dim MaxAge As Integer
         ''' <summary>
         ''' Copying a ProfileRecord copies only the array references, so both copies share the same
         ''' Samples and Matrix contents.
         ''' </summary>
-        Dim Samples() As Double
-        Dim Notes As String
+        Dim Rates() As Double
+        Dim Source As String
         Dim Start As Integer
         ''' <summary>
         ''' Brackets let the keywords End and Step serve as field names.
         ''' </summary>
         Dim [End] As Integer
-        Dim [Step] As Integer
-        Dim Count As Integer
+        Dim MinYear As Integer
+        Dim MaxYear As Integer
 
         Dim Matrix(,) As Double
     End Structure
@@ -91,7 +91,7 @@ Module GlobalState
     Public IsPaused As Boolean
     Public Flags() As Boolean
     Public LastUpdate As Int64
-    Public IsInitialized As Boolean
+    Public UseNewWorkbook As Boolean
     Public IsCancelled As Boolean
     Public IsVerbose As Boolean
     ''' <summary>

@@ -1,0 +1,111 @@
+' Small stand-in for the Add-in Express framework (AddinExpress.MSO), written for this project; it is not the framework.
+Namespace AddinExpress.MSO
+
+    Public Class ADXRibbonTab
+        Inherits Component
+
+        Public Sub New(ByVal container As IContainer)
+            container.Add(Me)
+        End Sub
+
+        Public Property Caption() As String
+        Public Property Id() As String
+        Public Property Ribbons() As ADXRibbons
+        Public ReadOnly Property Controls() As New List(Of Component)
+    End Class
+
+    Public Class ADXRibbonGroup
+        Inherits Component
+
+        Public Sub New(ByVal container As IContainer)
+            container.Add(Me)
+        End Sub
+
+        Public Property Id() As String
+        Public Property ImageTransparentColor() As System.Drawing.Color
+        Public Property Ribbons() As ADXRibbons
+        Public ReadOnly Property Controls() As New List(Of Component)
+    End Class
+
+    Public Class ADXRibbonSplitButton
+        Inherits Component
+
+        Public Sub New(ByVal container As IContainer)
+            container.Add(Me)
+        End Sub
+
+        Public Property Caption() As String
+        Public Property Id() As String
+        Public Property ImageTransparentColor() As System.Drawing.Color
+        Public Property Ribbons() As ADXRibbons
+        Public Property Size() As ADXRibbonXControlSize
+        Public ReadOnly Property Controls() As New List(Of Component)
+    End Class
+
+    Public Class ADXRibbonMenu
+        Inherits Component
+
+        Public Sub New(ByVal container As IContainer)
+            container.Add(Me)
+        End Sub
+
+        Public Property Caption() As String
+        Public Property Id() As String
+        Public Property ImageTransparentColor() As System.Drawing.Color
+        Public Property Ribbons() As ADXRibbons
+        Public Property Size() As ADXRibbonXControlSize
+        Public ReadOnly Property Controls() As New List(Of Component)
+    End Class
+
+    Public Class ADXRibbonButton
+        Inherits Component
+
+        Public Event OnClick(ByVal sender As Object, ByVal control As IRibbonControl, ByVal pressed As Boolean)
+
+        Public Sub New(ByVal container As IContainer)
+            container.Add(Me)
+        End Sub
+
+        Public Property Caption() As String
+        Public Property Id() As String
+        Public Property ImageTransparentColor() As System.Drawing.Color
+        Public Property Ribbons() As ADXRibbons
+
+        ' Used by ADXAddinModule.ClickControl (stand-in for a user's click).
+        Friend Sub RaiseClick(ByVal control As IRibbonControl)
+            RaiseEvent OnClick(Me, control, False)
+        End Sub
+    End Class
+
+    ''' <summary>The ribbon control a callback is about.</summary>
+    Public Interface IRibbonControl
+        ReadOnly Property Id() As String
+    End Interface
+
+    ' What ClickControl hands to OnClick.
+    Friend Class RibbonControlRef
+        Implements IRibbonControl
+
+        Private ReadOnly _id As String
+
+        Public Sub New(ByVal id As String)
+            _id = id
+        End Sub
+
+        Public ReadOnly Property Id() As String Implements IRibbonControl.Id
+            Get
+                Return _id
+            End Get
+        End Property
+    End Class
+
+    Public Enum ADXRibbons
+        msrExcelWorkbook
+    End Enum
+
+    Public Enum ADXRibbonXControlSize
+        Regular
+        Large
+    End Enum
+
+End Namespace
