@@ -209,22 +209,11 @@ ErrorHandler:
         Next fileName
 
         ' Element 0 stays unused in every list: the readers index them from 1 to their counts.
-        ReDim GlobalState.Records(qxTables.Count)
-        For i = 1 To qxTables.Count
-            GlobalState.Records(i) = qxTables(i - 1)
-        Next i
+        GlobalState.Records = OneBased(qxTables)
         GlobalState.RetryCount = qxTables.Count
-
-        ReDim MortalityModule.PrimaryHeaders(scales.Count)
-        For i = 1 To scales.Count
-            MortalityModule.PrimaryHeaders(i) = scales(i - 1)
-        Next i
+        MortalityModule.PrimaryHeaders = OneBased(scales)
         MortalityModule.PrimaryHeaderCount = scales.Count
-
-        ReDim MortalityModule.SecondaryHeaders(scales2d.Count)
-        For i = 1 To scales2d.Count
-            MortalityModule.SecondaryHeaders(i) = scales2d(i - 1)
-        Next i
+        MortalityModule.SecondaryHeaders = OneBased(scales2d)
         MortalityModule.SecondaryHeaderCount = scales2d.Count
 
         ReDim ExcelReport.Entries(entries.Count)
@@ -290,8 +279,7 @@ ErrorHandler:
 
     ''' <summary>
     ''' A hash of the machine name and the operating system's machine id (MachineGuid on
-    ''' Windows, /etc/machine-id elsewhere), or of the lowest network card address when there is
-    ''' no machine id. Shown as four groups of four hex digits.
+    ''' Windows, /etc/machine-id elsewhere). Shown as four groups of four hex digits.
     ''' </summary>
     Private Function GetHardwareId() As String
         Dim machineId As String = ""
@@ -310,24 +298,7 @@ ErrorHandler:
         Catch
             machineId = ""
         End Try
-        machineId = Trim(machineId)
-        If Len(machineId) = 0 Then
-            Try
-                For Each nic As System.Net.NetworkInformation.NetworkInterface In System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
-                    If nic.NetworkInterfaceType <> System.Net.NetworkInformation.NetworkInterfaceType.Loopback AndAlso _
-                       nic.NetworkInterfaceType <> System.Net.NetworkInformation.NetworkInterfaceType.Tunnel Then
-                        Dim mac As String = nic.GetPhysicalAddress().ToString()
-                        If Len(mac) > 0 AndAlso mac <> "000000000000" AndAlso (Len(machineId) = 0 OrElse String.CompareOrdinal(mac, machineId) < 0) Then machineId = mac
-                    End If
-                Next nic
-            Catch
-            End Try
-        End If
-        Try
-            facts = UCase(Environment.MachineName) & "|" & UCase(machineId)
-        Catch
-            facts = "|" & UCase(machineId)
-        End Try
+        facts = UCase(Environment.MachineName) & "|" & UCase(Trim(machineId))
         Dim hash() As Byte
         Using sha As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
             hash = sha.ComputeHash(System.Text.Encoding.UTF8.GetBytes(facts))
@@ -338,6 +309,12 @@ ErrorHandler:
             id = id & hash(i).ToString("X2")
         Next i
         Return id
+    End Function
+
+    Private Function OneBased(ByVal list As List(Of GlobalState.ProfileRecord)) As GlobalState.ProfileRecord()
+        Dim records(list.Count) As GlobalState.ProfileRecord
+        list.CopyTo(records, 1)
+        Return records
     End Function
 
     Private Function FormatLineDate(ByVal value As Date) As String

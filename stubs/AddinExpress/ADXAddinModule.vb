@@ -59,35 +59,14 @@ Namespace AddinExpress.MSO
         ''' with this Id. False when the module has no such button.
         ''' </summary>
         Public Function ClickControl(ByVal id As String) As Boolean
-            Dim container As IContainer = GetContainer()
-            If container Is Nothing Then Return False
-            For Each c As Object In container.Components
-                Dim button As ADXRibbonButton = FindButton(c, id)
-                If button IsNot Nothing Then
-                    button.RaiseClick(New RibbonControlRef(id))
+            ' Every ribbon control adds itself to the module's container when it is created.
+            For Each c As Object In GetContainer().Components
+                If TypeOf c Is ADXRibbonButton AndAlso CType(c, ADXRibbonButton).Id = id Then
+                    CType(c, ADXRibbonButton).RaiseClick(New RibbonControlRef(id))
                     Return True
                 End If
             Next
             Return False
-        End Function
-
-        ' Looks at a ribbon control and, below it, at the controls it holds.
-        Private Shared Function FindButton(ByVal control As Object, ByVal id As String) As ADXRibbonButton
-            If TypeOf control Is ADXRibbonButton Then
-                If CType(control, ADXRibbonButton).Id = id Then Return CType(control, ADXRibbonButton)
-                Return Nothing
-            End If
-            Dim children As List(Of Component) = Nothing
-            If TypeOf control Is ADXRibbonTab Then children = CType(control, ADXRibbonTab).Controls
-            If TypeOf control Is ADXRibbonGroup Then children = CType(control, ADXRibbonGroup).Controls
-            If TypeOf control Is ADXRibbonSplitButton Then children = CType(control, ADXRibbonSplitButton).Controls
-            If TypeOf control Is ADXRibbonMenu Then children = CType(control, ADXRibbonMenu).Controls
-            If children Is Nothing Then Return Nothing
-            For Each child As Object In children
-                Dim found As ADXRibbonButton = FindButton(child, id)
-                If found IsNot Nothing Then Return found
-            Next
-            Return Nothing
         End Function
 
     End Class

@@ -1,7 +1,8 @@
 ' Small stand-in for the Add-in Express framework (AddinExpress.MSO), written for this project; it is not the framework.
 Namespace AddinExpress.MSO
 
-    Public Class ADXRibbonTab
+    ''' <summary>What the ribbon controls below have in common.</summary>
+    Public MustInherit Class ADXRibbonControl
         Inherits Component
 
         Public Sub New(ByVal container As IContainer)
@@ -10,66 +11,48 @@ Namespace AddinExpress.MSO
 
         Public Property Caption() As String
         Public Property Id() As String
+        Public Property ImageTransparentColor() As System.Drawing.Color
         Public Property Ribbons() As ADXRibbons
+        Public Property Size() As ADXRibbonXControlSize
         Public ReadOnly Property Controls() As New List(Of Component)
+    End Class
+
+    Public Class ADXRibbonTab
+        Inherits ADXRibbonControl
+        Public Sub New(ByVal container As IContainer)
+            MyBase.New(container)
+        End Sub
     End Class
 
     Public Class ADXRibbonGroup
-        Inherits Component
-
+        Inherits ADXRibbonControl
         Public Sub New(ByVal container As IContainer)
-            container.Add(Me)
+            MyBase.New(container)
         End Sub
-
-        Public Property Id() As String
-        Public Property ImageTransparentColor() As System.Drawing.Color
-        Public Property Ribbons() As ADXRibbons
-        Public ReadOnly Property Controls() As New List(Of Component)
     End Class
 
     Public Class ADXRibbonSplitButton
-        Inherits Component
-
+        Inherits ADXRibbonControl
         Public Sub New(ByVal container As IContainer)
-            container.Add(Me)
+            MyBase.New(container)
         End Sub
-
-        Public Property Caption() As String
-        Public Property Id() As String
-        Public Property ImageTransparentColor() As System.Drawing.Color
-        Public Property Ribbons() As ADXRibbons
-        Public Property Size() As ADXRibbonXControlSize
-        Public ReadOnly Property Controls() As New List(Of Component)
     End Class
 
     Public Class ADXRibbonMenu
-        Inherits Component
-
+        Inherits ADXRibbonControl
         Public Sub New(ByVal container As IContainer)
-            container.Add(Me)
+            MyBase.New(container)
         End Sub
-
-        Public Property Caption() As String
-        Public Property Id() As String
-        Public Property ImageTransparentColor() As System.Drawing.Color
-        Public Property Ribbons() As ADXRibbons
-        Public Property Size() As ADXRibbonXControlSize
-        Public ReadOnly Property Controls() As New List(Of Component)
     End Class
 
     Public Class ADXRibbonButton
-        Inherits Component
+        Inherits ADXRibbonControl
 
         Public Event OnClick(ByVal sender As Object, ByVal control As IRibbonControl, ByVal pressed As Boolean)
 
         Public Sub New(ByVal container As IContainer)
-            container.Add(Me)
+            MyBase.New(container)
         End Sub
-
-        Public Property Caption() As String
-        Public Property Id() As String
-        Public Property ImageTransparentColor() As System.Drawing.Color
-        Public Property Ribbons() As ADXRibbons
 
         ' Used by ADXAddinModule.ClickControl (stand-in for a user's click).
         Friend Sub RaiseClick(ByVal control As IRibbonControl)
