@@ -638,7 +638,7 @@ ErrHandler:
             Dim prmV As MortalityModule.DecrementInput
 
             Dim vars1 As Integer = -1
-            Dim vars2 As Integer
+            Dim vars2 As Integer = -1
 
 
             If Not ExcelReport.IsEnabled Then Return CVErr(ADXxlCVError.xlErrNA)
@@ -899,26 +899,26 @@ ErrHandler:
 
                 If t4 = t2 And t1 = t3 Then
                     Call ActuarialHelpers.ComputeDeferredActuarialValue(t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, numberOfDigits, ix1)
+                            interestRates, NYears, interestTableCount, imm, t3, numberOfDigits, ix1)
                 ElseIf t4 <> t2 And t1 = t3 Then
                     Call ActuarialHelpers.ComputeDeferredActuarialValue(t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, numberOfDigits, ix1)
+                            interestRates, NYears, interestTableCount, imm, t3, numberOfDigits, ix1)
                     Call ActuarialHelpers.ComputeDeferredActuarialValue(t5, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, numberOfDigits, ix2)
+                            interestRates, NYears, interestTableCount, imm, t3, numberOfDigits, ix2)
                 ElseIf t4 = t2 And t1 <> t3 Then
                     Call ActuarialHelpers.ComputeDeferredActuarialValue(t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, numberOfDigits, ix1)
+                            interestRates, NYears, interestTableCount, imm, t3, numberOfDigits, ix1)
                     Call ActuarialHelpers.ComputeDeferredActuarialValue(t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t6, numberOfDigits, ix3)
+                            interestRates, NYears, interestTableCount, imm, t6, numberOfDigits, ix3)
                 Else
                     Call ActuarialHelpers.ComputeDeferredActuarialValue(t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, numberOfDigits, ix1)
+                            interestRates, NYears, interestTableCount, imm, t3, numberOfDigits, ix1)
                     Call ActuarialHelpers.ComputeDeferredActuarialValue(t5, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, numberOfDigits, ix2)
+                            interestRates, NYears, interestTableCount, imm, t3, numberOfDigits, ix2)
                     Call ActuarialHelpers.ComputeDeferredActuarialValue(t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t6, numberOfDigits, ix3)
+                            interestRates, NYears, interestTableCount, imm, t6, numberOfDigits, ix3)
                     Call ActuarialHelpers.ComputeDeferredActuarialValue(t5, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t6, numberOfDigits, ix4)
+                            interestRates, NYears, interestTableCount, imm, t6, numberOfDigits, ix4)
                 End If
 
                 ' The weights follow origAge (t4) and newAge (t1). ix2 is the next whole original
