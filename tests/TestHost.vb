@@ -48,20 +48,29 @@ Public Module TestHost
 
     ''' <summary>
     ''' Runs the step; each window it opens (a form or a message box) goes to the next handler.
-    ''' A window with no handler left is closed and counted, so no test leaves one waiting.
+    ''' A window with no handler left, or still open 5 s after its handler ran, is closed and
+    ''' counted, so no test leaves one waiting.
     ''' Returns the titles and texts of the message boxes seen, "title|text".
     ''' </summary>
     Public Function Answer(ByVal stepToRun As Action, ByVal ParamArray handlers() As Action(Of Form)) As List(Of String)
         Dim queue As New Queue(Of Action(Of Form))(handlers)
-        Dim seen As New HashSet(Of Form)
+        Dim seen As New Dictionary(Of Form, Integer)
         Dim messages As New List(Of String)
         Dim unexpected As Integer = 0
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
                 For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                    If seen.Contains(f) OrElse Not f.Visible Then Continue For
-                    seen.Add(f)
+                    If Not f.Visible Then Continue For
+                    If seen.ContainsKey(f) Then
+                        seen(f) += 1
+                        If seen(f) = 100 Then
+                            unexpected += 1
+                            f.Close()
+                        End If
+                        Continue For
+                    End If
+                    seen.Add(f, 0)
                     If IsMessageBox(f) Then messages.Add(f.Text & "|" & MessageText(f))
                     If queue.Count > 0 Then
                         queue.Dequeue()(f)
