@@ -73,7 +73,10 @@ Public Module TestHost
                     seen.Add(f, 0)
                     If IsMessageBox(f) Then messages.Add(f.Text & "|" & MessageText(f))
                     If queue.Count > 0 Then
-                        queue.Dequeue()(f)
+                        ' Posted, not called: under Mono the timer does not tick again while a Tick
+                        ' handler runs, so a window the handler opens would never be answered.
+                        Dim handler As Action(Of Form) = queue.Dequeue()
+                        f.BeginInvoke(New MethodInvoker(Sub() handler(f)))
                     Else
                         unexpected += 1
                         f.Close()

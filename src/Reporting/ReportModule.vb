@@ -201,6 +201,7 @@ ErrorHandler:
                 End Select
                 entry = New ExcelReport.ReportRow
                 entry.Name = Path.GetFileName(fileName)
+                entry.Label = entry.Name
                 entry.SavedOn = File.GetLastWriteTime(fileName)
                 entries.Add(entry)
             Else
