@@ -406,7 +406,7 @@ ErrorHandler:
     Private Sub WriteNewTable(ByVal workbook As Excel.Workbook, ByVal sheet As Excel.Worksheet, ByVal tableName As String)
       Dim column As Long
       Dim used As Excel.Range = sheet.UsedRange
-      If used.Rows.Count = 1 And used.Columns.Count = 1 And Len(CStr(used.Formula)) = 0 Then
+      If used.Rows.Count = 1 AndAlso used.Columns.Count = 1 AndAlso Len(CStr(used.Formula)) = 0 Then
         column = 1
       Else
         column = used.Column + used.Columns.Count + 1
