@@ -75,7 +75,7 @@ Partial Public Class FrmAbout
 
 
 ErrorTrap:
-        ' Errors are swallowed unless DeveloperMode is on.
+        ' Errors are swallowed unless ShowErrors is on.
         If ExcelReport.ShowErrors Then MsgBox(Err.Description, MsgBoxStyle.Critical, Globals.ERROR_TITLE)
         Exit Sub
 

@@ -75,8 +75,8 @@ Public Class FrmFactor
                     Msg = Msg & "Select an age to end valuation data..." & vbCrLf
                 End If
             Else
-                ' The end age goes to ToAge2 when a secondary mortality is needed, otherwise to
-                ' ToAge.
+                ' The end age goes to Term when a secondary mortality is needed, otherwise to
+                ' StartYear.
                 If NeedSecMort Then ExcelReport.Layout.Term = CSng(DblTemp) Else ExcelReport.Layout.StartYear = CSng(DblTemp)
             End If
         End If

@@ -164,7 +164,7 @@ Public Class FrmIntAndMort
             Next i
         End If
 
-        ' BytesRead is 8 when any loaded type-3 option has DefTable False. A new range then adds
+        ' BytesRead is 8 when any loaded type-3 option has ExistingQxRange False. A new range then adds
         ' 4, 5 or 3, plus 2, for index 2, 3 or 4. For example, with such a table and a new range
         ' at index 3, the total is 8 + 5 + 2 = 15.
         GlobalState.BytesRead = 0

@@ -163,7 +163,7 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
         ' ColumnCount (1..7) picks the dialog mode. A value of 3 sets both wasLmv1 and wasLmv2,
-        ' giving a second life and a to-age taken from n2.
+        ' giving a second life and a to-age taken from Term.
         wasLmv1 = (ExcelReport.ColumnCount = 3 Or ExcelReport.ColumnCount = 5)
         wasLmv2 = (ExcelReport.ColumnCount = 2 Or ExcelReport.ColumnCount = 3)
         wasLmv3 = (ExcelReport.ColumnCount = 6 Or ExcelReport.ColumnCount = 7)

@@ -703,7 +703,7 @@ keyError:
 
         ''' <summary>
         ''' Resets ThisPolicy in place to defaults drawn from the first entry of each header list.
-        ''' Width 1 here means WriteOutputColumn writes nothing until Width is set to 3.
+        ''' Standard 1 here means WriteOutputColumn writes nothing until Standard is set to 3.
         ''' </summary>
         Public Sub InitializeReportOptions(ByRef ThisPolicy As GlobalState.ReportOptions)
 
@@ -750,7 +750,7 @@ keyError:
 
             ThisPolicy.ScaleRange = ""
             ThisPolicy.BaseYear = 0
-            ' StartYear defaults to the current calendar year from the system clock.
+            ' ProjYear defaults to the current calendar year from the system clock.
             ThisPolicy.ProjYear = Year(Now)
             ThisPolicy.Round = 6
 
@@ -957,8 +957,8 @@ ErrorHandler:
 
         ''' <summary>
         ''' Writes one parameter column to the right of the label column and defines a workbook name
-        ''' over its six value cells. Runs only when IsVisible is set, Width = 3 and IsSorted is
-        ''' False. IsSorted then acts as a done flag, so repeat calls with the same Lpt do nothing.
+        ''' over its six value cells. Runs only when Loaded is set, Standard = 3 and ExistingQxRange is
+        ''' False. ExistingQxRange then acts as a done flag, so repeat calls with the same Lpt do nothing.
         ''' </summary>
         Public Sub WriteOutputColumn(ByVal xlWB As Excel.Workbook, ByVal xlWS As Excel.Worksheet, ByVal xlRange As Excel.Range, ByRef Lpt As GlobalState.ReportOptions, ByRef iColOffet As Integer)
 
@@ -992,8 +992,8 @@ ErrorHandler:
                     SuffixLetter = Lpt.BaseRange
                 End If
 
-                ' Depth 2 takes the decrement from Description or Format; any other depth takes it
-                ' from Summary or Comment.
+                ' ProjType 2 takes the decrement from ScaleTable or ScaleRange; any other ProjType takes it
+                ' from MaleProjTable or MaleProjRange.
                 If Lpt.ProjType = 2 Then
                     If Lpt.ScaleStandard Then
                         DecrementType = Lpt.ScaleTable
@@ -1039,7 +1039,7 @@ ErrorHandler:
 
             End If
 
-            ' Suffix is moved to Prefix and cleared, so the name is used once per pass.
+            ' NewQxRangeName is moved to QxRangeName and cleared, so the name is used once per pass.
             Lpt.ExistingQxRange = True
             Lpt.QxRangeName = RangeName
             Lpt.NewQxRangeName = ""

@@ -77,7 +77,7 @@ Module ExcelReport
 
     ''' <summary>
     ''' Nothing until ReDim, so check for Nothing before reading Length or indexing. The same holds
-    ''' for HeaderNames, ReportRows, Grid and CellValues.
+    ''' for HeaderNames, Entries, Grid and CellValues.
     ''' </summary>
     Public SheetRecords() As SheetRecord
 

@@ -330,7 +330,7 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' Sets up WriteReportSection. FunctionSwitch picks the base sheet name and page text there,
+    ''' Sets up WriteReportSection. IntervalIndex picks the base sheet name and page text there,
     ''' and BytesRead adds rows to the cleared area: 7 + 2 + 6 = 15 rows by 3 columns. There is no
     ''' error handler here, so errors before the call reach the caller.
     ''' </summary>
@@ -361,7 +361,7 @@ ErrorHandler:
 
     ''' <summary>
     ''' Same as the variant-two setup, with 5 extra rows, giving 14 rows by 3 columns.
-    ''' FunctionSwitch 4 also selects the other page text.
+    ''' IntervalIndex 4 also selects the other page text.
     ''' </summary>
     Public Sub WriteVariantFourReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
       If Not ExcelReport.IsEnabled Then
@@ -376,7 +376,7 @@ ErrorHandler:
 
     ''' <summary>
     ''' Shared body of the three variant reports. It does not check ExcelReport.IsEnabled or the
-    ''' instance limit itself. Callers must do that and set FunctionSwitch and BytesRead first.
+    ''' instance limit itself. Callers must do that and set IntervalIndex and BytesRead first.
     ''' </summary>
     Public Sub WriteReportSection(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range, ByVal sheetTitle As String)
       On Error GoTo ErrorHandler
@@ -406,7 +406,7 @@ ErrorHandler:
       Dim pageText As String
       Dim unusedName As String = ""
       ' unusedName is filled from the base name in textValue. The result is kept in
-      ' Config.SheetName and written as the third value below.
+      ' Config.NewRangeName and written as the third value below.
       ExcelReportWriter.FindUnusedName(workbook, textValue, unusedName)
       GlobalState.Config.NewRangeName = unusedName
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(31302), StringTable.GetString(21670),
@@ -654,7 +654,7 @@ ErrorHandler:
       Dim sourceLength As Integer
       Dim rowTotal As Long
 
-      ' maxLength is the longest ShortName plus 3, so every list line gets at least three spaces
+      ' maxLength is the longest Name plus 3, so every list line gets at least three spaces
       ' before its description. If the longest name has 6 characters, maxLength is 9 and a
       ' 4-character name gets 5 spaces. The columns only line up in a fixed-width font. With no
       ' headers the list stays empty.

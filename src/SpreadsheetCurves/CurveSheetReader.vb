@@ -133,7 +133,7 @@ Module CurveSheetReader
 
             tableIndex = FindTableIndex(cellText)
             If tableIndex <= 0 Then GoTo L2
-            ' Entries below LowerBound keep their default value.
+            ' Entries below MinAge keep their default value.
             i = Records(tableIndex).MinAge
             maxIndex = Records(tableIndex).MaxAge
             ReDim values(maxIndex)

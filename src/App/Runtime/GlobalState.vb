@@ -46,13 +46,13 @@ Module GlobalState
         Dim MaxAge As Integer
         ''' <summary>
         ''' Copying a ProfileRecord copies only the array references, so both copies share the same
-        ''' Samples and Matrix contents.
+        ''' Rates and Matrix contents.
         ''' </summary>
         Dim Rates() As Double
         Dim Source As String
         Dim Start As Integer
         ''' <summary>
-        ''' Brackets let the keywords End and Step serve as field names.
+        ''' Brackets let the keyword End serve as a field name.
         ''' </summary>
         Dim [End] As Integer
         Dim MinYear As Integer
