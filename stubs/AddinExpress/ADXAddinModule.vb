@@ -1,27 +1,40 @@
 ' Small stand-in for the Add-in Express framework (AddinExpress.MSO), written for this project; it is not the framework.
 Namespace AddinExpress.MSO
 
-    ''' <summary>Base of a COM add-in module (DorsaVan.AddinModule).</summary>
-    Public Class ADXAddinModule
+    ''' <summary>What both add-in module classes have: the host application and the start event.</summary>
+    Public MustInherit Class ADXModuleBase
         Inherits Component
 
-        Private Shared _currentInstance As ADXAddinModule
         Private _hostApplication As Object
 
         Public Event AddinInitialize(ByVal sender As Object, ByVal e As EventArgs)
 
-        Public Sub New()
+        Public ReadOnly Property HostApplication() As Object
+            Get
+                Return _hostApplication
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Stand-in hook for what Office does when it loads the add-in: hands it the host
+        ''' application and raises AddinInitialize.
+        ''' </summary>
+        Public Overridable Sub Connect(ByVal host As Object)
+            _hostApplication = host
+            RaiseEvent AddinInitialize(Me, EventArgs.Empty)
         End Sub
+
+    End Class
+
+    ''' <summary>Base of a COM add-in module (DorsaVan.AddinModule).</summary>
+    Public Class ADXAddinModule
+        Inherits ADXModuleBase
+
+        Private Shared _currentInstance As ADXAddinModule
 
         Public Shared ReadOnly Property CurrentInstance() As ADXAddinModule
             Get
                 Return _currentInstance
-            End Get
-        End Property
-
-        Public ReadOnly Property HostApplication() As Object
-            Get
-                Return _hostApplication
             End Get
         End Property
 
@@ -44,14 +57,10 @@ Namespace AddinExpress.MSO
         Public Shared Sub ADXUnregister(ByVal t As Type)
         End Sub
 
-        ''' <summary>
-        ''' Stand-in hook for what Office does when it loads the add-in: hands it the host
-        ''' application, makes it the current instance and raises AddinInitialize.
-        ''' </summary>
-        Public Sub Connect(ByVal host As Object)
-            _hostApplication = host
+        ''' <summary>Connects as above, and makes this module the current instance first.</summary>
+        Public Overrides Sub Connect(ByVal host As Object)
             _currentInstance = Me
-            RaiseEvent AddinInitialize(Me, EventArgs.Empty)
+            MyBase.Connect(host)
         End Sub
 
         ''' <summary>
@@ -62,7 +71,7 @@ Namespace AddinExpress.MSO
             ' Every ribbon control adds itself to the module's container when it is created.
             For Each c As Object In GetContainer().Components
                 If TypeOf c Is ADXRibbonButton AndAlso CType(c, ADXRibbonButton).Id = id Then
-                    CType(c, ADXRibbonButton).RaiseClick(New RibbonControlRef(id))
+                    CType(c, ADXRibbonButton).RaiseClick()
                     Return True
                 End If
             Next

@@ -4,13 +4,14 @@ Namespace AddinExpress.MSO
     ''' <summary>What the ribbon controls below have in common.</summary>
     Public MustInherit Class ADXRibbonControl
         Inherits Component
+        Implements IRibbonControl
 
         Public Sub New(ByVal container As IContainer)
             container.Add(Me)
         End Sub
 
         Public Property Caption() As String
-        Public Property Id() As String
+        Public Property Id() As String Implements IRibbonControl.Id
         Public Property ImageTransparentColor() As System.Drawing.Color
         Public Property Ribbons() As ADXRibbons
         Public Property Size() As ADXRibbonXControlSize
@@ -55,8 +56,8 @@ Namespace AddinExpress.MSO
         End Sub
 
         ' Used by ADXAddinModule.ClickControl (stand-in for a user's click).
-        Friend Sub RaiseClick(ByVal control As IRibbonControl)
-            RaiseEvent OnClick(Me, control, False)
+        Friend Sub RaiseClick()
+            RaiseEvent OnClick(Me, Me, False)
         End Sub
     End Class
 
@@ -65,29 +66,11 @@ Namespace AddinExpress.MSO
         ReadOnly Property Id() As String
     End Interface
 
-    ' What ClickControl hands to OnClick.
-    Friend Class RibbonControlRef
-        Implements IRibbonControl
-
-        Private ReadOnly _id As String
-
-        Public Sub New(ByVal id As String)
-            _id = id
-        End Sub
-
-        Public ReadOnly Property Id() As String Implements IRibbonControl.Id
-            Get
-                Return _id
-            End Get
-        End Property
-    End Class
-
     Public Enum ADXRibbons
         msrExcelWorkbook
     End Enum
 
     Public Enum ADXRibbonXControlSize
-        Regular
         Large
     End Enum
 

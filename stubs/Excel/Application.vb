@@ -59,13 +59,12 @@ Namespace Excel
             End Set
         End Property
 
-        ' Excel sets Caller to the calling cell while a worksheet function runs. Writable here (not in
-        ' Excel) so a stand-in host or test can call a function the way Excel does.
+        ' The calling cell while a worksheet function runs (XlCalc sets it).
         Public Property Caller As Object
 
         ' Evaluates the add-in function formulas of every open workbook (see XlCalc).
         Public Sub Calculate()
-            For Each book As Workbook In mWorkbooks
+            For Each book As Workbook In mWorkbooks.List.ToArray()
                 For Each ws As Worksheet In book.SheetList.ToArray()
                     ws.CalculateArea(1, 1, MaxRows, MaxCols)
                 Next
@@ -75,37 +74,28 @@ Namespace Excel
         ' Stand-in hook, not an Excel member: registers an automation add-in object whose public
         ' functions become worksheet functions for Calculate.
         Public Sub AddAutomationAddin(addin As Object)
-            If addin Is Nothing Then Throw New ArgumentNullException("addin")
             Addins.Add(addin)
         End Sub
 
     End Class
 
+    ' A new application has no workbook open; Workbooks.Add makes one.
     Public Class Application
         Inherits _Application
-
-        ' A new application has no workbook open; Workbooks.Add makes one.
-        Public Sub New()
-            MyBase.New()
-        End Sub
-
     End Class
 
     Public Class Workbooks
-        Implements IEnumerable
 
         Private ReadOnly App As Application
-        Private ReadOnly List As New List(Of Workbook)
-        Private Counter As Integer
+        Friend ReadOnly List As New List(Of Workbook)
 
         Friend Sub New(app As Application)
             Me.App = app
         End Sub
 
-        ' A new workbook ("Book1", "Book2", ...) with one sheet; it becomes the active workbook.
+        ' A new workbook with one sheet; it becomes the active workbook.
         Public Function Add() As Workbook
-            Counter += 1
-            Dim book As New Workbook(App, "Book" & Counter)
+            Dim book As New Workbook(App)
             List.Add(book)
             book.Activate()
             Return book
@@ -116,24 +106,6 @@ Namespace Excel
                 Return List.Count
             End Get
         End Property
-
-        ' By 1-based position or by name.
-        Default Public ReadOnly Property Item(Index As Object) As Workbook
-            Get
-                If TypeOf Index Is String Then
-                    Dim found As Workbook = List.Find(Function(b) String.Equals(b.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                    If found IsNot Nothing Then Return found
-                Else
-                    Dim i As Integer = CInt(Index)
-                    If i >= 1 AndAlso i <= List.Count Then Return List(i - 1)
-                End If
-                Throw Fail("Workbooks.Item")
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.ToArray().GetEnumerator()
-        End Function
 
     End Class
 

@@ -9,7 +9,7 @@ Namespace Excel
     End Enum
 
     ' A rectangle of cells on a worksheet. Ranges are fixed once made. Property reads on a block
-    ' (formats, Text) report the top-left cell.
+    ' (formats, Text, formulas) report the top-left cell.
     Public Class Range
         Implements IEnumerable
 
@@ -30,12 +30,6 @@ Namespace Excel
         Private Function Cell(r As Integer, c As Integer) As Range
             Return New Range(Sheet, r, c, r, c)
         End Function
-
-        Private ReadOnly Property IsSingle As Boolean
-            Get
-                Return R1 = R2 AndAlso C1 = C2
-            End Get
-        End Property
 
         ' ---- Shape ----
 
@@ -106,17 +100,15 @@ Namespace Excel
             End Get
         End Property
 
-        Public ReadOnly Property Offset(Optional RowOffset As Object = 0, Optional ColumnOffset As Object = 0) As Range
+        Public ReadOnly Property Offset(RowOffset As Object, ColumnOffset As Object) As Range
             Get
-                Dim dr As Integer = If(IsOmitted(RowOffset), 0, CInt(RowOffset)), dc As Integer = If(IsOmitted(ColumnOffset), 0, CInt(ColumnOffset))
-                Return New Range(Sheet, R1 + dr, C1 + dc, R2 + dr, C2 + dc)
+                Return New Range(Sheet, R1 + CInt(RowOffset), C1 + CInt(ColumnOffset), R2 + CInt(RowOffset), C2 + CInt(ColumnOffset))
             End Get
         End Property
 
-        Public ReadOnly Property Resize(Optional RowSize As Object = Nothing, Optional ColumnSize As Object = Nothing) As Range
+        Public ReadOnly Property Resize(RowSize As Object, ColumnSize As Object) As Range
             Get
-                Dim h As Integer = If(IsOmitted(RowSize), R2 - R1 + 1, CInt(RowSize)), w As Integer = If(IsOmitted(ColumnSize), C2 - C1 + 1, CInt(ColumnSize))
-                Return New Range(Sheet, R1, C1, R1 + h - 1, C1 + w - 1)
+                Return New Range(Sheet, R1, C1, R1 + CInt(RowSize) - 1, C1 + CInt(ColumnSize) - 1)
             End Get
         End Property
 
@@ -132,10 +124,10 @@ Namespace Excel
             End Get
         End Property
 
-        ' "$B$2", "$B$2:$C$5" (absolute unless told otherwise).
-        Public ReadOnly Property Address(Optional RowAbsolute As Object = True, Optional ColumnAbsolute As Object = True) As String
+        ' "$B$2", "$B$2:$C$5".
+        Public ReadOnly Property Address As String
             Get
-                Return A1Address(R1, C1, R2, C2, IsOmitted(RowAbsolute) OrElse CBool(RowAbsolute), IsOmitted(ColumnAbsolute) OrElse CBool(ColumnAbsolute))
+                Return A1Address(R1, C1, R2, C2)
             End Get
         End Property
 
@@ -145,24 +137,13 @@ Namespace Excel
             End Get
         End Property
 
-        ' Cells row by row (or rows / columns on a Rows / Columns range).
+        ' Cells row by row.
         Public Iterator Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Select Case Kind
-                Case RangeKind.Rows
-                    For r As Integer = R1 To R2
-                        Yield New Range(Sheet, r, C1, r, C2, RangeKind.Rows)
-                    Next
-                Case RangeKind.Columns
-                    For c As Integer = C1 To C2
-                        Yield New Range(Sheet, R1, c, R2, c, RangeKind.Columns)
-                    Next
-                Case Else
-                    For r As Integer = R1 To R2
-                        For c As Integer = C1 To C2
-                            Yield Cell(r, c)
-                        Next
-                    Next
-            End Select
+            For r As Integer = R1 To R2
+                For c As Integer = C1 To C2
+                    Yield Cell(r, c)
+                Next
+            Next
         End Function
 
         ' ---- Contents ----
@@ -173,8 +154,14 @@ Namespace Excel
         ' cells beyond a larger array get #N/A. "=..." text is stored as an A1 formula.
         Public Property Value As Object
             Get
-                If IsSingle Then Return Sheet.GetValue(R1, C1)
-                Return Block(Function(r, c) Sheet.GetValue(r, c))
+                If R1 = R2 AndAlso C1 = C2 Then Return Sheet.GetValue(R1, C1)
+                Dim a As Object(,) = DirectCast(Array.CreateInstance(GetType(Object), New Integer() {R2 - R1 + 1, C2 - C1 + 1}, New Integer() {1, 1}), Object(,))
+                For r As Integer = R1 To R2
+                    For c As Integer = C1 To C2
+                        a(r - R1 + 1, c - C1 + 1) = Sheet.GetValue(r, c)
+                    Next
+                Next
+                Return a
             End Get
             Set(value As Object)
                 Assign(value, False)
@@ -188,38 +175,26 @@ Namespace Excel
             End Get
         End Property
 
-        ' A1 formula text as set. A formula set in R1C1 reads back with its references rewritten
-        ' to A1; constants read back as their text.
+        ' A1 formula text of the top-left cell as set. A formula set in R1C1 reads back with its
+        ' references rewritten to A1; constants read back as their text.
         Public Property Formula As Object
             Get
-                If IsSingle Then Return Sheet.GetFormula(R1, C1, False)
-                Return Block(Function(r, c) Sheet.GetFormula(r, c, False))
+                Return Sheet.GetFormula(R1, C1, False)
             End Get
             Set(value As Object)
                 Assign(value, False)
             End Set
         End Property
 
-        ' R1C1 formula text as set (a formula set in A1 reads back rewritten to R1C1).
+        ' R1C1 formula text of the top-left cell as set (a formula set in A1 reads back rewritten to R1C1).
         Public Property FormulaR1C1 As Object
             Get
-                If IsSingle Then Return Sheet.GetFormula(R1, C1, True)
-                Return Block(Function(r, c) Sheet.GetFormula(r, c, True))
+                Return Sheet.GetFormula(R1, C1, True)
             End Get
             Set(value As Object)
                 Assign(value, True)
             End Set
         End Property
-
-        Private Function Block(read As Func(Of Integer, Integer, Object)) As Object(,)
-            Dim a As Object(,) = DirectCast(Array.CreateInstance(GetType(Object), New Integer() {R2 - R1 + 1, C2 - C1 + 1}, New Integer() {1, 1}), Object(,))
-            For r As Integer = R1 To R2
-                For c As Integer = C1 To C2
-                    a(r - R1 + 1, c - C1 + 1) = read(r, c)
-                Next
-            Next
-            Return a
-        End Function
 
         Private Sub Assign(value As Object, r1c1 As Boolean)
             Sheet.CheckContents(R1, C1, R2, C2)
@@ -239,15 +214,6 @@ Namespace Excel
                 Next
             ElseIf value Is Nothing OrElse (s IsNot Nothing AndAlso s.Length = 0) Then
                 Sheet.ClearContents(R1, C1, R2, C2)
-            ElseIf s IsNot Nothing AndAlso s.Length > 1 AndAlso s(0) = "="c AndAlso Not r1c1 AndAlso Not IsSingle Then
-                ' One A1 formula over a block is read relative to the top-left cell, as in Excel.
-                Dim relative As String = ConvertFormula(s, R1, C1, True)
-                For r As Integer = R1 To R2
-                    For c As Integer = C1 To C2
-                        Dim first As Boolean = r = R1 AndAlso c = C1
-                        Sheet.PutInput(r, c, If(first, s, relative), Not first)
-                    Next
-                Next
             Else
                 For r As Integer = R1 To R2
                     For c As Integer = C1 To C2
@@ -265,11 +231,6 @@ Namespace Excel
             Sheet.ClearFormats(R1, C1, R2, C2)
         End Sub
 
-        Public Sub ClearContents()
-            Sheet.CheckContents(R1, C1, R2, C2)
-            Sheet.ClearContents(R1, C1, R2, C2)
-        End Sub
-
         ' Evaluates the formula cells of this range (see XlCalc).
         Public Sub Calculate()
             Sheet.CalculateArea(R1, C1, R2, C2)
@@ -277,28 +238,15 @@ Namespace Excel
 
         ' ---- Selection and clipboard ----
 
-        ' Puts this range on the application clipboard, or copies it straight to Destination.
-        Public Sub Copy(Optional Destination As Object = Nothing)
-            If IsOmitted(Destination) Then
-                Sheet.Book.App.Clipboard = Me
-            Else
-                Dim dest As Range = DirectCast(Destination, Range)
-                dest.Sheet.PasteFrom(Me, dest)
-            End If
+        ' Puts this range on the application clipboard (see Worksheet.Paste).
+        Public Sub Copy()
+            Sheet.Book.App.Clipboard = Me
         End Sub
 
         ' The sheet must be the active sheet (as in Excel).
         Public Sub [Select]()
             If Sheet.Book.App.ActiveSheet IsNot Sheet Then Throw Fail("Select method of Range class")
             Sheet.SelectionRange = Me
-            Sheet.ActiveCellRange = Cell(R1, C1)
-        End Sub
-
-        ' Moves the active cell; inside the selection the selection stays, otherwise this range is selected.
-        Public Sub Activate()
-            If Sheet.Book.App.ActiveSheet IsNot Sheet Then Throw Fail("Activate method of Range class")
-            Dim sel As Range = Sheet.SelectionRange
-            If R1 < sel.R1 OrElse R1 > sel.R2 OrElse C1 < sel.C1 OrElse C1 > sel.C2 Then Sheet.SelectionRange = Me
             Sheet.ActiveCellRange = Cell(R1, C1)
         End Sub
 
@@ -309,51 +257,32 @@ Namespace Excel
         End Sub
 
         ' On columns (ws.Columns(n), EntireColumn, rng.Columns) fits the widths to the text of the
-        ' range's rows; on rows (EntireRow, rng.Rows) fits the heights. See _Worksheet.FitColumns.
+        ' range's rows; on rows (EntireRow, rng.Rows) fits the heights. See Worksheet.Fit.
         Public Sub AutoFit()
-            Dim wholeColumns As Boolean = R1 = 1 AndAlso R2 = MaxRows, wholeRows As Boolean = C1 = 1 AndAlso C2 = MaxCols
-            If Kind = RangeKind.Columns OrElse (Kind = RangeKind.Cells AndAlso wholeColumns) Then
-                Sheet.CheckFormatting()
-                Sheet.FitColumns(R1, C1, R2, C2)
-            ElseIf Kind = RangeKind.Rows OrElse (Kind = RangeKind.Cells AndAlso wholeRows) Then
-                Sheet.CheckFormatting()
-                Sheet.FitRows(R1, C1, R2, C2)
-            Else
-                Throw Fail("AutoFit method of Range class")
-            End If
+            If Kind = RangeKind.Cells Then Throw Fail("AutoFit method of Range class")
+            Sheet.CheckFormatting()
+            Sheet.Fit(Kind = RangeKind.Rows, R1, C1, R2, C2)
         End Sub
 
-        ' Width of the columns (standard 8.43); DBNull when they differ, as Excel gives Null.
+        ' Width of the first column (standard 8.43).
         Public Property ColumnWidth As Object
             Get
-                Dim w As Double = Sheet.ColWidth(C1)
-                For c As Integer = C1 + 1 To C2
-                    If Sheet.ColWidth(c) <> w Then Return DBNull.Value
-                Next
-                Return w
+                Return Sheet.Size(False, C1)
             End Get
             Set(value As Object)
-                Sheet.SetColWidth(C1, C2, CDbl(value))
+                Sheet.SetSize(False, C1, C2, CDbl(value))
             End Set
         End Property
 
-        ' Height of the rows in points (standard 15); DBNull when they differ.
+        ' Height of the first row in points (standard 15).
         Public Property RowHeight As Object
             Get
-                Dim h As Double = Sheet.RowHeight(R1)
-                For r As Integer = R1 + 1 To R2
-                    If Sheet.RowHeight(r) <> h Then Return DBNull.Value
-                Next
-                Return h
+                Return Sheet.Size(True, R1)
             End Get
             Set(value As Object)
-                Sheet.SetRowHeight(R1, R2, CDbl(value))
+                Sheet.SetSize(True, R1, R2, CDbl(value))
             End Set
         End Property
-
-        Friend Function GetFormat(formatKey As String) As Object
-            Return Sheet.GetFormat(R1, C1, formatKey)
-        End Function
 
         Friend Sub SetFormat(formatKey As String, value As Object)
             Sheet.CheckFormatting()
@@ -362,65 +291,54 @@ Namespace Excel
 
         Public Property NumberFormat As Object
             Get
-                Return GetFormat("NumberFormat")
+                Return Sheet.GetFormat(R1, C1, "NumberFormat")
             End Get
             Set(value As Object)
                 SetFormat("NumberFormat", CStr(value))
             End Set
         End Property
 
-        Public Property HorizontalAlignment As Object
-            Get
-                Return GetFormat("HorizontalAlignment")
-            End Get
+        ' The settings below are only set by the project; they are stored as formats (AutoFit reads
+        ' Orientation, protection reads Locked: default True, it matters once the sheet is protected).
+        Public WriteOnly Property HorizontalAlignment As Object
             Set(value As Object)
                 SetFormat("HorizontalAlignment", CInt(value))
             End Set
         End Property
 
-        Public Property VerticalAlignment As Object
-            Get
-                Return GetFormat("VerticalAlignment")
-            End Get
+        Public WriteOnly Property VerticalAlignment As Object
             Set(value As Object)
                 SetFormat("VerticalAlignment", CInt(value))
             End Set
         End Property
 
-        Public Property Orientation As Object
-            Get
-                Return GetFormat("Orientation")
-            End Get
+        Public WriteOnly Property Orientation As Object
             Set(value As Object)
                 SetFormat("Orientation", CInt(value))
             End Set
         End Property
 
-        ' Default True; matters only once the sheet is protected.
-        Public Property Locked As Object
-            Get
-                Return GetFormat("Locked")
-            End Get
+        Public WriteOnly Property Locked As Object
             Set(value As Object)
                 SetFormat("Locked", CBool(value))
             End Set
         End Property
 
-        Public ReadOnly Property Font As RangeFont
+        Public ReadOnly Property Font As RangeFormat
             Get
-                Return New RangeFont(Me)
+                Return New RangeFormat(Me)
             End Get
         End Property
 
-        Public ReadOnly Property Interior As RangeInterior
+        Public ReadOnly Property Interior As RangeFormat
             Get
-                Return New RangeInterior(Me)
+                Return New RangeFormat(Me)
             End Get
         End Property
 
-        Public ReadOnly Property Borders As RangeBorders
+        Public ReadOnly Property Borders(Index As XlBordersIndex) As RangeFormat
             Get
-                Return New RangeBorders(Me)
+                Return New RangeFormat(Me)
             End Get
         End Property
 

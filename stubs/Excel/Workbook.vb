@@ -1,30 +1,28 @@
 ' Stand-in for Microsoft Excel's object model, written for this project (a small working in-memory workbook); it is not Excel itself.
 Namespace Excel
 
+    ' The project reaches a workbook through _Workbook only to activate it.
     Public MustInherit Class _Workbook
+        Public MustOverride Sub Activate()
+    End Class
+
+    Public Class Workbook
+        Inherits _Workbook
 
         Friend ReadOnly App As Application
-        Private ReadOnly mName As String
         Friend ReadOnly SheetList As New List(Of Worksheet)
         Private ReadOnly mSheets As Sheets
         Private ReadOnly mNames As Names
         Friend ActiveSheetObj As Worksheet
         Private SheetCounter As Integer
 
-        Friend Sub New(app As Application, name As String)
+        Friend Sub New(app As Application)
             Me.App = app
-            mName = name
-            mSheets = New Sheets(DirectCast(Me, Workbook))
-            mNames = New Names(DirectCast(Me, Workbook))
-            ActiveSheetObj = New Worksheet(DirectCast(Me, Workbook), NextSheetName())
+            mSheets = New Sheets(Me)
+            mNames = New Names(Me)
+            ActiveSheetObj = New Worksheet(Me, NextSheetName())
             SheetList.Add(ActiveSheetObj)
         End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return mName
-            End Get
-        End Property
 
         Public ReadOnly Property Worksheets As Sheets
             Get
@@ -52,14 +50,13 @@ Namespace Excel
             End Get
         End Property
 
-        Public Sub Activate()
-            App.ActiveBook = DirectCast(Me, Workbook)
+        Public Overrides Sub Activate()
+            App.ActiveBook = Me
         End Sub
 
+        ' "Sheet1", "Sheet2", ...
         Friend Function NextSheetName() As String
-            Do
-                SheetCounter += 1
-            Loop While FindSheet("Sheet" & SheetCounter) IsNot Nothing
+            SheetCounter += 1
             Return "Sheet" & SheetCounter
         End Function
 
@@ -69,17 +66,7 @@ Namespace Excel
 
     End Class
 
-    Public Class Workbook
-        Inherits _Workbook
-
-        Friend Sub New(app As Application, name As String)
-            MyBase.New(app, name)
-        End Sub
-
-    End Class
-
     Public Class Sheets
-        Implements IEnumerable
 
         Private ReadOnly Book As Workbook
 
@@ -93,39 +80,19 @@ Namespace Excel
             End Get
         End Property
 
-        ' By 1-based position or by sheet name.
+        ' By 1-based position.
         Default Public ReadOnly Property Item(Index As Object) As Object
             Get
-                If TypeOf Index Is String Then
-                    Dim found As Worksheet = Book.FindSheet(CStr(Index))
-                    If found IsNot Nothing Then Return found
-                Else
-                    Dim i As Integer = CInt(Index)
-                    If i >= 1 AndAlso i <= Book.SheetList.Count Then Return Book.SheetList(i - 1)
-                End If
-                Throw Fail("Sheets.Item")
+                Return Book.SheetList(CInt(Index) - 1)
             End Get
         End Property
 
-        ' Adds a sheet before Before, after After, or (neither given) before the active sheet.
-        ' The new sheet becomes the active sheet.
+        ' Adds a sheet after After (the project always gives After); it becomes the active sheet.
         Public Function Add(Optional Before As Object = Nothing, Optional After As Object = Nothing) As Object
-            Dim pos As Integer
-            If Not IsOmitted(After) Then
-                pos = Book.SheetList.IndexOf(TryCast(After, Worksheet)) + 1
-                If pos = 0 Then Throw Fail("Add method of Sheets class")
-            Else
-                pos = Book.SheetList.IndexOf(If(IsOmitted(Before), Book.ActiveSheetObj, TryCast(Before, Worksheet)))
-                If pos < 0 Then Throw Fail("Add method of Sheets class")
-            End If
             Dim ws As New Worksheet(Book, Book.NextSheetName())
-            Book.SheetList.Insert(pos, ws)
+            Book.SheetList.Insert(Book.SheetList.IndexOf(DirectCast(After, Worksheet)) + 1, ws)
             ws.Activate()
             Return ws
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Book.SheetList.ToArray().GetEnumerator()
         End Function
 
     End Class

@@ -17,53 +17,36 @@ Namespace Excel
         Public Value As Object
     End Class
 
+    ' The project reaches a sheet through _Worksheet only to activate it.
     Public MustInherit Class _Worksheet
+        Public MustOverride Sub Activate()
+    End Class
+
+    Public Class Worksheet
+        Inherits _Worksheet
 
         Friend ReadOnly Book As Workbook
-        Private mName As String
         Friend ReadOnly Store As New Dictionary(Of Long, CellData)
         Friend ReadOnly Layers As New List(Of FormatLayer)
         Friend ReadOnly Merges As New List(Of Integer())
-        Private ReadOnly ColWidths As New Dictionary(Of Integer, Double)
-        Private ReadOnly RowHeights As New Dictionary(Of Integer, Double)
-        Private StandardWidth As Double = 8.43
-        Private StandardHeight As Double = 15
+        Private ReadOnly Widths As New Dictionary(Of Integer, Double)
+        Private ReadOnly Heights As New Dictionary(Of Integer, Double)
         Private mProtectContents As Boolean
         Friend SelectionRange As Range
         Friend ActiveCellRange As Range
 
         Friend Sub New(book As Workbook, name As String)
             Me.Book = book
-            mName = name
-            SelectionRange = New Range(Self, 1, 1, 1, 1)
+            Me.Name = name
+            SelectionRange = New Range(Me, 1, 1, 1, 1)
             ActiveCellRange = SelectionRange
         End Sub
 
-        Friend ReadOnly Property Self As Worksheet
-            Get
-                Return DirectCast(Me, Worksheet)
-            End Get
-        End Property
-
         ' ---- Public members ----
 
-        ' "Sheet1", "Sheet2", ... unless renamed. A name must be non-empty and unique in the workbook.
+        ' "Sheet1", "Sheet2", ... unless renamed (the project renames a new sheet it made to a name
+        ' no other sheet has).
         Public Property Name As String
-            Get
-                Return mName
-            End Get
-            Set(value As String)
-                Dim other As Worksheet = Book.FindSheet(value)
-                If String.IsNullOrEmpty(value) OrElse value.Length > 31 OrElse value.IndexOfAny("[]:*?/\".ToCharArray()) >= 0 OrElse (other IsNot Nothing AndAlso other IsNot Me) Then Throw Fail("Name property of Worksheet class")
-                mName = value
-            End Set
-        End Property
-
-        Public ReadOnly Property Index As Integer
-            Get
-                Return Book.SheetList.IndexOf(Self) + 1
-            End Get
-        End Property
 
         Public ReadOnly Property Parent As Object
             Get
@@ -73,19 +56,19 @@ Namespace Excel
 
         Public ReadOnly Property Cells As Range
             Get
-                Return New Range(Self, 1, 1, MaxRows, MaxCols)
+                Return New Range(Me, 1, 1, MaxRows, MaxCols)
             End Get
         End Property
 
         Public ReadOnly Property Rows As Range
             Get
-                Return New Range(Self, 1, 1, MaxRows, MaxCols, RangeKind.Rows)
+                Return New Range(Me, 1, 1, MaxRows, MaxCols, RangeKind.Rows)
             End Get
         End Property
 
         Public ReadOnly Property Columns As Range
             Get
-                Return New Range(Self, 1, 1, MaxRows, MaxCols, RangeKind.Columns)
+                Return New Range(Me, 1, 1, MaxRows, MaxCols, RangeKind.Columns)
             End Get
         End Property
 
@@ -97,7 +80,7 @@ Namespace Excel
                 Dim a As Range = ToRange(Cell1)
                 If IsOmitted(Cell2) Then Return a
                 Dim b As Range = ToRange(Cell2)
-                Return New Range(Self, Math.Min(a.R1, b.R1), Math.Min(a.C1, b.C1), Math.Max(a.R2, b.R2), Math.Max(a.C2, b.C2))
+                Return New Range(Me, Math.Min(a.R1, b.R1), Math.Min(a.C1, b.C1), Math.Max(a.R2, b.R2), Math.Max(a.C2, b.C2))
             End Get
         End Property
 
@@ -105,7 +88,7 @@ Namespace Excel
         ' Formatting alone does not count here.
         Public ReadOnly Property UsedRange As Range
             Get
-                If Store.Count = 0 Then Return New Range(Self, 1, 1, 1, 1)
+                If Store.Count = 0 Then Return New Range(Me, 1, 1, 1, 1)
                 Dim r1 As Integer = MaxRows, c1 As Integer = MaxCols, r2 As Integer = 1, c2 As Integer = 1
                 For Each k As Long In Store.Keys
                     r1 = Math.Min(r1, RowOf(k))
@@ -113,26 +96,21 @@ Namespace Excel
                     c1 = Math.Min(c1, ColOf(k))
                     c2 = Math.Max(c2, ColOf(k))
                 Next
-                Return New Range(Self, r1, c1, r2, c2)
+                Return New Range(Me, r1, c1, r2, c2)
             End Get
         End Property
 
-        Public Sub Activate()
+        Public Overrides Sub Activate()
             Book.Activate()
-            Book.ActiveSheetObj = Self
+            Book.ActiveSheetObj = Me
         End Sub
 
-        ' Pastes the range last copied (Range.Copy) at Destination or, when omitted, at this sheet's
-        ' selection, which then becomes the pasted area.
-        Public Sub Paste(Optional Destination As Object = Nothing)
+        ' Pastes the range last copied (Range.Copy) at this sheet's selection, which then becomes the
+        ' pasted area.
+        Public Sub Paste()
             Dim source As Range = Book.App.Clipboard
             If source Is Nothing Then Throw Fail("Paste method of Worksheet class")
-            If IsOmitted(Destination) Then
-                Dim pasted As Range = PasteFrom(source, SelectionRange)
-                SelectionRange = pasted
-            Else
-                PasteFrom(source, DirectCast(Destination, Range))
-            End If
+            SelectionRange = PasteFrom(source, SelectionRange)
         End Sub
 
         ' Contents (when omitted: True) makes ProtectContents True. After that, locked cells refuse
@@ -211,7 +189,7 @@ Namespace Excel
         ' A new formula has no value until it is calculated; in automatic mode that happens at once.
         Friend Sub PutCell(r As Integer, c As Integer, cell As CellData)
             Store(Key(r, c)) = cell
-            If cell.Formula IsNot Nothing AndAlso Book.App.Calculation = XlCalculation.xlCalculationAutomatic Then EvaluateCell(Self, r, c)
+            If cell.Formula IsNot Nothing AndAlso Book.App.Calculation = XlCalculation.xlCalculationAutomatic Then EvaluateCell(Me, r, c)
         End Sub
 
         Friend Sub ClearContents(r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer)
@@ -230,7 +208,7 @@ Namespace Excel
             Next
             keys.Sort()
             For Each k As Long In keys
-                EvaluateCell(Self, RowOf(k), ColOf(k))
+                EvaluateCell(Me, RowOf(k), ColOf(k))
             Next
         End Sub
 
@@ -259,20 +237,13 @@ Namespace Excel
             Return DefaultFormat(formatKey)
         End Function
 
+        ' Defaults of the formats read here; the others are only set (Bold and Orientation read as
+        ' Nothing give False and 0, as their defaults would).
         Private Shared Function DefaultFormat(formatKey As String) As Object
             Select Case formatKey
                 Case "NumberFormat" : Return "General"
-                Case "Bold" : Return False
-                Case "ColorIndex", "Interior.PatternColorIndex" : Return -4105     ' xlColorIndexAutomatic
-                Case "HorizontalAlignment" : Return 1                               ' xlGeneral
-                Case "VerticalAlignment" : Return -4107                             ' xlBottom
-                Case "Orientation" : Return -4128                                   ' xlHorizontal
                 Case "Locked" : Return True
-                Case "Interior.Pattern" : Return -4142                              ' xlNone
-                Case "Interior.Color" : Return 16777215.0                           ' white
-                Case "Interior.TintAndShade", "Interior.PatternTintAndShade" : Return 0.0
             End Select
-            If formatKey.StartsWith("Border") Then Return 2                         ' xlThin
             Return Nothing
         End Function
 
@@ -302,87 +273,62 @@ Namespace Excel
             Return Merges.Exists(Function(m) r >= m(0) AndAlso r <= m(2) AndAlso c >= m(1) AndAlso c <= m(3))
         End Function
 
-        Friend Function ColWidth(c As Integer) As Double
-            Dim w As Double
-            Return If(ColWidths.TryGetValue(c, w), w, StandardWidth)
+        ' Column widths (standard 8.43, at most 255) and row heights in points (standard 15, at most
+        ' 409.5): rows tells which.
+        Friend Function Size(rows As Boolean, i As Integer) As Double
+            Dim s As Double
+            If If(rows, Heights, Widths).TryGetValue(i, s) Then Return s
+            Return If(rows, 15, 8.43)
         End Function
 
-        Friend Function RowHeight(r As Integer) As Double
-            Dim h As Double
-            Return If(RowHeights.TryGetValue(r, h), h, StandardHeight)
+        Private Shared Function MaxSize(rows As Boolean) As Double
+            Return If(rows, 409.5, 255)
         End Function
 
-        Friend Sub SetColWidth(c1 As Integer, c2 As Integer, w As Double)
+        Friend Sub SetSize(rows As Boolean, i1 As Integer, i2 As Integer, s As Double)
             CheckFormatting()
-            If w < 0 OrElse w > 255 Then Throw Fail("ColumnWidth")
-            If c1 = 1 AndAlso c2 = MaxCols Then
-                ColWidths.Clear()
-                StandardWidth = w
-            Else
-                For c As Integer = c1 To c2
-                    ColWidths(c) = w
-                Next
-            End If
+            If s < 0 OrElse s > MaxSize(rows) Then Throw Fail(If(rows, "RowHeight", "ColumnWidth"))
+            Dim sizes As Dictionary(Of Integer, Double) = If(rows, Heights, Widths)
+            For i As Integer = i1 To i2
+                sizes(i) = s
+            Next
         End Sub
 
-        Friend Sub SetRowHeight(r1 As Integer, r2 As Integer, h As Double)
-            CheckFormatting()
-            If h < 0 OrElse h > 409.5 Then Throw Fail("RowHeight")
-            If r1 = 1 AndAlso r2 = MaxRows Then
-                RowHeights.Clear()
-                StandardHeight = h
-            Else
-                For r As Integer = r1 To r2
-                    RowHeights(r) = h
-                Next
-            End If
-        End Sub
-
-        ' AutoFit heuristic: a column is as wide as its longest displayed text line, one unit per
-        ' character and 10% more when bold (rotated text counts as 2); merged cells are skipped, and
-        ' a column with no text goes back to the standard width. Only rows r1..r2 are measured.
-        Friend Sub FitColumns(r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer)
-            Dim widest As New Dictionary(Of Integer, Double)
+        ' AutoFit heuristic, for the columns c1..c2 (or the rows r1..r2) from the text of the cells in
+        ' r1..r2, c1..c2. Width: one unit per character of the longest displayed line, 10% more when
+        ' bold. Height: 15 points per line. Rotated text counts as 2 units wide and 5.25 points per
+        ' character high (at least 15). Merged cells are skipped; a column or row with no text goes
+        ' back to the standard size.
+        Friend Sub Fit(rows As Boolean, r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer)
+            Dim fitted As New Dictionary(Of Integer, Double)
             For Each k As Long In Store.Keys
                 Dim r As Integer = RowOf(k), c As Integer = ColOf(k)
                 If r < r1 OrElse r > r2 OrElse c < c1 OrElse c > c2 OrElse InMerge(r, c) Then Continue For
                 Dim text As String = GetText(r, c)
                 If text.Length = 0 Then Continue For
-                Dim w As Double = 0
-                For Each line As String In text.Split(ChrW(10))
-                    w = Math.Max(w, line.Length)
-                Next
-                If CBool(GetFormat(r, c, "Bold")) Then w *= 1.1
-                If Math.Abs(CDbl(GetFormat(r, c, "Orientation"))) = 90 Then w = 2
-                Dim old As Double
-                If Not widest.TryGetValue(c, old) OrElse w > old Then widest(c) = Math.Round(w, 2)
-            Next
-            For c As Integer = c1 To c2
-                Dim w As Double
-                ColWidths(c) = If(widest.TryGetValue(c, w), Math.Min(255, w), StandardWidth)
-            Next
-        End Sub
-
-        ' Rows: 15 points per text line (rotated text: 5.25 points per character); empty rows go
-        ' back to the standard height.
-        Friend Sub FitRows(r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer)
-            Dim tallest As New Dictionary(Of Integer, Double)
-            For Each k As Long In Store.Keys
-                Dim r As Integer = RowOf(k), c As Integer = ColOf(k)
-                If r < r1 OrElse r > r2 OrElse c < c1 OrElse c > c2 OrElse InMerge(r, c) Then Continue For
-                Dim text As String = GetText(r, c)
-                If text.Length = 0 Then Continue For
-                Dim h As Double = 15 * text.Split(ChrW(10)).Length
-                If Math.Abs(CDbl(GetFormat(r, c, "Orientation"))) = 90 Then h = Math.Max(15, text.Length * 5.25)
-                Dim old As Double
-                If Not tallest.TryGetValue(r, old) OrElse h > old Then tallest(r) = h
-            Next
-            For r As Integer = r1 To r2
-                Dim h As Double
-                If tallest.TryGetValue(r, h) Then
-                    RowHeights(r) = Math.Min(409.5, h)
+                Dim lines() As String = text.Split(ChrW(10))
+                Dim rotated As Boolean = Math.Abs(CDbl(GetFormat(r, c, "Orientation"))) = 90
+                Dim s As Double = 0
+                If rows Then
+                    s = If(rotated, Math.Max(15, text.Length * 5.25), 15 * lines.Length)
                 Else
-                    RowHeights.Remove(r)
+                    For Each line As String In lines
+                        s = Math.Max(s, line.Length)
+                    Next
+                    If CBool(GetFormat(r, c, "Bold")) Then s *= 1.1
+                    If rotated Then s = 2
+                    s = Math.Round(s, 2)
+                End If
+                Dim i As Integer = If(rows, r, c), old As Double
+                If Not fitted.TryGetValue(i, old) OrElse s > old Then fitted(i) = s
+            Next
+            Dim sizes As Dictionary(Of Integer, Double) = If(rows, Heights, Widths)
+            For i As Integer = If(rows, r1, c1) To If(rows, r2, c2)
+                Dim s As Double
+                If fitted.TryGetValue(i, s) Then
+                    sizes(i) = Math.Min(MaxSize(rows), s)
+                Else
+                    sizes.Remove(i)
                 End If
             Next
         End Sub
@@ -395,7 +341,7 @@ Namespace Excel
             Dim dh As Integer = dest.R2 - dest.R1 + 1, dw As Integer = dest.C2 - dest.C1 + 1
             If dh Mod h <> 0 Then dh = h
             If dw Mod w <> 0 Then dw = w
-            Dim target As New Range(Self, dest.R1, dest.C1, dest.R1 + dh - 1, dest.C1 + dw - 1)
+            Dim target As New Range(Me, dest.R1, dest.C1, dest.R1 + dh - 1, dest.C1 + dw - 1)
             CheckContents(target.R1, target.C1, target.R2, target.C2)
             CheckFormatting()
 
@@ -438,7 +384,7 @@ Namespace Excel
             Dim r As Range = TryCast(cell, Range)
             Dim s As String = TryCast(cell, String)
             If s IsNot Nothing Then
-                r = ResolveRef(s, False, Self, 1, 1)
+                r = ResolveRef(s, False, Me, 1, 1)
                 If r Is Nothing Then
                     Dim n As Global.Excel.Name = Book.Names.Find(s.Trim())
                     If n IsNot Nothing Then r = n.Target
@@ -447,15 +393,6 @@ Namespace Excel
             If r IsNot Nothing AndAlso r.Sheet Is Me Then Return r
             Throw Fail("Range method of Worksheet class")
         End Function
-
-    End Class
-
-    Public Class Worksheet
-        Inherits _Worksheet
-
-        Friend Sub New(book As Workbook, name As String)
-            MyBase.New(book, name)
-        End Sub
 
     End Class
 

@@ -17,7 +17,6 @@ Namespace Excel
 
         Private ReadOnly CallShape As New Regex("^=\s*(?<f>[A-Za-z_][A-Za-z0-9_.]*)\s*\((?<args>.*)\)\s*$", RegexOptions.Singleline)
         Private ReadOnly NumberShape As New Regex("^[+-]?([0-9]+\.?[0-9]*|\.[0-9]+)([eE][+-]?[0-9]+)?$")
-        Private ReadOnly NameShape As New Regex("^[A-Za-z_\\][A-Za-z0-9_.\\]*$")
         Private ReadOnly Unparsed As New Object()
 
         Friend Sub EvaluateCell(ws As Worksheet, row As Integer, col As Integer)

@@ -11,13 +11,9 @@ Namespace Excel
         Friend Const MaxRows As Integer = 1048576
         Friend Const MaxCols As Integer = 16384
 
-        ' Error values as a worksheet function returns them (VT_ERROR codes).
-        Friend Const ErrNull As Integer = &H800A07D0
-        Friend Const ErrDiv0 As Integer = &H800A07D7
+        ' Error values as a worksheet function returns them (VT_ERROR codes): the ones that arise here.
         Friend Const ErrValue As Integer = &H800A07DF
-        Friend Const ErrRef As Integer = &H800A07E7
         Friend Const ErrName As Integer = &H800A07ED
-        Friend Const ErrNum As Integer = &H800A07F4
         Friend Const ErrNA As Integer = &H800A07FA
 
         Private Const SheetPart As String = "(?:(?<sheet>'(?:[^']|'')+'|[A-Za-z_][A-Za-z0-9_.]*)!)?"
@@ -33,7 +29,7 @@ Namespace Excel
         Private ReadOnly RCWhole As New Regex("^" & SheetPart & "(?<a>" & RCCell & ")(?::(?<b>" & RCCell & "))?$")
         Private ReadOnly A1CellRx As New Regex("^(\$?)([A-Za-z]{1,3})(\$?)([0-9]+)$")
         Private ReadOnly RCCellRx As New Regex("^[Rr](\[-?[0-9]+\]|[0-9]+)?[Cc](\[-?[0-9]+\]|[0-9]+)?$")
-        Private ReadOnly PlainSheetName As New Regex("^[A-Za-z_][A-Za-z0-9_.]*$")
+        Friend ReadOnly NameShape As New Regex("^[A-Za-z_\\][A-Za-z0-9_.\\]*$")
 
         Friend Function Fail(what As String) As Exception
             Return New COMException(what & " failed (Excel stand-in).", &H800A03EC)
@@ -154,13 +150,10 @@ Namespace Excel
             Return "[" & (n - base) & "]"
         End Function
 
-        ' A1 address of a rectangle: "$B$2", "$B$2:$C$5", "$B:$B" for whole columns, "$1:$1" for whole rows.
-        Friend Function A1Address(r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer, rowAbs As Boolean, colAbs As Boolean) As String
-            Dim rd As String = If(rowAbs, "$", ""), cd As String = If(colAbs, "$", "")
-            If r1 = 1 AndAlso r2 = MaxRows Then Return cd & ColName(c1) & ":" & cd & ColName(c2)
-            If c1 = 1 AndAlso c2 = MaxCols Then Return rd & r1 & ":" & rd & r2
-            Dim s As String = cd & ColName(c1) & rd & r1
-            If r1 <> r2 OrElse c1 <> c2 Then s &= ":" & cd & ColName(c2) & rd & r2
+        ' Absolute A1 address of a rectangle: "$B$2", "$B$2:$C$5".
+        Friend Function A1Address(r1 As Integer, c1 As Integer, r2 As Integer, c2 As Integer) As String
+            Dim s As String = "$" & ColName(c1) & "$" & r1
+            If r1 <> r2 OrElse c1 <> c2 Then s &= ":$" & ColName(c2) & "$" & r2
             Return s
         End Function
 
@@ -170,22 +163,22 @@ Namespace Excel
             Return s
         End Function
 
+        ' A name that needs no quotes in a reference: letters, digits, "_", "." and "\", and not a cell.
+        Friend Function IsPlainName(text As String) As Boolean
+            Dim r, c As Integer, ra, ca As Boolean
+            Return NameShape.IsMatch(text) AndAlso Not ParseA1Cell(text, r, c, ra, ca) AndAlso Not ParseRCCell(text, 1, 1, r, c, ra, ca)
+        End Function
+
         ' Sheet name as written in a reference, quoted when needed.
         Friend Function SheetRef(name As String) As String
-            Dim r, c As Integer, ra, ca As Boolean
-            If PlainSheetName.IsMatch(name) AndAlso Not ParseA1Cell(name, r, c, ra, ca) AndAlso Not ParseRCCell(name, 1, 1, r, c, ra, ca) Then Return name
+            If IsPlainName(name) Then Return name
             Return "'" & name.Replace("'", "''") & "'"
         End Function
 
         Friend Function ErrorText(code As Integer) As String
             Select Case code
-                Case ErrNull : Return "#NULL!"
-                Case ErrDiv0 : Return "#DIV/0!"
                 Case ErrValue : Return "#VALUE!"
-                Case ErrRef : Return "#REF!"
                 Case ErrName : Return "#NAME?"
-                Case ErrNum : Return "#NUM!"
-                Case ErrNA : Return "#N/A"
             End Select
             Return "#N/A"
         End Function
@@ -213,7 +206,7 @@ Namespace Excel
         End Function
 
         ' Displayed text of a value under a number format. Simple rendering: "General" shows up to
-        ' ten significant digits; other formats go through .NET custom numeric / date formats.
+        ' ten significant digits (dates as M/d/yyyy); other formats go through .NET custom numeric formats.
         Friend Function DisplayText(v As Object, format As String) As String
             If v Is Nothing Then Return ""
             If TypeOf v Is ErrorWrapper Then Return ErrorText(DirectCast(v, ErrorWrapper).ErrorCode)
@@ -228,15 +221,10 @@ Namespace Excel
             End Try
             Dim fmt As String = If(format, "General")
             Try
-                If fmt = "General" OrElse fmt = "@" Then
+                If fmt = "General" Then
                     If Not isDate Then Return GeneralText(d)
                     Dim t As Date = CDate(v)
                     Return t.ToString(If(t.TimeOfDay.Ticks = 0, "M/d/yyyy", "M/d/yyyy H:mm"), CultureInfo.InvariantCulture)
-                End If
-                Dim lower As String = fmt.ToLowerInvariant()
-                If lower.IndexOfAny("ydh".ToCharArray()) >= 0 Then
-                    Dim netFormat As String = If(lower.Contains("h"), lower.Replace("am/pm", "tt"), lower.Replace("m", "M"))
-                    Return Date.FromOADate(d).ToString(netFormat, CultureInfo.InvariantCulture)
                 End If
                 Return d.ToString(fmt, CultureInfo.InvariantCulture)
             Catch

@@ -12,8 +12,8 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class HostSession
 
-    Public Const AddinModuleProgId As String = "DorsaVan.AddinModule"
-    Public Const FunctionsProgId As String = "DorsaVan.Main"
+    Private Const AddinModuleProgId As String = "DorsaVan.AddinModule"
+    Private Const FunctionsProgId As String = "DorsaVan.Main"
 
     ''' <summary>The Excel stand-in.</summary>
     Public ReadOnly Property ExcelApp() As Excel.Application
@@ -34,7 +34,7 @@ Public Class HostSession
         Dim report As New List(Of String)
         _ExcelApp = New Excel.Application()
         ' Excel started by a user opens a blank workbook.
-        If _ExcelApp.ActiveWorkbook Is Nothing Then _ExcelApp.Workbooks.Add()
+        _ExcelApp.Workbooks.Add()
 
         ' Excel finds the classes by ProgId. Under mono, CreateObject looks for the ProgId among
         ' the loaded assemblies, so the add-in assembly (App.dll, beside this program) is loaded first.
