@@ -106,48 +106,37 @@ Namespace ActuarialWorkbook
         MortalityModule.ReportOptionsList(i).Loaded = shown(i)
       Next i
 
-      Dim frm As New DorsaVan.FrmIntAndMort
-      With frm
+      With New DorsaVan.FrmIntAndMort
         If Len(caption) > 0 Then
           .Text = caption
         Else
           .Text = IntRateFormCaption
         End If
 
-        .LbIntRate.Items.Clear()
         If allowFlatRate Then .LbIntRate.Items.Add(IntervalFlatText)
         .LbIntRate.Items.Add(IntervalSelectText)
         .LbIntRate.Items.Add(IntervalDeferredText)
         .LbIntRate.Items.Add(IntervalSegmentedText)
         ' The list position is IntervalIndex - 1, or IntervalIndex - 2 without the single rate. A
-        ' first run (IntervalIndex 0) selects the first item.
+        ' first run (IntervalIndex 0), or the single rate when it is not listed, selects the first item.
         Dim listIndex As Integer = GlobalState.Config.IntervalIndex - 1
-        If GlobalState.IsPaused Then listIndex = listIndex - 1
-        If listIndex > .LbIntRate.Items.Count - 1 Then listIndex = .LbIntRate.Items.Count - 1
+        If Not allowFlatRate Then listIndex = listIndex - 1
         If listIndex < 0 Then listIndex = 0
+        ' The form's handler then hides FrameIntRange for the single rate. Without the single rate
+        ' every item needs a range, and the handler leaves the panel visible, as designed.
         .LbIntRate.SelectedIndex = listIndex
-        ' Without the single rate every item needs a range, and the form leaves the panel alone.
-        .FrameIntRange.Visible = GlobalState.IsPaused Or listIndex > 0
 
-        .CmbIntRangeName.Items.Clear()
+        ' Selecting a name also checks ObExistingRange (the form's handler), so the option buttons
+        ' are set after it. Checking an option runs its CheckedChanged, and ShowIntRangeWidgets shows
+        ' the matching input.
         For i = 1 To CInt(MortalityModule.ParameterNameCount)
           .CmbIntRangeName.Items.Add(MortalityModule.ParameterNames(i))
-        Next i
-        ' Selecting a name also checks ObExistingRange (the form's handler), so the option buttons
-        ' are set after it.
-        For i = 1 To CInt(MortalityModule.ParameterNameCount)
-          If UCase(MortalityModule.ParameterNames(i)) = UCase(GlobalState.Config.ExistRangeName) Then
-            .CmbIntRangeName.SelectedIndex = i - 1
-            Exit For
-          End If
+          If UCase(MortalityModule.ParameterNames(i)) = UCase(GlobalState.Config.ExistRangeName) Then .CmbIntRangeName.SelectedIndex = i - 1
         Next i
         .ObExistingRange.Enabled = MortalityModule.ParameterNameCount > 0
-        ' False then True, so CheckedChanged runs and ShowIntRangeWidgets shows the matching input.
         If MortalityModule.ParameterNameCount > 0 And GlobalState.Config.ExistRange Then
-          .ObExistingRange.Checked = False
           .ObExistingRange.Checked = True
         Else
-          .ObNewRange.Checked = False
           .ObNewRange.Checked = True
         End If
         .TbIntRangeName.Text = GlobalState.Config.NewRangeName
@@ -168,10 +157,8 @@ Namespace ActuarialWorkbook
 
         .ShowDialog()
       End With
-      frm = Nothing
       Exit Sub
 ErrorHandler:
-      GlobalState.IsDirty = False
       If ExcelReport.ShowErrors Then MsgBox(IntRateFormErrText, MsgBoxStyle.Critical, StringTable.GetString(1182))
     End Sub
 
@@ -185,30 +172,24 @@ ErrorHandler:
       GlobalState.Options = options
       GlobalState.IsReady = False
 
-      Dim frm As New DorsaVan.FrmMortality
-      With frm
+      With New DorsaVan.FrmMortality
         .Text = MortalityFormCaption
         ' These two labels stand in for the table-kind options in BuildMortalityReport only.
         .LblComposeProjQx.Visible = False
         .LblComposeProjQx2.Visible = False
-        ' False then True, so CheckedChanged runs SetQx even when the option starts checked.
+        ' The options start unchecked, so checking one runs its CheckedChanged, which runs SetQx.
         Select Case options.Standard
           Case 2
-            .ObCus.Checked = False
             .ObCus.Checked = True
           Case 3
-            .ObPrj.Checked = False
             .ObPrj.Checked = True
           Case Else
-            .ObStd.Checked = False
             .ObStd.Checked = True
         End Select
         .ShowDialog()
       End With
-      frm = Nothing
       Exit Sub
 ErrorHandler:
-      GlobalState.IsReady = False
       If ExcelReport.ShowErrors Then MsgBox(MortalityFormErrText, MsgBoxStyle.Critical, StringTable.GetString(1182))
     End Sub
 
@@ -253,7 +234,7 @@ ErrorHandler:
 
     ''' <summary>
     ''' Checks the rowCount by columnCount area whose top-left cell is anchor, and clears it. False,
-    ''' with nothing changed, when the area is empty in size, runs past the sheet's last row or
+    ''' with nothing changed, when the area has no rows, runs past the sheet's last row or
     ''' column, or holds data the user does not want overwritten. On True the area is empty and
     ''' unformatted, and GlobalState.ElapsedTicks and Deadline hold anchor's row and column, which
     ''' BuildCalculationSheet uses for its absolute references.
@@ -261,7 +242,7 @@ ErrorHandler:
     Public Function ValidateAndClearRange(ByVal anchor As Excel.Range, ByVal rowCount As Long, ByVal columnCount As Long) As Boolean
       On Error GoTo ErrorHandler
       ' The interest-range builder passes 0 or less when an existing range was chosen.
-      If rowCount < 1 Or columnCount < 1 Then Return False
+      If rowCount < 1 Then Return False
 
       Dim sheet As Excel.Worksheet = CType(anchor.Parent, Excel.Worksheet)
       If anchor.Row + rowCount - 1 > sheet.Rows.Count Or anchor.Column + columnCount - 1 > sheet.Columns.Count Then
@@ -271,16 +252,12 @@ ErrorHandler:
 
       Dim area As Excel.Range = anchor.Resize(rowCount, columnCount)
       Dim cell As Excel.Range
-      Dim hasData As Boolean = False
       For Each cell In area
         If Len(CStr(cell.Formula)) > 0 Then
-          hasData = True
+          If MsgBox(OverwriteText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, StringTable.GetString(1182)) <> MsgBoxResult.Yes Then Return False
           Exit For
         End If
       Next cell
-      If hasData Then
-        If MsgBox(OverwriteText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, StringTable.GetString(1182)) <> MsgBoxResult.Yes Then Return False
-      End If
 
       ' Contents and formats both go; the callers apply their own formats and borders.
       area.Clear()
@@ -365,17 +342,15 @@ ErrorHandler:
       For i = 1 To 4
         If MortalityModule.ReportOptionsList(i).Loaded And MortalityModule.ReportOptionsList(i).Standard = 2 And Not MortalityModule.ReportOptionsList(i).ExistingRange Then
           tableName = MortalityModule.ReportOptionsList(i).NewRangeName
-          If Len(tableName) > 0 Then
-            ' Two entries may name the same new table; it is written once.
-            If Not MortalityModule.IsNameWritten(tableName) Then
-              If tablesSheet Is Nothing Then tablesSheet = GetTablesSheet(workbook)
-              WriteNewTable(workbook, tablesSheet, tableName)
-              MortalityModule.MarkNameWritten(tableName)
-            End If
-            MortalityModule.ReportOptionsList(i).ExistingRange = True
-            MortalityModule.ReportOptionsList(i).RangeName = tableName
-            MortalityModule.ReportOptionsList(i).NewRangeName = ""
+          ' Two entries may name the same new table; it is written once.
+          If Not MortalityModule.IsNameWritten(tableName) Then
+            If tablesSheet Is Nothing Then tablesSheet = GetTablesSheet(workbook)
+            WriteNewTable(workbook, tablesSheet, tableName)
+            MortalityModule.MarkNameWritten(tableName)
           End If
+          MortalityModule.ReportOptionsList(i).ExistingRange = True
+          MortalityModule.ReportOptionsList(i).RangeName = tableName
+          MortalityModule.ReportOptionsList(i).NewRangeName = ""
         End If
       Next i
       If tablesSheet IsNot Nothing Then CType(worksheet, Excel._Worksheet).Activate()
@@ -420,11 +395,11 @@ ErrorHandler:
       Dim header As Excel.Range = CType(sheet.Cells(1, column), Excel.Range)
       header.Value = tableName
       header.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
-      Dim values(200, 1) As Object
+      ' The rates stay 0.
+      Dim values(200, 1) As Double
       Dim age As Integer
       For age = 0 To 200
-        values(age, 0) = CDbl(age)
-        values(age, 1) = 0.0
+        values(age, 0) = age
       Next age
       sheet.Range(firstCell, lastCell).Value = values
       ApplyOutlineBorders(sheet, firstCell, lastCell)
@@ -506,7 +481,7 @@ ErrorHandler:
           pointCount = 3
       End Select
       Dim rangeName As String = GlobalState.Config.NewRangeName
-      If pointCount > 0 And Not GlobalState.Config.ExistRange And Len(rangeName) > 0 And freeRows >= pointCount + 2 Then
+      If pointCount > 0 And Not GlobalState.Config.ExistRange And freeRows >= pointCount + 2 Then
         If Not MortalityModule.IsNameWritten(rangeName) Then
           Dim firstCell As Excel.Range = anchor.Offset(blockRow + 1, 1)
           Dim lastCell As Excel.Range = anchor.Offset(blockRow + pointCount, 2)
@@ -515,11 +490,7 @@ ErrorHandler:
           Dim header As Excel.Range = anchor.Offset(blockRow, 1)
           header.Value = rangeName
           header.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
-          Dim points(pointCount - 1, 1) As Object
-          For i = 0 To pointCount - 1
-            points(i, 0) = 0.0
-            points(i, 1) = 0.0
-          Next i
+          Dim points(pointCount - 1, 1) As Double
           points(pointCount - 1, 0) = 999.0
           worksheet.Range(firstCell, lastCell).Value = points
           ApplyOutlineBorders(worksheet, firstCell, lastCell)
@@ -626,9 +597,7 @@ NotFound:
     ''' </summary>
     Public Function ProbeSheetName(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal name As String) As Boolean
       On Error GoTo NoCells
-      Dim cells As Excel.Range = worksheet.Range(name)
-      If cells Is Nothing Then Return True
-      Return False
+      Return worksheet.Range(name) Is Nothing
 NoCells:
       Return True
     End Function

@@ -60,8 +60,12 @@ Module ReportModule
             ' Name and version of this assembly.
             GlobalState.LastError = GetProgramIdentity()
 
+            ' The add-in's assembly file. CodeBase is used rather than Location because the host may
+            ' run a shadow copy of the assembly, and the data files are not copied with it.
+            Dim assemblyFile As String = New Uri(GetType(ReportModule).Assembly.CodeBase).LocalPath
+
             ' The folder the add-in was installed in. The help file and the data files are looked up there.
-            GlobalState.UserName = GetInstallFolder()
+            GlobalState.UserName = Path.GetDirectoryName(assemblyFile)
 
             ' The paths the admin panel lists after the install folder: the data-file folder, the key
             ' file the licence check looks for, and the help file.
@@ -74,11 +78,7 @@ Module ReportModule
             ExcelReport.OutputPath = GlobalState.UserName & StringTable.GetString(34234)
 
             ' Install date (the assembly file's time) and the time of this start.
-            ExcelReport.CreatedAt = Nothing
-            Try
-                ExcelReport.CreatedAt = File.GetLastWriteTime(New Uri(GetType(ReportModule).Assembly.CodeBase).LocalPath)
-            Catch
-            End Try
+            ExcelReport.CreatedAt = File.GetLastWriteTime(assemblyFile)
             ExcelReport.LastModified = Now
 
             ' Computed whether or not the product is licensed: the About box shows it for activation.
@@ -159,7 +159,8 @@ ErrorHandler:
         Dim files() As String
         Dim fileName As String
         Dim kind As Integer
-        Dim record As New GlobalState.ProfileRecord
+        Dim record As GlobalState.ProfileRecord
+        Dim list As List(Of GlobalState.ProfileRecord)
         Dim entry As ExcelReport.ReportRow
         Dim qxTables As New List(Of GlobalState.ProfileRecord)
         Dim scales As New List(Of GlobalState.ProfileRecord)
@@ -189,16 +190,10 @@ ErrorHandler:
         For Each fileName In files
             ' "*.csv" also matches longer extensions such as ".csvx".
             If String.Compare(Path.GetExtension(fileName), ".csv", True) <> 0 Then Continue For
-            If ReadTableFile(fileName, kind, record) _
-               AndAlso Not ContainsName(If(kind = 1, qxTables, If(kind = 2, scales, scales2d)), record.Name) Then
-                Select Case kind
-                    Case 1
-                        qxTables.Add(record)
-                    Case 2
-                        scales.Add(record)
-                    Case Else
-                        scales2d.Add(record)
-                End Select
+            list = Nothing
+            If ReadTableFile(fileName, kind, record) Then list = If(kind = 1, qxTables, If(kind = 2, scales, scales2d))
+            If list IsNot Nothing AndAlso Not ContainsName(list, record.Name) Then
+                list.Add(record)
                 entry = New ExcelReport.ReportRow
                 entry.Name = Path.GetFileName(fileName)
                 entry.Label = entry.Name
@@ -217,10 +212,7 @@ ErrorHandler:
         MortalityModule.SecondaryHeaders = OneBased(scales2d)
         MortalityModule.SecondaryHeaderCount = scales2d.Count
 
-        ReDim ExcelReport.Entries(entries.Count)
-        For i = 1 To entries.Count
-            ExcelReport.Entries(i) = entries(i - 1)
-        Next i
+        ExcelReport.Entries = OneBased(entries)
         ExcelReport.StartRow = entries.Count
 
         ' The defaults read Records(1), so without a qx table the options are only cleared.
@@ -247,35 +239,12 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' The product name (or, without one, the assembly name) and the assembly version.
+    ''' The product name (Product in App.vbproj) and the assembly version.
     ''' </summary>
     Private Function GetProgramIdentity() As String
         Dim asm As System.Reflection.Assembly = GetType(ReportModule).Assembly
-        Dim name As String = asm.GetName().Name
-        Try
-            Dim attrs() As Object = asm.GetCustomAttributes(GetType(System.Reflection.AssemblyProductAttribute), False)
-            If attrs.Length > 0 AndAlso Len(Trim(CType(attrs(0), System.Reflection.AssemblyProductAttribute).Product)) > 0 Then
-                name = Trim(CType(attrs(0), System.Reflection.AssemblyProductAttribute).Product)
-            End If
-        Catch
-        End Try
-        Return name & " " & asm.GetName().Version.ToString()
-    End Function
-
-    ''' <summary>
-    ''' The folder the assembly was installed in, without a trailing separator. CodeBase is used
-    ''' rather than Location because the host may run a shadow copy of the assembly, and the data
-    ''' files are not copied with it.
-    ''' </summary>
-    Private Function GetInstallFolder() As String
-        Dim folder As String
-        Try
-            folder = Path.GetDirectoryName(New Uri(GetType(ReportModule).Assembly.CodeBase).LocalPath)
-        Catch
-            folder = AppDomain.CurrentDomain.BaseDirectory
-        End Try
-        If Len(folder) > 1 Then folder = folder.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar)
-        Return folder
+        Dim product As System.Reflection.AssemblyProductAttribute = CType(Attribute.GetCustomAttribute(asm, GetType(System.Reflection.AssemblyProductAttribute)), System.Reflection.AssemblyProductAttribute)
+        Return product.Product & " " & asm.GetName().Version.ToString()
     End Function
 
     ''' <summary>
@@ -297,7 +266,6 @@ ErrorHandler:
                 machineId = File.ReadAllText("/etc/machine-id")
             End If
         Catch
-            machineId = ""
         End Try
         facts = UCase(Environment.MachineName) & "|" & UCase(Trim(machineId))
         Dim hash() As Byte
@@ -312,10 +280,13 @@ ErrorHandler:
         Return id
     End Function
 
-    Private Function OneBased(ByVal list As List(Of GlobalState.ProfileRecord)) As GlobalState.ProfileRecord()
-        Dim records(list.Count) As GlobalState.ProfileRecord
-        list.CopyTo(records, 1)
-        Return records
+    ''' <summary>
+    ''' The items of list from index 1; element 0 stays empty.
+    ''' </summary>
+    Private Function OneBased(Of T)(ByVal list As List(Of T)) As T()
+        Dim items(list.Count) As T
+        list.CopyTo(items, 1)
+        Return items
     End Function
 
     Private Function FormatLineDate(ByVal value As Date) As String
@@ -352,7 +323,6 @@ ErrorHandler:
             Dim rates As New List(Of Double())
             Dim inData As Boolean = False
             Dim rateLow As Double
-            Dim rateHigh As Double
             Dim i As Integer
 
             kind = 0
@@ -383,6 +353,7 @@ ErrorHandler:
                                 Case Else
                                     Return False
                             End Select
+                            rateLow = If(kind = 1, 0, -1)
                             If kind = 3 Then
                                 For i = 0 To heads.Length - 1
                                     Dim year As Integer
@@ -407,16 +378,9 @@ ErrorHandler:
                     If Not Integer.TryParse(cells(0).Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, age) Then Return False
                     If age < 0 Or age > 200 Then Return False
                     If ages.Count > 0 AndAlso age <> ages(ages.Count - 1) + 1 Then Return False
-                    If kind = 1 Then
-                        rateLow = 0
-                        rateHigh = 1
-                    Else
-                        rateLow = -1
-                        rateHigh = 1
-                    End If
                     For i = 0 To columns - 1
                         If Not Double.TryParse(cells(i + 1).Trim(), NumberStyles.Float, CultureInfo.InvariantCulture, row(i)) Then Return False
-                        If row(i) < rateLow Or row(i) > rateHigh Then Return False
+                        If row(i) < rateLow Or row(i) > 1 Then Return False
                     Next i
                     ages.Add(age)
                     rates.Add(row)
