@@ -121,8 +121,10 @@ Public Class ExportAboutAdminTests
             Assert.Equal(2, book.Sheets.Count)
             ws = CType(book.Sheets(2), Excel.Worksheet)
         End If
-        ' Name over the table, then from row 5 one age (column C) and rate (column D) a row.
+        ' Name over the table, on the darker theme fill, then from row 5 one age (column C) and
+        ' rate (column D) a row.
         Assert.Equal(name, Cell(ws, 4, 2))
+        Assert.Equal(3, ws.Cells(4, 2).Interior.ThemeColor)
         Dim rows = Shipped(name & ".csv")
         For i As Integer = 0 To rows.Count - 1
             Assert.Equal(rows(i), {CDbl(Cell(ws, 5 + i, 3)), CDbl(Cell(ws, 5 + i, 4))})
@@ -314,11 +316,15 @@ Public Class ExportAboutAdminTests
         Dim names As String() = If(button = "BtnMrdInfo",
             ShippedFiles().Select(Function(t) t(0)).ToArray(),
             Enumerable.Range(0, ExcelReport.ErrorCount).Select(Function(i) CStr(ExcelReport.CellValues(i, 0))).ToArray())
-        Dim heading As String = Nothing
+        Dim heading As String = Nothing, caption As String = Nothing
         Dim lines As List(Of String) = Nothing
         Dim books As Integer = Session.ExcelApp.Workbooks.Count
         Dim handlers As New List(Of Action(Of Form)) From {
-            New Action(Of Form)(Sub(f) CType(CType(f, FrmTest).Controls.Find(button, True)(0), Button).PerformClick()),
+            New Action(Of Form)(Sub(f)
+                      Dim b As Button = CType(CType(f, FrmTest).Controls.Find(button, True)(0), Button)
+                      caption = f.Controls.OfType(Of Label)().Single(Function(l) l.Top > b.Top AndAlso l.Top < b.Bottom).Text
+                      b.PerformClick()
+                  End Sub),
             New Action(Of Form)(Sub(f)
                       With CType(f, FrmList)
                           heading = .LblHeading.Text
@@ -328,6 +334,8 @@ Public Class ExportAboutAdminTests
                   End Sub)}
         If print Then handlers.Add(Dismiss)
         Dim messages = Admin(handlers.ToArray())
+        ' The caption beside the button names its list.
+        Assert.Equal(If(button = "BtnMrdInfo", "Информация по смете", "Информация по НР"), caption)
         Assert.EndsWith(" - " & names.Length & "; ", heading)
         Assert.Equal(names, lines.Select(Function(l) l.Split(" "c)(0)))
         If button = "BtnNrInfo" Then Assert.EndsWith(ExcelReport.Author, lines(6))

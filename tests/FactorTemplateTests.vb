@@ -48,18 +48,18 @@ Public Class FactorTemplateTests
     End Function
 
     ' FrmMortality (projection forced): a new 2-D projection of DV24M by DVPS24, 2024 to 2030, 8 digits.
-    Private Shared Function Projection(ByVal name As String, Optional ByVal giveUp As Boolean = False) As Action(Of Form)
+    Private Shared Function Projection(ByVal name As String, Optional ByVal giveUp As Boolean = False, Optional ByVal baseYear As String = "2024") As Action(Of Form)
         Return Sub(f)
                    With CType(f, DorsaVan.FrmMortality)
                        .TbQxRangeName.Text = name
                        .Ob2Dimensional.Checked = True
                        .CmbBaseTable.SelectedItem = "DV24M"
                        .CmbScaleTable.SelectedItem = "DVPS24"
-                       .TbBaseYear.Text = "2024"
+                       .TbBaseYear.Text = baseYear
                        .TbProjYear.Text = "2030"
                        .CmbRound.SelectedItem = "8"
                        .BtnOK.PerformClick()
-                       If giveUp Then .BtnCancel.PerformClick()
+                       If giveUp AndAlso .Visible Then .BtnCancel.PerformClick()
                    End With
                End Sub
     End Function
@@ -91,6 +91,8 @@ Public Class FactorTemplateTests
             Assert.Equal(Stored(labelIds(i)), a.Offset(i + 1, 0).Value)
             Assert.Equal(If(typed.ContainsKey(codes(i)), typed(codes(i)), Stored(codes(i))), a.Offset(i + 1, 1).Value)
         Next
+        ' The values are input cells, on the light theme fill.
+        Assert.Equal(5, a.Offset(n, 1).Interior.ThemeColor)
         ' The result formula, from hidden strings (F: the number 13 in a hidden-string format).
         Dim formula As String = note.Replace(" ", "").Replace("F", Format(13, StringTable.GetString(18236)))
         Assert.Equal(Stored(formula), a.Offset(n + 1, 1).Value)
@@ -201,6 +203,7 @@ Public Class FactorTemplateTests
     <InlineData("CommutationğxSingleTemplateClick", "keep", "Overwrite")>
     <InlineData("CommutationğxInsTemplateClick", "table", "primary mortality")>
     <InlineData("ProjQxRangecell", "name", "already used")>
+    <InlineData("ProjQxRangecell", "year", "")>
     Public Sub AMistakeWritesNothing(ByVal id As String, ByVal mistake As String, ByVal says As String)
         Dim ws As Excel.Worksheet = NewSheet()
         Dim book As Excel.Workbook = CType(ws.Parent, Excel.Workbook)
@@ -225,6 +228,9 @@ Public Class FactorTemplateTests
             Case "name"
                 book.Names.Add("QxTaken", RefersTo:=ws.Range("H1"))
                 handlers.Add(Projection("QxTaken", giveUp:=True))
+            Case "year"
+                ' A whole number too large for a year: the dialog stays open.
+                handlers.Add(Projection("QxYear", giveUp:=True, baseYear:="99999999999"))
         End Select
         ' The message box that explains the refusal (the overwrite question is answered No).
         If says <> "" Then handlers.Add(Reply(DialogResult.No))

@@ -317,6 +317,31 @@ Public Class InterestTemplateTests
         End Try
     End Sub
 
+    ' FrmMortality's list of existing names holds two-column tables for a custom table and
+    ' projection blocks for a projection, whichever was chosen first.
+    <Fact>
+    Public Sub MortalityDialogListsTheExistingNamesOfTheChosenKind()
+        Dim ws As Excel.Worksheet = NewBook()
+        Dim book As Excel.Workbook = Session.ExcelApp.ActiveWorkbook
+        ws.Range("K1").Resize(3, 2).Value = New Object(,) {{0, 0.01}, {1, 0.02}, {2, 0.03}}
+        book.Names.Add("QxA", ws.Range("K1").Resize(3, 2))
+        ws.Range("N1").Resize(6, 1).Value = New Object(,) {{1}, {"DV24F"}, {"DVIS24"}, {2020}, {2030}, {6}}
+        book.Names.Add("ProjA", ws.Range("N1").Resize(6, 1))
+        Dim lists As New List(Of String)
+        Dim look As Action(Of Form) =
+            Sub(f)
+                Dim m As DorsaVan.FrmMortality = CType(f, DorsaVan.FrmMortality)
+                For Each kind As RadioButton In {m.ObCus, m.ObPrj}
+                    kind.Checked = True
+                    m.ObExistingRange.Checked = True
+                    lists.Add(String.Join(",", m.CmbQxRangeName.Items.Cast(Of Object)()))
+                Next
+                m.BtnCancel.PerformClick()
+            End Sub
+        Enabled(Sub() Answer(Sub() Run("click PVSingleTemplate"), Dialog(0, "", "BtnCancel", {"BtnPrmImm"}), look))
+        Assert.Equal({"QxA", "ProjA"}, lists)
+    End Sub
+
     <Fact>
     Public Sub LoadNamedRangesSortsNamesByKind()
         Dim ws As Excel.Worksheet = NewBook()

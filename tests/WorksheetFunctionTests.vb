@@ -144,6 +144,10 @@ Public Class WorksheetFunctionTests
         ' Deferral 1.25 and start 108.5: weights 0.75/0.25 on deferral 1/2, 0.5/0.5 on start 108/109.
         Near(0.75 * 0.5 * (Deferred(f, m, 107, 108) + Deferred(f, m, 108, 109)) + 0.25 * 0.5 * (Deferred(f, m, 106, 108) + Deferred(f, m, 107, 109)),
              "=PVFacSingle(""DV24F"",0,""DV24M"",0,0,A1,1,107.25,108.5,999,0,10)")
+        ' Interest code 2, each segment of D1:E2 valued at its own rate, 5 years guaranteed from
+        ' 108: past the table (last age 111) only the guaranteed payments count, all five. The
+        ' segments' timing is the hidden key 18092, not BEGIN, so they fall at the years' ends.
+        Near(1 / 1.03 + Enumerable.Range(2, 4).Sum(Function(k) 1.05 ^ -k), "=PVFacSingle(""DV24F"",0,""DV24M"",0,2,D1:E2,1,108,108,999,5,10)")
     End Sub
 
     <Fact>

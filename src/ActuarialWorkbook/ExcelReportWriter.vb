@@ -156,6 +156,7 @@ Namespace ActuarialWorkbook
         .FrameMortality.Visible = showPrmDef Or showSecDef Or showPrmImm Or showSecImm
 
         .ShowDialog()
+        .Dispose()
       End With
       Exit Sub
 ErrorHandler:
@@ -187,6 +188,7 @@ ErrorHandler:
             .ObStd.Checked = True
         End Select
         .ShowDialog()
+        .Dispose()
       End With
       Exit Sub
 ErrorHandler:

@@ -51,12 +51,12 @@ Partial Public Class AddinModule
 	Private Function AreWeGood _
 		( _
 		ByVal WorkBook As Excel.Workbook, _
-		ByVal WorkSheet As Excel.Worksheet, _
+		ByVal WorkSheet As Object, _
 		ByRef enviro As Integer _
 		) As Boolean
 		
-		' Any error ends up at EndError with no message. The function then returns its default of
-		' False, so the caller exits without touching calculation.
+		' Any error ends up at EndError with the busy message. The function then returns its default
+		' of False, so the caller exits without touching calculation.
 		On Error GoTo EndError
 		
 		'	Get application pointer
@@ -99,7 +99,7 @@ Partial Public Class AddinModule
 		' Keeps the normal path from falling through into the error label.
 		Exit Function
 EndError:
-		
+		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName )
 	End Function
 	
 	'	tries to get all automation pointers enabling the command to continue
@@ -207,6 +207,7 @@ EndError:
 
 		Exit Sub	
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName )		
 	End Sub
 
@@ -240,6 +241,7 @@ EndError:
 				
 		Exit Sub
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName )		
 	End Sub
 	
@@ -271,6 +273,7 @@ EndError:
 		Exit Sub
 		
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName )		
 	End Sub
 	
@@ -299,6 +302,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -324,6 +328,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -349,6 +354,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -374,6 +380,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -399,6 +406,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -421,6 +429,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -446,6 +455,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -471,6 +481,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -496,6 +507,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -521,6 +533,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -546,6 +559,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -571,6 +585,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -596,6 +611,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -621,6 +637,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -643,6 +660,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -666,6 +684,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -695,6 +714,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -720,6 +740,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -745,6 +766,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -768,6 +790,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 
@@ -790,6 +813,7 @@ EndError:
 		Exit Sub
 
 EndError:
+		If enviro <> 0 Then ExcelApp.Calculation = enviro
 		MsgBox(ci_strTooBusyErr, MsgBoxStyle.Critical, AddinName)
 	End Sub
 	

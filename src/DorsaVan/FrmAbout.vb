@@ -65,6 +65,7 @@ Partial Public Class FrmAbout
 
             .LblRightClick.Visible = False
             .ShowDialog()
+            .Dispose()
         End With
 
         StdMortForm = Nothing
@@ -103,6 +104,7 @@ ErrorTrap:
             .Text = GlobalState.LastError
             .LblTelneren.Text = "ADMIN"
             .ShowDialog()
+            .Dispose()
         End With
 
         Exit Sub

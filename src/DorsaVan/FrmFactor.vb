@@ -66,7 +66,7 @@ Public Class FrmFactor
             End If
         End If
 
-        If ExcelReport.ColumnCount <> 1 And ExcelReport.ColumnCount <> 7 And ExcelReport.ColumnCount <> 7 Then
+        If ExcelReport.ColumnCount <> 1 And ExcelReport.ColumnCount <> 6 And ExcelReport.ColumnCount <> 7 Then
             DblTemp = Trim(TbToAge.Text)
             If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
                 If NeedSecMort Then

@@ -316,6 +316,9 @@ ErrHandler:
         FrameQxRange.Visible = ProjType = 2 Or ProjType = 3
         FrameProjQx.Visible = ProjType = 3 And ObNewRange.Checked
         LblNewMortRangeMsg.Visible = ProjType = 2
+        ' Custom tables and projection blocks list different names, so the existing-name list is
+        ' refilled for the type now chosen.
+        CmbQxRangeName.Items.Clear()
 
         If ProjType = 1 Then
             If CmbStandard.Items.Count <= 0 Then
@@ -699,7 +702,7 @@ ErrHandler:
 
 ErrHandler:
 
-        ObtainMortProj = True
+        ObtainMortProj = False
 
     End Function
 
@@ -724,7 +727,7 @@ ErrHandler:
         iTable = CmbScaleTable.SelectedIndex + 1
         If iTable < 1 Then Exit Sub
 
-        If ObGenerational.Checked Then
+        If ObStatic.Checked Or ObGenerational.Checked Then
             ActuarialHelpers.ShowEntryDetails(2, iTable)
         Else
             ActuarialHelpers.ShowEntryDetails(3, iTable)

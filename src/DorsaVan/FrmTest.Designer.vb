@@ -129,18 +129,18 @@ Partial Class FrmTest
     Me.Label4.AutoSize = True
     Me.Label4.Location = New System.Drawing.Point(50, 98)
     Me.Label4.Name = "Label4"
-    Me.Label4.Size = New System.Drawing.Size(103, 13)
+    Me.Label4.Size = New System.Drawing.Size(127, 13)
     Me.Label4.TabIndex = 10
-    Me.Label4.Text = "Информация по НР"
+    Me.Label4.Text = "Информация по клиенту"
     '
     'Label5
     '
     Me.Label5.AutoSize = True
     Me.Label5.Location = New System.Drawing.Point(50, 125)
     Me.Label5.Name = "Label5"
-    Me.Label5.Size = New System.Drawing.Size(127, 13)
+    Me.Label5.Size = New System.Drawing.Size(103, 13)
     Me.Label5.TabIndex = 11
-    Me.Label5.Text = "Информация по клиенту"
+    Me.Label5.Text = "Информация по НР"
     '
     'Label6
     '

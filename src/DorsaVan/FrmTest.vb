@@ -151,6 +151,7 @@ ErrHandler:
     Next
 
     FrmShowList.ShowDialog()
+    FrmShowList.Dispose()
     FrmShowList = Nothing
 
     ' The report is exported only when IsCancelled is True after the list closes. Otherwise the
@@ -233,6 +234,7 @@ ErrHandler:
     Next
 
     FrmShowList.ShowDialog()
+    FrmShowList.Dispose()
     FrmShowList = Nothing
 
     If Not ExcelReport.IsCancelled Then Exit Sub

@@ -776,7 +776,7 @@ ErrHandler:
                     Call ActuarialHelpers.ComputeConditionalActuarialValue(t2, vars, v, mortAgeShift, benEndAge, mort, interestCode, interestRates, NYears, interestTableCount, payPeriodCount, _
                             iOrigGuarantee, iNewGuarantee, typeOfGuarantee, CInt(TextUtilities.Max(ageBenReduced, t2)), nfBenefit, benReduction, numberOfDigits, False, ix1)
                     Call ActuarialHelpers.ComputeConditionalActuarialValue(t3, vars, v, mortAgeShift, benEndAge, mort, interestCode, interestRates, NYears, interestTableCount, payPeriodCount, _
-                            iOrigGuarantee, iNewGuarantee, typeOfGuarantee, CInt(TextUtilities.Max(ageBenReduced, t2)), nfBenefit, benReduction, numberOfDigits, False, ix2)
+                            iOrigGuarantee, iNewGuarantee, typeOfGuarantee, CInt(TextUtilities.Max(ageBenReduced, t3)), nfBenefit, benReduction, numberOfDigits, False, ix2)
                 End If
 
                 value = (t3 - t1) * ix1 + (t1 - t2) * ix2

@@ -243,6 +243,7 @@ ErrorHandler:
                 .TbToAge.Text = CStr(ExcelReport.Layout.StartYear)
             End If
             .ShowDialog()
+            .Dispose()
         End With
 
         Exit Sub
@@ -466,7 +467,7 @@ ErrorHandler:
                 With Cell.Interior
                     .Pattern = XlPattern.xlPatternSolid
                     .PatternColorIndex = XlColorIndex.xlColorIndexAutomatic
-                    .Color = 3
+                    .ThemeColor = 3
                     ' A negative TintAndShade darkens the fill and a positive one lightens it.
                     ' Both must stay within -1..1.
                     .TintAndShade = -0.0999786370433668
@@ -476,7 +477,7 @@ ErrorHandler:
                 With Cell.Interior
                     .Pattern = XlPattern.xlPatternSolid
                     .PatternColorIndex = XlColorIndex.xlColorIndexAutomatic
-                    .Color = 5
+                    .ThemeColor = 5
                     .TintAndShade = 0.799981688894314
                     .PatternTintAndShade = 0
                 End With

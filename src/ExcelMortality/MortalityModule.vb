@@ -140,8 +140,8 @@ keyError:
 
             If iNumPer > 0 Then
 
-                ' With iNumPer = ivMaxPmd + 1 the copy loop is empty and every slot gets the last
-                ' value. A larger shift makes k + 1 negative and ends in the error handler.
+                ' With iNumPer = ivMaxPmd + 1 or more the copy loop is empty and every slot gets
+                ' the last value.
                 k = ivMaxPmd - iNumPer
 
                 'just shift up and fill the end of the array with the last value
@@ -151,7 +151,7 @@ keyError:
                     vDbl(i) = vDbl(i + iNumPer)
                 Next
 
-                For i = k + 1 To ivMaxPmd
+                For i = CInt(TextUtilities.Max(k + 1, 0)) To ivMaxPmd
                     vDbl(i) = vDbl(ivMaxPmd)
                 Next
 
@@ -249,7 +249,8 @@ ErrorHandler:
                             ' Example: Term 10, Duration 4, MinDeathYear 5 and i = 7 give 6 + 2 =
                             ' 8 years. With base 0.5 and rate 0.1 the result is 0.5 × 0.9^8 ≈
                             ' 0.2152. One flat rate per index applies for all of those years.
-                            AgeOffset = CInt((YMT.Term - YMT.Duration) + TextUtilities.Max(0, i - MinDeathYear))
+                            ' A span below 0 (Duration past Term) counts as no years, as in Method 2.
+                            AgeOffset = CInt(TextUtilities.Max(0, (YMT.Term - YMT.Duration) + TextUtilities.Max(0, i - MinDeathYear)))
                             vDblDthRts(i) = YMT.BaseProbabilities(i) * ((1 - YMT.Rates(i)) ^ AgeOffset)
                         End If
                     Next
@@ -915,6 +916,7 @@ keyError:
             frm.ObExistingRange.Visible = False
             frm.ObNewRange.Checked = True
             frm.ShowDialog()
+            frm.Dispose()
             frm = Nothing
 
             If Not GlobalState.IsReady Then
@@ -945,7 +947,7 @@ keyError:
                 CallByName(xlWS.Columns(ColNum), StringTable.GetString(19130), CallType.Let, TextUtilities.Max(OldWidth, NewWidth))
             Next
 
-            ShowCompletionMessage(LastWrittenName)
+            If OutputColumnCount > 0 Then ShowCompletionMessage(LastWrittenName)
 
             Exit Sub
 

@@ -691,6 +691,7 @@ ErrorHandler:
       tableForm.ObActiveBook.Enabled = MortalityModule.IsInitialized And Not isProtected
       tableForm.LblRightClick.Visible = True
       tableForm.ShowDialog()
+      tableForm.Dispose()
       tableForm = Nothing
 
       ' After the dialog, ExcelReport.PageIndex decides the output. A value of 0 writes nothing, 2
@@ -1143,6 +1144,7 @@ FileNotFound:
           .LblTelnerenTest.Text = ""
         End If
         .ShowDialog()
+        .Dispose()
       End With
       aboutForm = Nothing
       If Not GlobalState.IsVerbose Then Exit Sub

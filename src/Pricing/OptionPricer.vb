@@ -310,8 +310,9 @@ ErrorHandler:
                     FirstRow = CInt(TextUtilities.Max(PaymentStartRow, SegmentStartRow))
                     SelectFirstRow = FirstRow + SelectOffset
                     ' The certain rows here are the overlap of the certain period with the
-                    ' segment, not below 0.
-                    SegmentRows = CInt(TextUtilities.Max(CInt(TextUtilities.Min(PaymentStartRow + CertainRows, SegmentEndRow)) - FirstRow, 0))
+                    ' segment, not below 0. They do not depend on survival, so the segment is not
+                    ' cut at the end of the table here.
+                    SegmentRows = CInt(TextUtilities.Max(CInt(TextUtilities.Min(PaymentStartRow + CertainRows, SegmentStartRow + TPDistributions(SegmentIndex).X)) - FirstRow, 0))
                     If SegmentRows <= 0 Then
                         SegmentValue = 0.0
                     Else

@@ -2,7 +2,8 @@
 Namespace Excel
 
     ' What Range.Font, Range.Interior and Range.Borders(index) return. The project only sets these;
-    ' each setting is stored as a format of the range's cells (AutoFit reads Bold back).
+    ' each setting is stored as a format of the range's cells (AutoFit reads Bold back, a reader
+    ' of the sheet reads ThemeColor).
     Public Class RangeFormat
 
         Private ReadOnly Owner As Range
@@ -37,9 +38,12 @@ Namespace Excel
             End Set
         End Property
 
-        Public WriteOnly Property Color As Object
+        Public Property ThemeColor As Object
+            Get
+                Return Owner.Sheet.GetFormat(Owner.R1, Owner.C1, "ThemeColor")
+            End Get
             Set(value As Object)
-                Owner.SetFormat("Color", CDbl(value))
+                Owner.SetFormat("ThemeColor", CInt(value))
             End Set
         End Property
 
