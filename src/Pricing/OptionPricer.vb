@@ -30,7 +30,7 @@ Namespace Pricing
             ' 17996 instead of raising.
             On Error GoTo ErrorHandler
             Dim Result As Double = 0.0
-            Dim GrowthFactor, SurvivalProduct, DiscountProduct As Double
+            Dim SurvivalProduct, DiscountProduct As Double
             Dim DeferralRows, CertainPaymentRows, LifePaymentRows, SelectOffset As Integer
             Dim PeriodFactor, CertainValue, TimingAdjustment As Double
             Dim PayInAdvance As Boolean
@@ -115,8 +115,8 @@ Namespace Pricing
             ' past the last segment keep rate 0 and are not discounted. Example: (5, 0.03), (10,
             ' 0.04) gives 3% for the first 5 rows from StartRow and 4% for the next 10.
             For SegmentIndex = 1 To CInt(RateCount)
-                ' CLng rounds a fractional X to a whole row count.
-                For PeriodIndex = 1 To CInt(CLng(TPDistributions(SegmentIndex).X))
+                ' CInt rounds a fractional X to a whole row count.
+                For PeriodIndex = 1 To CInt(TPDistributions(SegmentIndex).X)
                     RowIndex = RowIndex + 1
                     ' Filling stops at the array end. Both this Exit For and the outer one are
                     ' needed to leave both loops.
@@ -158,27 +158,25 @@ Namespace Pricing
                 ' factors of the rows before it. The timing adjustment is added for this branch
                 ' and subtracted for the other, so change both together.
                 If PayInAdvance Then
-                    For SegmentIndex = 1 To LifePaymentRows
+                    For PaymentIndex = 1 To LifePaymentRows
                         RowIndex = RowIndex + 1
                         If RowIndex > SecondaryLastRow Then
                             Exit For
                         End If
-                        GrowthFactor = GrowthFactors(RowIndex)
                         DiscountProduct *= Discount(RowIndex)
                         SurvivalProduct *= Survival(RowIndex)
-                        Result += GrowthFactor * DiscountProduct * SurvivalProduct
-                    Next SegmentIndex
+                        Result += GrowthFactors(RowIndex) * DiscountProduct * SurvivalProduct
+                    Next PaymentIndex
                 Else
-                    For SegmentIndex = 1 To LifePaymentRows
+                    For PaymentIndex = 1 To LifePaymentRows
                         RowIndex = RowIndex + 1
                         If RowIndex > SecondaryLastRow Then
                             Exit For
                         End If
-                        GrowthFactor = GrowthFactors(RowIndex)
-                        Result += GrowthFactor * DiscountProduct * SurvivalProduct
+                        Result += GrowthFactors(RowIndex) * DiscountProduct * SurvivalProduct
                         DiscountProduct *= Discount(RowIndex)
                         SurvivalProduct *= Survival(RowIndex)
-                    Next SegmentIndex
+                    Next PaymentIndex
                 End If
 
                 'Adjustment for payments made more than once a year
