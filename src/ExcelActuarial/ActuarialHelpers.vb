@@ -452,7 +452,7 @@ ErrorHandler:
         End If
         ' The same cached array and bound fill all four table slots, and br is passed for all
         ' three key arguments.
-        TermS_t = OptionPricer.ComputeProbability(t_, tu_, t_, tu_, t_, tu_, t_, tu_, StringTable.GetString(17990), StringTable.GetString(17990), vlsLen_, tvls_, 0, _
+        TermS_t = OptionPricer.ComputeAnnuityValue(t_, tu_, t_, tu_, t_, tu_, t_, tu_, StringTable.GetString(17990), StringTable.GetString(17990), vlsLen_, tvls_, 0, _
            0.0, 1, StringTable.GetString(18098), br, br, br, 999, 0) + 0.5
         Exit Sub
 ErrorHandler:

@@ -18,14 +18,14 @@ Namespace Pricing
         '''<param name="PrimaryLastRow">The last row of the array PrimaryDecrement.</param>
         '''<param name="SecondaryDecrement">Array of decrement probabilities used during the payment period.</param>
         '''<param name="SecondaryLastRow">The last row of the array SecondaryDecrement.</param>
-        '''<param name="RateCount">Number of entries in TPDistributions.</param>
-        '''<param name="TPDistributions">Rate segments: X is the number of rows of a segment, Y its rate.</param>
+        '''<param name="RateCount">Number of entries in RateSegments.</param>
+        '''<param name="RateSegments">Rate segments: X is the number of rows of a segment, Y its rate.</param>
         '''<param name="PaymentsPerYear">Number of payments in a year.</param>
         '''<param name="StartRow">The row in the input arrays where this function should start.</param>
         '''<param name="PaymentStartRow">The row in the input arrays where payments start.</param>
         '''<param name="PaymentRows">Number of rows with payments.</param>
         '''<param name="CertainRows">Number of rows at the start of the payments that do not depend on survival.</param>
-        Public Function ComputeProbability(ByVal PrimaryDecrement() As Double, ByVal PrimaryLastRow As Integer, ByVal PrimarySelectDecrement() As Double, ByVal PrimarySelectLastRow As Integer, ByVal SecondaryDecrement() As Double, ByVal SecondaryLastRow As Integer, ByVal SecondarySelectDecrement() As Double, ByVal SecondarySelectLastRow As Integer, ByVal PrimaryDecrementType As String, ByVal SecondaryDecrementType As String, ByVal RateCount As Long, ByVal TPDistributions() As GlobalState.Point2D, ByVal Timing As Integer, ByVal StartStatus As Object, ByVal PaymentsPerYear As Integer, ByVal PaymentTiming As String, ByVal StartRow As Integer, ByVal SelectRow As Integer, ByVal PaymentStartRow As Integer, ByVal PaymentRows As Integer, ByVal CertainRows As Integer) As Double
+        Public Function ComputeAnnuityValue(ByVal PrimaryDecrement() As Double, ByVal PrimaryLastRow As Integer, ByVal PrimarySelectDecrement() As Double, ByVal PrimarySelectLastRow As Integer, ByVal SecondaryDecrement() As Double, ByVal SecondaryLastRow As Integer, ByVal SecondarySelectDecrement() As Double, ByVal SecondarySelectLastRow As Integer, ByVal PrimaryDecrementType As String, ByVal SecondaryDecrementType As String, ByVal RateCount As Long, ByVal RateSegments() As GlobalState.Point2D, ByVal Timing As Integer, ByVal StartStatus As Object, ByVal PaymentsPerYear As Integer, ByVal PaymentTiming As String, ByVal StartRow As Integer, ByVal SelectRow As Integer, ByVal PaymentStartRow As Integer, ByVal PaymentRows As Integer, ByVal CertainRows As Integer) As Double
             ' Any runtime error, such as an index past an array end, returns the number in string
             ' 17996 instead of raising.
             On Error GoTo ErrorHandler
@@ -116,14 +116,14 @@ Namespace Pricing
             ' 0.04) gives 3% for the first 5 rows from StartRow and 4% for the next 10.
             For SegmentIndex = 1 To CInt(RateCount)
                 ' CInt rounds a fractional X to a whole row count.
-                For PeriodIndex = 1 To CInt(TPDistributions(SegmentIndex).X)
+                For PeriodIndex = 1 To CInt(RateSegments(SegmentIndex).X)
                     RowIndex = RowIndex + 1
                     ' Filling stops at the array end. Both this Exit For and the outer one are
                     ' needed to leave both loops.
                     If RowIndex > SecondaryLastRow + ExtraRows Then
                         Exit For
                     End If
-                    Rates(RowIndex) = TPDistributions(SegmentIndex).Y
+                    Rates(RowIndex) = RateSegments(SegmentIndex).Y
                 Next PeriodIndex
 
                 If RowIndex > SecondaryLastRow + ExtraRows Then
@@ -267,21 +267,21 @@ ErrorHandler:
         '''<summary>Returns the expected present value of a series of payments that depend on survival. In mode 2 each rate segment is valued separately with its own rate and the values are added.
         '''</summary>
         '''<param name="Mode">2 = value each rate segment separately; other values = value all segments at once.</param>
-        '''<param name="RateCount">Number of entries in TPDistributions.</param>
-        '''<param name="TPDistributions">Rate segments: X is the number of rows of a segment, Y its rate.</param>
+        '''<param name="RateCount">Number of entries in RateSegments.</param>
+        '''<param name="RateSegments">Rate segments: X is the number of rows of a segment, Y its rate.</param>
         '''<param name="PaymentsPerYear">Number of payments in a year.</param>
         '''<param name="StartRow">The row in the input arrays where this function should start.</param>
         '''<param name="PaymentStartRow">The row in the input arrays where payments start.</param>
         '''<param name="PaymentRows">Number of rows with payments.</param>
         '''<param name="CertainRows">Number of rows at the start of the payments that do not depend on survival.</param>
-        Public Function ComputeWeightedProbability(ByVal PrimaryDecrement() As Double, ByVal PrimaryLastRow As Integer, ByVal PrimarySelectDecrement() As Double, ByVal PrimarySelectLastRow As Integer, ByVal SecondaryDecrement() As Double, ByVal SecondaryLastRow As Integer, ByVal SecondarySelectDecrement() As Double, ByVal SecondarySelectLastRow As Integer, ByVal DecrementType As String, ByVal Mode As Integer, ByVal RateCount As Long, ByVal TPDistributions() As GlobalState.Point2D, ByVal PaymentsPerYear As Integer, ByVal StartRow As Integer, ByVal SelectRow As Integer, ByVal PaymentStartRow As Integer, ByVal PaymentRows As Integer, ByVal CertainRows As Integer) As Double
-            ' Index 0 is unused because ComputeProbability reads segments from index 1.
+        Public Function ComputeSegmentedAnnuityValue(ByVal PrimaryDecrement() As Double, ByVal PrimaryLastRow As Integer, ByVal PrimarySelectDecrement() As Double, ByVal PrimarySelectLastRow As Integer, ByVal SecondaryDecrement() As Double, ByVal SecondaryLastRow As Integer, ByVal SecondarySelectDecrement() As Double, ByVal SecondarySelectLastRow As Integer, ByVal DecrementType As String, ByVal Mode As Integer, ByVal RateCount As Long, ByVal RateSegments() As GlobalState.Point2D, ByVal PaymentsPerYear As Integer, ByVal StartRow As Integer, ByVal SelectRow As Integer, ByVal PaymentStartRow As Integer, ByVal PaymentRows As Integer, ByVal CertainRows As Integer) As Double
+            ' Index 0 is unused because ComputeAnnuityValue reads segments from index 1.
             Dim SingleRate(1) As GlobalState.Point2D
             On Error GoTo ErrorHandler
             Dim SegmentValue, DeferralFactor, StartProbability, SegmentTotal, Result As Double
             Dim SegmentIndex, PriorIndex, SelectStartRow As Integer
             ' This is compared as given, without UCase, unlike the type checks in
-            ' ComputeProbability.
+            ' ComputeAnnuityValue.
             Dim IsSimpleDecrement As Boolean = DecrementType = StringTable.GetString(18010)
             Dim SegmentRows, SegmentStartRow, SegmentEndRow, FirstRow, SelectFirstRow As Integer
             Dim SelectOffset As Integer = SelectRow - StartRow
@@ -293,14 +293,14 @@ ErrorHandler:
                 ' its StartRow, at this segment's rate.
                 SingleRate(1).X = 999.0
                 For SegmentIndex = 1 To CInt(RateCount)
-                    SingleRate(1).Y = TPDistributions(SegmentIndex).Y
+                    SingleRate(1).Y = RateSegments(SegmentIndex).Y
                     ' A segment starts after the rows of all earlier segments. Example: X values 5
                     ' and 10 with StartRow 0 put segment 2 at rows 5 to 14, with SegmentEndRow 15.
                     SegmentStartRow = StartRow
                     For PriorIndex = 1 To SegmentIndex - 1
-                        SegmentStartRow = CInt(SegmentStartRow + TPDistributions(PriorIndex).X)
+                        SegmentStartRow = CInt(SegmentStartRow + RateSegments(PriorIndex).X)
                     Next PriorIndex
-                    SegmentEndRow = CInt(SegmentStartRow + TPDistributions(SegmentIndex).X)
+                    SegmentEndRow = CInt(SegmentStartRow + RateSegments(SegmentIndex).X)
                     ' The end row is exclusive and is kept at most SecondaryLastRow + 1.
                     SegmentEndRow = CInt(TextUtilities.Min(SegmentEndRow, SecondaryLastRow + 1))
 
@@ -310,7 +310,7 @@ ErrorHandler:
                     ' The certain rows here are the overlap of the certain period with the
                     ' segment, not below 0. They do not depend on survival, so the segment is not
                     ' cut at the end of the table here.
-                    SegmentRows = CInt(TextUtilities.Max(CInt(TextUtilities.Min(PaymentStartRow + CertainRows, SegmentStartRow + TPDistributions(SegmentIndex).X)) - FirstRow, 0))
+                    SegmentRows = CInt(TextUtilities.Max(CInt(TextUtilities.Min(PaymentStartRow + CertainRows, SegmentStartRow + RateSegments(SegmentIndex).X)) - FirstRow, 0))
                     If SegmentRows <= 0 Then
                         SegmentValue = 0.0
                     Else
@@ -329,7 +329,7 @@ ErrorHandler:
                     ElseIf PaymentStartRow > PrimaryLastRow Or (IsSimpleDecrement And SelectStartRow > PrimarySelectLastRow) Then
                         StartProbability = 0.0
                     Else
-                        StartProbability = ComputeProbability(PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, DecrementType, DecrementType, 1L, SingleRate, 0, 0.0, 1, StringTable.GetString(18092), StartRow, SelectRow, PaymentStartRow, 1, 0)
+                        StartProbability = ComputeAnnuityValue(PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, DecrementType, DecrementType, 1L, SingleRate, 0, 0.0, 1, StringTable.GetString(18092), StartRow, SelectRow, PaymentStartRow, 1, 0)
                     End If
                     SegmentTotal = SegmentValue * DeferralFactor * StartProbability
                     Result += SegmentTotal
@@ -344,7 +344,7 @@ ErrorHandler:
                     ElseIf SegmentRows <= 0 Then
                         SegmentValue = 0.0
                     Else
-                        SegmentValue = ComputeProbability(SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, DecrementType, DecrementType, 1L, SingleRate, 0, 0.0, PaymentsPerYear, StringTable.GetString(18092), FirstRow, SelectFirstRow, FirstRow, SegmentRows, 0)
+                        SegmentValue = ComputeAnnuityValue(SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, DecrementType, DecrementType, 1L, SingleRate, 0, 0.0, PaymentsPerYear, StringTable.GetString(18092), FirstRow, SelectFirstRow, FirstRow, SegmentRows, 0)
                     End If
                     If FirstRow <= PaymentStartRow Then
                         DeferralFactor = 1.0
@@ -353,21 +353,21 @@ ErrorHandler:
                     Else
                         ' This factor covers the rows from PaymentStartRow to the segment's first
                         ' life row, through the secondary tables.
-                        DeferralFactor = ComputeProbability(SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, DecrementType, DecrementType, 1L, SingleRate, 0, 0.0, 1, StringTable.GetString(18092), PaymentStartRow, SelectStartRow, FirstRow, 1, 0)
+                        DeferralFactor = ComputeAnnuityValue(SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, DecrementType, DecrementType, 1L, SingleRate, 0, 0.0, 1, StringTable.GetString(18092), PaymentStartRow, SelectStartRow, FirstRow, 1, 0)
                     End If
                     If PaymentStartRow <= StartRow Then
                         StartProbability = 1.0
                     ElseIf PaymentStartRow > PrimaryLastRow Or (IsSimpleDecrement And SelectStartRow > PrimarySelectLastRow) Then
                         StartProbability = 0.0
                     Else
-                        StartProbability = ComputeProbability(PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, DecrementType, DecrementType, 1L, SingleRate, 0, 0.0, 1, StringTable.GetString(18092), StartRow, SelectRow, PaymentStartRow, 1, 0)
+                        StartProbability = ComputeAnnuityValue(PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, DecrementType, DecrementType, 1L, SingleRate, 0, 0.0, 1, StringTable.GetString(18092), StartRow, SelectRow, PaymentStartRow, 1, 0)
                     End If
                     SegmentTotal = SegmentValue * DeferralFactor * StartProbability
                     Result += SegmentTotal
                 Next SegmentIndex
             Else
                 ' Other modes value all segments in one call.
-                Result = ComputeProbability(PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, DecrementType, DecrementType, RateCount, TPDistributions, 0, 0.0, PaymentsPerYear, StringTable.GetString(18092), StartRow, SelectRow, PaymentStartRow, PaymentRows, CertainRows)
+                Result = ComputeAnnuityValue(PrimaryDecrement, PrimaryLastRow, PrimarySelectDecrement, PrimarySelectLastRow, SecondaryDecrement, SecondaryLastRow, SecondarySelectDecrement, SecondarySelectLastRow, DecrementType, DecrementType, RateCount, RateSegments, 0, 0.0, PaymentsPerYear, StringTable.GetString(18092), StartRow, SelectRow, PaymentStartRow, PaymentRows, CertainRows)
             End If
 
             Return Result
