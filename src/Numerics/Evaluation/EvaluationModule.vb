@@ -19,15 +19,15 @@ Namespace Numerics.Evaluation
                                    ByVal firstColumn As Integer, _
                                    ByVal secondRates() As Double, _
                                    ByVal secondColumn As Integer, _
-                                   ByVal lives As Integer, _
+                                   ByVal interestCode As Integer, _
                                    ByVal curve() As App.Runtime.GlobalState.Point2D, _
                                    ByVal curveLength As Long, _
                                    ByVal curveColumn As Integer, _
-                                   ByVal method As Integer, _
+                                   ByVal paymentsPerYear As Integer, _
                                    ByVal startAge As Integer, _
                                    ByVal endAge As Integer, _
-                                   ByVal termFrom As Integer, _
-                                   ByVal termTo As Integer, _
+                                   ByVal paymentTerm As Integer, _
+                                   ByVal certainTerm As Integer, _
                                    ByVal decimals As Integer) As Double
         ' Any runtime error in the steps below, including one from the curve or table helpers,
         ' returns the value converted from key 17996 instead of raising.
@@ -41,7 +41,7 @@ Namespace Numerics.Evaluation
         SpreadsheetCurves.CurveSheetReader.InsertPoint(curve, curveLength, curveColumn, endAge - startAge, shiftedCurve, shiftedCount)
         ' Each table is passed twice, with startAge in both age slots and key 17990. The joint
         ' calls elsewhere pair different tables and ages with key 18010.
-        result = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, secondRates, secondColumn, secondRates, secondColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, startAge, startAge, endAge, termFrom, termTo)
+        result = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, secondRates, secondColumn, secondRates, secondColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, startAge, startAge, endAge, paymentTerm, certainTerm)
         EvaluateScaled = CDbl(TextTransforms.TextUtilities.RoundToPlaces(result, ResourceStrings.StringTable.GetString(17984), decimals))
         Exit Function
 ErrorHandler:
@@ -62,19 +62,19 @@ ErrorHandler:
                                      ByVal firstExitColumn As Integer, _
                                      ByVal secondExits() As Double, _
                                      ByVal secondExitColumn As Integer, _
-                                     ByVal lives As Integer, _
+                                     ByVal interestCode As Integer, _
                                      ByVal curve() As App.Runtime.GlobalState.Point2D, _
                                      ByVal curveLength As Long, _
                                      ByVal curveColumn As Integer, _
-                                     ByVal method As Integer, _
+                                     ByVal paymentsPerYear As Integer, _
                                      ByVal formula As Integer, _
                                      ByVal weight As Double, _
                                      ByVal termLimit As Integer, _
                                      ByVal firstAge As Integer, _
                                      ByVal secondAge As Integer, _
                                      ByVal endAge As Integer, _
-                                     ByVal termFrom As Integer, _
-                                     ByVal termTo As Integer, _
+                                     ByVal paymentTerm As Integer, _
+                                     ByVal certainTerm As Integer, _
                                      ByVal decimals As Integer) As Double
         On Error GoTo ErrorHandler
         Dim result As Double
@@ -94,15 +94,15 @@ ErrorHandler:
         ' firstAge fits both lives. For example, firstAge 60, secondAge 57 and endAge 65 give
         ' secondEndAge 62, a span of 5 for each.
         secondEndAge = endAge + (secondAge - firstAge)
-        firstValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstExits, firstExitColumn, firstExits, firstExitColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, firstAge, firstAge, endAge, termTo, termTo)
-        secondValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(secondRates, secondColumn, secondRates, secondColumn, secondExits, secondExitColumn, secondExits, secondExitColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, secondAge, secondAge, secondEndAge, termTo, termTo)
-        jointValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, secondRates, secondColumn, firstExits, firstExitColumn, secondExits, secondExitColumn, ResourceStrings.StringTable.GetString(18010), lives, shiftedCount, shiftedCurve, method, firstAge, secondAge, endAge, termTo, termTo)
-        ' Each increment is the value over termFrom to termTo less the value at termTo alone, so
+        firstValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstExits, firstExitColumn, firstExits, firstExitColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, firstAge, firstAge, endAge, certainTerm, certainTerm)
+        secondValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(secondRates, secondColumn, secondRates, secondColumn, secondExits, secondExitColumn, secondExits, secondExitColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, secondAge, secondAge, secondEndAge, certainTerm, certainTerm)
+        jointValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, secondRates, secondColumn, firstExits, firstExitColumn, secondExits, secondExitColumn, ResourceStrings.StringTable.GetString(18010), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, firstAge, secondAge, endAge, certainTerm, certainTerm)
+        ' Each increment is the value over paymentTerm less the value at certainTerm alone, so
         ' the three plain values above must be computed first.
-        firstIncrement = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstExits, firstExitColumn, firstExits, firstExitColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, firstAge, firstAge, endAge, termFrom, termTo) - firstValue
-        secondIncrement = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(secondRates, secondColumn, secondRates, secondColumn, secondExits, secondExitColumn, secondExits, secondExitColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, secondAge, secondAge, secondEndAge, termFrom, termTo) - secondValue
-        jointIncrement = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, secondRates, secondColumn, firstExits, firstExitColumn, secondExits, secondExitColumn, ResourceStrings.StringTable.GetString(18010), lives, shiftedCount, shiftedCurve, method, firstAge, secondAge, endAge, termFrom, termTo) - jointValue
-        firstUnlimited = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstExits, firstExitColumn, firstExits, firstExitColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, firstAge, firstAge, endAge, 999, termLimit)
+        firstIncrement = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstExits, firstExitColumn, firstExits, firstExitColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, firstAge, firstAge, endAge, paymentTerm, certainTerm) - firstValue
+        secondIncrement = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(secondRates, secondColumn, secondRates, secondColumn, secondExits, secondExitColumn, secondExits, secondExitColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, secondAge, secondAge, secondEndAge, paymentTerm, certainTerm) - secondValue
+        jointIncrement = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, secondRates, secondColumn, firstExits, firstExitColumn, secondExits, secondExitColumn, ResourceStrings.StringTable.GetString(18010), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, firstAge, secondAge, endAge, paymentTerm, certainTerm) - jointValue
+        firstUnlimited = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstExits, firstExitColumn, firstExits, firstExitColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, firstAge, firstAge, endAge, 999, termLimit)
         ' A formula outside 0 to 3 matches no case. It leaves result at 0 and returns a rounded 0,
         ' not the fallback.
         Select Case formula
@@ -136,11 +136,11 @@ ErrorHandler:
     ''' </summary>
     Public Function EvaluateRatio(ByVal rates() As Double, _
                                   ByVal column As Integer, _
-                                  ByVal lives As Integer, _
+                                  ByVal interestCode As Integer, _
                                   ByVal curve() As App.Runtime.GlobalState.Point2D, _
                                   ByVal curveLength As Long, _
                                   ByVal curveColumn As Integer, _
-                                  ByVal method As Integer, _
+                                  ByVal paymentsPerYear As Integer, _
                                   ByVal numeratorTerm As Integer, _
                                   ByVal denominatorTerm As Integer, _
                                   ByVal age As Integer, _
@@ -155,8 +155,8 @@ ErrorHandler:
         SpreadsheetCurves.CurveSheetReader.InsertPoint(curve, curveLength, curveColumn, 0, shiftedCurve, shiftedCount)
         ' Since only the final term differs, equal terms give 1 before rounding unless the shared
         ' value is 0.
-        numerator = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, age, age, age, 999, numeratorTerm)
-        denominator = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, age, age, age, 999, denominatorTerm)
+        numerator = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, age, age, age, 999, numeratorTerm)
+        denominator = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, age, age, age, 999, denominatorTerm)
         ' Double division never raises an error. A zero denominator yields Infinity or NaN, which
         ' goes on to rounding instead of jumping to ErrorHandler.
         result = numerator / denominator
@@ -174,11 +174,11 @@ ErrorHandler:
                                           ByVal firstColumn As Integer, _
                                           ByVal secondRates() As Double, _
                                           ByVal secondColumn As Integer, _
-                                          ByVal lives As Integer, _
+                                          ByVal interestCode As Integer, _
                                           ByVal curve() As App.Runtime.GlobalState.Point2D, _
                                           ByVal curveLength As Long, _
                                           ByVal curveColumn As Integer, _
-                                          ByVal method As Integer, _
+                                          ByVal paymentsPerYear As Integer, _
                                           ByVal formula As Integer, _
                                           ByVal weight As Double, _
                                           ByVal termLimit As Integer, _
@@ -199,14 +199,14 @@ ErrorHandler:
         Dim shiftedCurve As App.Runtime.GlobalState.Point2D()
         shiftedCurve = Nothing
         SpreadsheetCurves.CurveSheetReader.InsertPoint(curve, curveLength, curveColumn, 0, shiftedCurve, shiftedCount)
-        firstTerm = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, firstAge, firstAge, firstAge, term, term)
+        firstTerm = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, firstAge, firstAge, firstAge, term, term)
         ' The deferred values end at age + term, with the same 999 and 0 term arguments for each
         ' life and for the joint call.
-        firstDeferred = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, firstAge, firstAge, firstAge + term, 999, 0)
-        secondDeferred = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(secondRates, secondColumn, secondRates, secondColumn, secondRates, secondColumn, secondRates, secondColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, secondAge, secondAge, secondAge + term, 999, 0)
+        firstDeferred = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, firstAge, firstAge, firstAge + term, 999, 0)
+        secondDeferred = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(secondRates, secondColumn, secondRates, secondColumn, secondRates, secondColumn, secondRates, secondColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, secondAge, secondAge, secondAge + term, 999, 0)
         ' Both lives are measured to the first life's age + term, not each to its own.
-        jointDeferred = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, secondRates, secondColumn, firstRates, firstColumn, secondRates, secondColumn, ResourceStrings.StringTable.GetString(18010), lives, shiftedCount, shiftedCurve, method, firstAge, secondAge, firstAge + term, 999, 0)
-        firstLimited = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, firstAge, firstAge, firstAge, 999, termLimit)
+        jointDeferred = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, secondRates, secondColumn, firstRates, firstColumn, secondRates, secondColumn, ResourceStrings.StringTable.GetString(18010), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, firstAge, secondAge, firstAge + term, 999, 0)
+        firstLimited = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, firstRates, firstColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, firstAge, firstAge, firstAge, 999, termLimit)
 
         ' Only formulas 1 to 3 are handled here, unlike the 0 to 3 of EvaluateWeighted. Any other
         ' value leaves numerator and denominator at 0, and 0 / 0 gives NaN rather than the
@@ -238,11 +238,11 @@ ErrorHandler:
     ''' </summary>
     Public Function EvaluateConditionalRatio(ByVal rates() As Double, _
                                              ByVal column As Integer, _
-                                             ByVal lives As Integer, _
+                                             ByVal interestCode As Integer, _
                                              ByVal curve() As App.Runtime.GlobalState.Point2D, _
                                              ByVal curveLength As Long, _
                                              ByVal curveColumn As Integer, _
-                                             ByVal method As Integer, _
+                                             ByVal paymentsPerYear As Integer, _
                                              ByVal numeratorTerm As Integer, _
                                              ByVal termLimit As Integer, _
                                              ByVal mode As Integer, _
@@ -268,8 +268,8 @@ ErrorHandler:
         ' Negative when endAge is below age, and passed on unchanged. For example, age 50 and
         ' endAge 65 give 15.
         remaining = endAge - age
-        numeratorValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, age, age, age, 999, numeratorTerm)
-        limitValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, age, age, age, 999, termLimit)
+        numeratorValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, age, age, age, 999, numeratorTerm)
+        limitValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, age, age, age, 999, termLimit)
         ' Modes 1 and 3 bound the term with both remaining and termLimit, while mode 2 uses
         ' remaining alone. Any other mode leaves modeValue at 0.
         Select Case mode
@@ -277,12 +277,12 @@ ErrorHandler:
                 ' CInt rounds a fractional return value to the nearest integer, with halves going
                 ' to even.
                 boundTerm = CInt(TextTransforms.TextUtilities.Max(remaining, termLimit))
-                modeValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, age, age, age, boundTerm, termLimit)
+                modeValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, age, age, age, boundTerm, termLimit)
             Case 2
-                modeValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, age, age, age, remaining, 0)
+                modeValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, age, age, age, remaining, 0)
             Case 3
                 boundTerm = CInt(TextTransforms.TextUtilities.Min(remaining, termLimit))
-                modeValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, age, age, age, remaining, boundTerm)
+                modeValue = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(rates, column, rates, column, rates, column, rates, column, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, age, age, age, remaining, boundTerm)
         End Select
         ' The direct ratio ignores factor, offset and limitValue. With a mode outside 1 to 3, it
         ' divides by 0.
@@ -310,11 +310,11 @@ ErrorHandler:
                                              ByVal firstColumn As Integer, _
                                              ByVal secondRates() As Double, _
                                              ByVal secondColumn As Integer, _
-                                             ByVal lives As Integer, _
+                                             ByVal interestCode As Integer, _
                                              ByVal curve() As App.Runtime.GlobalState.Point2D, _
                                              ByVal curveLength As Long, _
                                              ByVal curveColumn As Integer, _
-                                             ByVal method As Integer, _
+                                             ByVal paymentsPerYear As Integer, _
                                              ByVal baseAge As Integer, _
                                              ByVal otherAge As Integer, _
                                              ByVal decimals As Integer) As Double
@@ -331,23 +331,23 @@ ErrorHandler:
             shiftedCurve = Nothing
             SpreadsheetCurves.CurveSheetReader.InsertPoint(curve, curveLength, curveColumn, baseAge - otherAge, shiftedCurve, shiftedCount)
             numerator = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, secondRates, secondColumn, secondRates, secondColumn, _
-                                    ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, otherAge, otherAge, baseAge, _
+                                    ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, otherAge, otherAge, baseAge, _
                                     999, 0)
             ' The numerator is already computed, so the curve can be rebuilt for the denominator.
             ' Swapping these two steps would give the numerator the unshifted curve.
             SpreadsheetCurves.CurveSheetReader.InsertPoint(curve, curveLength, curveColumn, 0, shiftedCurve, shiftedCount)
             denominator = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, secondRates, secondColumn, secondRates, secondColumn, _
-                                    ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, otherAge, otherAge, otherAge, _
+                                    ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, otherAge, otherAge, otherAge, _
                                     999, 0)
         Else
             shiftedCurve = Nothing
             SpreadsheetCurves.CurveSheetReader.InsertPoint(curve, curveLength, curveColumn, 0, shiftedCurve, shiftedCount)
             numerator = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, secondRates, secondColumn, _
-                                    secondRates, secondColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, baseAge, baseAge, baseAge, _
+                                    secondRates, secondColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, baseAge, baseAge, baseAge, _
                                     999, 0)
             SpreadsheetCurves.CurveSheetReader.InsertPoint(curve, curveLength, curveColumn, otherAge - baseAge, shiftedCurve, shiftedCount)
             denominator = Pricing.OptionPricer.ComputeSegmentedAnnuityValue(firstRates, firstColumn, firstRates, firstColumn, secondRates, secondColumn, _
-                                     secondRates, secondColumn, ResourceStrings.StringTable.GetString(17990), lives, shiftedCount, shiftedCurve, method, baseAge, baseAge, otherAge, _
+                                     secondRates, secondColumn, ResourceStrings.StringTable.GetString(17990), interestCode, shiftedCount, shiftedCurve, paymentsPerYear, baseAge, baseAge, otherAge, _
                                      999, 0)
         End If
         result = numerator / denominator
