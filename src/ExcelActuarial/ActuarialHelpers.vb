@@ -66,16 +66,16 @@ ErrorHandler:
     Public Function TextAfterLastDelimiter(ByVal text As String) As Object
         On Error GoTo ErrorHandler
 
-        Dim t As Integer
+        Dim pos As Integer
         TextAfterLastDelimiter = ""
 
         ' The scan runs from the end, so the first match is the last delimiter. With no delimiter
         ' the result stays "".
-        For t = Len(text) To 1 Step -1
-            If Mid(text, t, 1) = StringTable.GetString(21200) Then
-                Return Mid(text, t + 1)
+        For pos = Len(text) To 1 Step -1
+            If Mid(text, pos, 1) = StringTable.GetString(21200) Then
+                Return Mid(text, pos + 1)
             End If
-        Next t
+        Next pos
 
         Exit Function
 
@@ -156,17 +156,17 @@ ErrorHandler:
     End Function
 
     Public Sub ShowMortalityFactorForm()
-        Dim wasLmv1 As Boolean
-        Dim wasLmv2 As Boolean
-        Dim wasLmv3 As Boolean
+        Dim hasSecondLife As Boolean
+        Dim toAgeFromTerm As Boolean
+        Dim hideAges As Boolean
         Dim i As Integer
 
         On Error GoTo ErrorHandler
-        ' ColumnCount (1..7) picks the dialog mode. A value of 3 sets both wasLmv1 and wasLmv2,
+        ' ColumnCount (1..7) picks the dialog mode. A value of 3 sets both hasSecondLife and toAgeFromTerm,
         ' giving a second life and a to-age taken from Term.
-        wasLmv1 = (ExcelReport.ColumnCount = 3 Or ExcelReport.ColumnCount = 5)
-        wasLmv2 = (ExcelReport.ColumnCount = 2 Or ExcelReport.ColumnCount = 3)
-        wasLmv3 = (ExcelReport.ColumnCount = 6 Or ExcelReport.ColumnCount = 7)
+        hasSecondLife = (ExcelReport.ColumnCount = 3 Or ExcelReport.ColumnCount = 5)
+        toAgeFromTerm = (ExcelReport.ColumnCount = 2 Or ExcelReport.ColumnCount = 3)
+        hideAges = (ExcelReport.ColumnCount = 6 Or ExcelReport.ColumnCount = 7)
 
         With New DorsaVan.FrmFactor
 
@@ -187,22 +187,22 @@ ErrorHandler:
                     .Text = StringTable.GetString(21566)
             End Select
             .LblPrmMort.Visible = True
-            .LblSecMort.Visible = (wasLmv1)
+            .LblSecMort.Visible = (hasSecondLife)
             .CmbPrmMort.Visible = True
-            .CmbSecMort.Visible = (wasLmv1)
+            .CmbSecMort.Visible = (hasSecondLife)
             ' Modes 6 and 7 hide the whole age block. Mode 1 also hides the to-age and the
             ' interest fields.
-            .FrameAges.Visible = Not (wasLmv3)
-            .LblPrmAge.Visible = Not (wasLmv3)
-            .LblSecAge.Visible = wasLmv1
-            .LblToAge.Visible = (ExcelReport.ColumnCount <> 1) And Not (wasLmv3)
-            .TbPrmAge.Visible = Not (wasLmv3)
-            .TbSecAge.Visible = wasLmv1
-            .TbToAge.Visible = (ExcelReport.ColumnCount <> 1) And Not (wasLmv3)
+            .FrameAges.Visible = Not (hideAges)
+            .LblPrmAge.Visible = Not (hideAges)
+            .LblSecAge.Visible = hasSecondLife
+            .LblToAge.Visible = (ExcelReport.ColumnCount <> 1) And Not (hideAges)
+            .TbPrmAge.Visible = Not (hideAges)
+            .TbSecAge.Visible = hasSecondLife
+            .TbToAge.Visible = (ExcelReport.ColumnCount <> 1) And Not (hideAges)
             .LblIntRate.Visible = (ExcelReport.ColumnCount <> 1)
             .PercentLabel.Visible = (ExcelReport.ColumnCount <> 1)
             .TbIntRate.Visible = (ExcelReport.ColumnCount <> 1)
-            If wasLmv1 Then
+            If hasSecondLife Then
                 .LblPrmMort.Text = StringTable.GetString(8190)
                 .LblSecMort.Text = StringTable.GetString(8264)
                 .LblPrmAge.Text = StringTable.GetString(8694)
@@ -211,7 +211,7 @@ ErrorHandler:
                 .LblPrmMort.Text = StringTable.GetString(21636)
                 .LblPrmAge.Text = StringTable.GetString(21670)
             End If
-            If wasLmv2 Then
+            If toAgeFromTerm Then
                 .LblToAge.Text = StringTable.GetString(21704)
             Else
                 .LblToAge.Text = StringTable.GetString(8564)
@@ -225,7 +225,7 @@ ErrorHandler:
             ' FindTableIndex counts from 1, while SelectedIndex counts from 0. A result of 0 gives
             ' -1, which leaves no table selected.
             .CmbPrmMort.SelectedIndex = CurveSheetReader.FindTableIndex(ExcelReport.Layout.TableName) - 1
-            If wasLmv1 Then
+            If hasSecondLife Then
                 .CmbSecMort.Items.Clear()
                 For i = 1 To GlobalState.RetryCount
                     .CmbSecMort.Items.Add(GlobalState.Records(i).Name)
@@ -236,7 +236,7 @@ ErrorHandler:
             .TbIntRate.Text = CStr(100 * ExcelReport.Layout.Rate)
             .TbPrmAge.Text = CStr(ExcelReport.Layout.Age)
             .TbSecAge.Text = CStr(ExcelReport.Layout.JointAge)
-            If wasLmv2 Then
+            If toAgeFromTerm Then
                 .TbToAge.Text = CStr(ExcelReport.Layout.Term)
 
             Else
@@ -258,27 +258,27 @@ ErrorHandler:
 
 
     Public Sub ShowEntryDetails(ByVal listKind As Integer, ByVal index As Integer)
-        Dim addr As String
-        addr = ""
+        Dim details As String
+        details = ""
         On Error GoTo Cleanup
         ' listKind 2 reads PrimaryHeaders and 3 reads SecondaryHeaders. Any other value reads
         ' GlobalState.Records. An index outside the chosen list goes to the error message.
         Select Case listKind
             Case 2
                 With MortalityModule.PrimaryHeaders(index)
-                    addr = .Name & StringTable.GetString(20272) & .Description & StringTable.GetString(21788) & .MinAge & StringTable.GetString(21862) & .MaxAge & StringTable.GetString(21886) & .Source
+                    details = .Name & StringTable.GetString(20272) & .Description & StringTable.GetString(21788) & .MinAge & StringTable.GetString(21862) & .MaxAge & StringTable.GetString(21886) & .Source
                 End With
             Case 3
                 With MortalityModule.SecondaryHeaders(index)
-                    addr = .Name & StringTable.GetString(20272) & .Description & StringTable.GetString(21918) & .MinAge & StringTable.GetString(21862) & .MaxAge & StringTable.GetString(21998) & .MinYear & StringTable.GetString(22024) & .MaxYear & StringTable.GetString(21886) & .Source
+                    details = .Name & StringTable.GetString(20272) & .Description & StringTable.GetString(21918) & .MinAge & StringTable.GetString(21862) & .MaxAge & StringTable.GetString(21998) & .MinYear & StringTable.GetString(22024) & .MaxYear & StringTable.GetString(21886) & .Source
                 End With
             Case Else
                 With GlobalState.Records(index)
-                    addr = .Name & StringTable.GetString(20272) & .Description & StringTable.GetString(22050) & .MinAge & StringTable.GetString(21862) & .MaxAge & StringTable.GetString(21886) & .Source
+                    details = .Name & StringTable.GetString(20272) & .Description & StringTable.GetString(22050) & .MinAge & StringTable.GetString(21862) & .MaxAge & StringTable.GetString(21886) & .Source
                 End With
 
         End Select
-        MsgBox(addr)
+        MsgBox(details)
         Exit Sub
 
 Cleanup:
@@ -460,9 +460,9 @@ ErrorHandler:
 
     End Sub
 
-    Public Sub ApplyHighlightFill(ByVal Cell As Range, ByVal wasLmv As Integer)
+    Public Sub ApplyHighlightFill(ByVal Cell As Range, ByVal fillStyle As Integer)
         On Error GoTo ErrorHandler
-        Select Case wasLmv
+        Select Case fillStyle
             Case 2
                 With Cell.Interior
                     .Pattern = XlPattern.xlPatternSolid
