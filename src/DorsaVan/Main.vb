@@ -458,7 +458,7 @@ ErrHandler:
                 Call CurveSheetReader.InsertPoint(interestRates, NYears, interestTableCount, yrsDeferred, scaledRates, scaledCount)
 
                 Dim pVTablePeriod As Double, rate As Double
-                Dim payMonths As Double, prevPayMonths As Double
+                Dim segmentEnd As Double, segmentStart As Double
                 Dim delay As Double, prevRate As Double, prevPayPeriod As Double, prevDelay As Double
 
                 Select Case interestCode
@@ -475,20 +475,20 @@ ErrHandler:
                     Case 1
                         prevRate = 0
                         prevPayPeriod = 0
-                        prevPayMonths = 0
-                        payMonths = 0
+                        segmentStart = 0
+                        segmentEnd = 0
                         deferredCertainPayment = 1
                         For i = 1 To scaledCount    'Loop Through Interest Table
                             pVTablePeriod = scaledRates(i).X
                             rate = scaledRates(i).Y
-                            ' payMonths is the running end of the current segment and
-                            ' prevPayMonths is its start.
-                            payMonths = payMonths + pVTablePeriod
+                            ' segmentEnd is the running end of the current segment and
+                            ' segmentStart is its start.
+                            segmentEnd = segmentEnd + pVTablePeriod
                             ' This is the overlap of the segment with the payment window
                             ' [yrsDeferred, yrsDeferred + benPeriod], floored at 0. With deferral
                             ' 5 and period 10, the segment 0–10 gives 5 and the segment 10–20
                             ' gives 5.
-                            Dim payPeriod As Double = TextUtilities.Max(CDbl(TextUtilities.Min(yrsDeferred + benPeriod, payMonths) - TextUtilities.Max(yrsDeferred, prevPayMonths)), 0)
+                            Dim payPeriod As Double = TextUtilities.Max(CDbl(TextUtilities.Min(yrsDeferred + benPeriod, segmentEnd) - TextUtilities.Max(yrsDeferred, segmentStart)), 0)
                             immediatePayment = CurveSheetReader.CalculateAnnuityFactor(payPeriod, rate, payPeriodCount, whenPaid)
                             ' This carries the discount across the previous segment's paid span at
                             ' that segment's rate. On the first pass both the span and the rate
@@ -497,27 +497,27 @@ ErrHandler:
                             ' This is the part of the deferral that falls inside this segment.
                             ' With deferral 5, the segment 0–10 gives 5 and the segment 10–20
                             ' gives 0.
-                            delay = TextUtilities.Max(TextUtilities.Min(yrsDeferred, payMonths) - prevPayMonths, 0)
+                            delay = TextUtilities.Max(TextUtilities.Min(yrsDeferred, segmentEnd) - segmentStart, 0)
                             deferredCertainPayment = deferredCertainPayment * CurveSheetReader.CalculateDiscountFactor(delay, rate, payPeriodCount)
                             value = value + immediatePayment * deferredCertainPayment
                             prevRate = rate
-                            prevPayMonths = prevPayMonths + pVTablePeriod
+                            segmentStart = segmentStart + pVTablePeriod
                             prevPayPeriod = payPeriod
                         Next i
 
                     ' Here each segment's payments are discounted from time zero at that segment's
                     ' own rate, instead of chaining the rates of earlier segments.
                     Case 2
-                        payMonths = 0
-                        prevPayMonths = 0
+                        segmentEnd = 0
+                        segmentStart = 0
                         prevPayPeriod = 0
                         prevDelay = 0
                         value = 0
                         For i = 1 To scaledCount
                             pVTablePeriod = scaledRates(i).X
                             rate = scaledRates(i).Y
-                            payMonths = payMonths + pVTablePeriod
-                            Dim payPeriod As Double = TextUtilities.Max(CDbl(TextUtilities.Min(yrsDeferred + benPeriod, payMonths) - TextUtilities.Max(yrsDeferred, prevPayMonths)), 0)
+                            segmentEnd = segmentEnd + pVTablePeriod
+                            Dim payPeriod As Double = TextUtilities.Max(CDbl(TextUtilities.Min(yrsDeferred + benPeriod, segmentEnd) - TextUtilities.Max(yrsDeferred, segmentStart)), 0)
                             immediatePayment = CurveSheetReader.CalculateAnnuityFactor(payPeriod, rate, payPeriodCount, whenPaid)
                             ' The delay grows by each segment's paid span. With deferral 5 and a
                             ' first overlap of 5, the second segment is delayed 10 years.
@@ -528,7 +528,7 @@ ErrHandler:
                             End If
                             deferredCertainPayment = CurveSheetReader.CalculateDiscountFactor(delay, rate, payPeriodCount)
                             value = value + immediatePayment * deferredCertainPayment
-                            prevPayMonths = prevPayMonths + pVTablePeriod
+                            segmentStart = segmentStart + pVTablePeriod
                             prevPayPeriod = payPeriod
                             prevDelay = delay
                         Next i
@@ -851,27 +851,27 @@ ErrHandler:
             ' calculation age after the start age.
             If Not isMultiplePay Then
                 If newAge <= origAge Then
-                    Dim D As Double, n As Double
+                    Dim numerator As Double, denominator As Double
                     ' The denominator is valued and started at the same age, so there is no
                     ' deferral.
-                    n = PVFacSingle(defMortTable, defMortAgeShift, immMortTable, immMortAgeShift, interestCode, interestRange, imm, newAge, newAge, 999, 0, _
+                    denominator = PVFacSingle(defMortTable, defMortAgeShift, immMortTable, immMortAgeShift, interestCode, interestRange, imm, newAge, newAge, 999, 0, _
                                         numberOfDigits)
                     ' A zero denominator is sent to #VALUE! instead of dividing by it.
-                    If n = 0 Then GoTo ErrHandler
+                    If denominator = 0 Then GoTo ErrHandler
 
-                    D = PVFacSingle(defMortTable, defMortAgeShift, immMortTable, immMortAgeShift, interestCode, interestRange, imm, newAge, origAge, 999, 0, _
-                                    (numberOfDigits))
+                    numerator = PVFacSingle(defMortTable, defMortAgeShift, immMortTable, immMortAgeShift, interestCode, interestRange, imm, newAge, origAge, 999, 0, _
+                                    numberOfDigits)
                     ' Both PVFacSingle results are already rounded, so the ratio is built from
                     ' rounded values and is rounded again below.
-                    value = D / n
+                    value = numerator / denominator
                 Else
-                    Dim D As Double, n As Double
-                    n = PVFacSingle(defMortTable, defMortAgeShift, immMortTable, immMortAgeShift, interestCode, interestRange, imm, origAge, newAge, 999, 0, _
+                    Dim numerator As Double, denominator As Double
+                    denominator = PVFacSingle(defMortTable, defMortAgeShift, immMortTable, immMortAgeShift, interestCode, interestRange, imm, origAge, newAge, 999, 0, _
                                                     numberOfDigits)
-                    If n = 0 Then GoTo ErrHandler
-                    D = PVFacSingle(defMortTable, defMortAgeShift, immMortTable, immMortAgeShift, interestCode, interestRange, imm, origAge, origAge, 999, 0, _
+                    If denominator = 0 Then GoTo ErrHandler
+                    numerator = PVFacSingle(defMortTable, defMortAgeShift, immMortTable, immMortAgeShift, interestCode, interestRange, imm, origAge, origAge, 999, 0, _
                                             numberOfDigits)
-                    value = D / n
+                    value = numerator / denominator
 
                 End If
 
@@ -1071,16 +1071,14 @@ ErrHandler:
             If Not ExcelReport.IsEnabled Then Return CVErr(ADXxlCVError.xlErrNA)
 
             Dim getAge As Integer
-            Dim getTable As String
             Dim getYear As Integer
             Dim value As Double
 
             getAge = scaleAge
-            getTable = scaleTable
             getYear = calYear
 
             Dim tPtr As Integer
-            tPtr = MortalityModule.FindSecondaryHeaderIndex(getTable)
+            tPtr = MortalityModule.FindSecondaryHeaderIndex(scaleTable)
 
             If tPtr > 0 Then
                 If getAge = -999 And getYear = 0 Then
@@ -1114,9 +1112,7 @@ ErrHandler:
         ''' Returns the last recorded error, with no enabled check and no error handler.
         ''' </summary>
         Public Function PVTest() As Object
-            Dim value As Object
-            value = GlobalState.LastError
-            Return value
+            Return GlobalState.LastError
         End Function
 #End Region
 
