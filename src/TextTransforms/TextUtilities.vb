@@ -13,11 +13,11 @@ Module TextUtilities
     'Inputs:    Numbers
     'Returns:   Number
     '***********************************************************************
-    Public Function Max(ByVal e, ByVal o)
-        If e >= o Then
-            Return e
+    Public Function Max(ByVal first, ByVal second)
+        If first >= second Then
+            Return first
         Else
-            Return o
+            Return second
         End If
     End Function
 
@@ -26,38 +26,38 @@ Module TextUtilities
     'Inputs:    Numbers
     'Returns:   Number
     '***********************************************************************
-    Public Function Min(ByVal e, ByVal o)
-        If e <= o Then
-            Return e
+    Public Function Min(ByVal first, ByVal second)
+        If first <= second Then
+            Return first
         Else
-            Return o
+            Return second
         End If
     End Function
 
-    Public Function RoundToPlaces(ByVal e As Double, ByVal o As String, ByVal s As Double)
-        Dim t As Object, w As Double
+    Public Function RoundToPlaces(ByVal value As Double, ByVal mode As String, ByVal places As Double)
+        Dim result As Object, scale As Double
 
-        t = e
+        result = value
 
-        If s < 13 Then
-            w = 10 ^ s
-            If UCase(o) = ResourceStrings.StringTable.GetString(21188) Then
-                t = Int(t * w)
-                t = t / w
-            ElseIf UCase(o) = ResourceStrings.StringTable.GetString(17984) Then
-                t = Int(t * w + 0.5)
-                t = t / w
-            ElseIf UCase(o) = ResourceStrings.StringTable.GetString(21194) Then
-                If Int(t * w) = t * w Then
-                    t = e
+        If places < 13 Then
+            scale = 10 ^ places
+            If UCase(mode) = ResourceStrings.StringTable.GetString(21188) Then
+                result = Int(result * scale)
+                result = result / scale
+            ElseIf UCase(mode) = ResourceStrings.StringTable.GetString(17984) Then
+                result = Int(result * scale + 0.5)
+                result = result / scale
+            ElseIf UCase(mode) = ResourceStrings.StringTable.GetString(21194) Then
+                If Int(result * scale) = result * scale Then
+                    result = value
                 Else
-                    t = Int(t * w) + 1
-                    t = t / w
+                    result = Int(result * scale) + 1
+                    result = result / scale
                 End If
             End If
         End If
 
-        Return t
+        Return result
     End Function
 
     Public Function FlipAlternateHighBits(ByVal e As String) As String
