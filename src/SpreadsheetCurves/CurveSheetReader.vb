@@ -548,9 +548,7 @@ L0:
         Dim nominalRate As Double
         Dim discountRate As Double
         Dim divisor As Double
-        Dim frequencyValue As Double
-        frequencyValue = frequency
-        periods = RoundToPlaces(term * frequencyValue, "? ???????", 0)
+        periods = RoundToPlaces(term * frequency, "? ???????", 0)
         ' A zero rate would give 0/0 in the general formula, so the factor is just the number of
         ' years covered by the rounded periods.
         If rate = 0 Then
@@ -581,9 +579,7 @@ L0:
         On Error GoTo L0
         Dim periods As Double
         Dim nominalRate As Double
-        Dim frequencyValue As Double
-        frequencyValue = frequency
-        periods = RoundToPlaces(term * frequencyValue, "? ???????", 0)
+        periods = RoundToPlaces(term * frequency, "? ???????", 0)
         nominalRate = frequency * ((1 + rate) ^ (1 / frequency) - 1)
         Return (1 / (1 + nominalRate / frequency)) ^ periods
 L0:
