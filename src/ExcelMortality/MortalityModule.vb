@@ -266,16 +266,16 @@ ErrorHandler:
                             ' own rate. If Duration + 1 exceeds the upper bound, the loop is empty
                             ' and the base value is kept.
                             For TotYrsOffset = YMT.Duration + 1 To CInt(YMT.Term + TextUtilities.Max(0, i - MinDeathYear))
-                                ' Years before DurationLimit contribute no decrement.
-                                If TotYrsOffset < YMT.DurationLimit Then
+                                ' Years before MinYear contribute no decrement.
+                                If TotYrsOffset < YMT.MinYear Then
                                     'set w/d to zero
                                     qx = 0
                                 Else
-                                    ' Years past Offset reuse column Offset, so RateMatrix needs
-                                    ' columns only up to Offset. Example: Duration 4, Term 6 and
-                                    ' DurationLimit 6 multiply by 1 for year 5 and by 1 −
-                                    ' RateMatrix(i, min(6, Offset)) for year 6.
-                                    YearOffset = CInt(TextUtilities.Min(TotYrsOffset, YMT.Offset))
+                                    ' Years past MaxYear reuse column MaxYear, so RateMatrix needs
+                                    ' columns only up to MaxYear. Example: Duration 4, Term 6 and
+                                    ' MinYear 6 multiply by 1 for year 5 and by 1 −
+                                    ' RateMatrix(i, min(6, MaxYear)) for year 6.
+                                    YearOffset = CInt(TextUtilities.Min(TotYrsOffset, YMT.MaxYear))
                                     qx = YMT.RateMatrix(i, YearOffset)
                                 End If
                                 Factor = Factor * (1 - qx)
@@ -1194,7 +1194,7 @@ ErrorHandler:
 
         ''' <summary>
         ''' BaseProbabilities and Rates are indexed 0..MaxAge. Rates is used only by Method 1;
-        ''' DurationLimit, Offset and RateMatrix(age, year) only by Method 2. A RoundDigits of 13 or
+        ''' MinYear, MaxYear and RateMatrix(age, year) only by Method 2. A RoundDigits of 13 or
         ''' more disables rounding.
         ''' </summary>
         Public Structure DecrementInput
@@ -1204,8 +1204,8 @@ ErrorHandler:
             Dim BaseProbabilities() As Double
             Dim MaxAge As Integer
             Dim Rates() As Double
-            Dim DurationLimit As Integer
-            Dim Offset As Integer
+            Dim MinYear As Integer
+            Dim MaxYear As Integer
             Dim RoundDigits As Integer
             Dim RateMatrix(,) As Double
         End Structure

@@ -180,8 +180,8 @@ Module CurveSheetReader
                             input.RateMatrix(i, j) = SecondaryHeaders(tableIndex).Matrix(i, j)
                         Next j
                     Next i
-                    input.DurationLimit = colLow
-                    input.Offset = colHigh
+                    input.MinYear = colLow
+                    input.MaxYear = colHigh
 
                 Else
                     ageLow = PrimaryHeaders(tableIndex).MinAge
@@ -240,10 +240,10 @@ Module CurveSheetReader
                             input.RateMatrix(rowKey, colKey) = rate
                         Next j
                     Next i
-                    ' DurationLimit holds the lowest year and Offset the highest year, and the
+                    ' MinYear holds the lowest year and MaxYear the highest year, and the
                     ' shift code reads the year bounds back from them.
-                    input.DurationLimit = colLow
-                    input.Offset = colHigh
+                    input.MinYear = colLow
+                    input.MaxYear = colHigh
                 Else
                     If Not ReadRateTable(rng, ageHigh, input.Rates, False) Then GoTo L2
                 End If
@@ -290,8 +290,8 @@ Module CurveSheetReader
                         Next j
                     Next i
                 ElseIf shift < 0 Then
-                    colLow = input.DurationLimit
-                    colHigh = input.Offset
+                    colLow = input.MinYear
+                    colHigh = input.MaxYear
                     ' ReDim Preserve can only resize the last dimension of a two-dimensional
                     ' array, so growing the age dimension means copying the matrix into grid first
                     ' and rebuilding it.
@@ -325,8 +325,8 @@ Module CurveSheetReader
             ' every base age.
             If input.MaxAge > ageHigh Then
                 If input.Method = 2 Then
-                    colLow = input.DurationLimit
-                    colHigh = input.Offset
+                    colLow = input.MinYear
+                    colHigh = input.MaxYear
                     ' Same reason as the negative shift: the age dimension is widened by copying
                     ' through grid. Rows above the old top age keep the element type's default
                     ' value.
