@@ -226,9 +226,9 @@ ErrorHandler:
             Dim i As Integer
             Dim iTotal As Integer
 
-            Dim AgeOffset As Integer
-            Dim YearOffset As Integer
-            Dim TotYrsOffset As Integer
+            Dim YearCount As Integer
+            Dim RateYear As Integer
+            Dim ThisYear As Integer
             Dim Factor As Double
             Dim qx As Double
 
@@ -250,8 +250,8 @@ ErrorHandler:
                             ' 8 years. With base 0.5 and rate 0.1 the result is 0.5 × 0.9^8 ≈
                             ' 0.2152. One flat rate per index applies for all of those years.
                             ' A span below 0 (Duration past Term) counts as no years, as in Method 2.
-                            AgeOffset = CInt(TextUtilities.Max(0, (YMT.Term - YMT.Duration) + TextUtilities.Max(0, i - MinDeathYear)))
-                            vDblDthRts(i) = YMT.BaseProbabilities(i) * ((1 - YMT.Rates(i)) ^ AgeOffset)
+                            YearCount = CInt(TextUtilities.Max(0, (YMT.Term - YMT.Duration) + TextUtilities.Max(0, i - MinDeathYear)))
+                            vDblDthRts(i) = YMT.BaseProbabilities(i) * ((1 - YMT.Rates(i)) ^ YearCount)
                         End If
                     Next
                 Else
@@ -265,9 +265,9 @@ ErrorHandler:
                             ' Covers the same span of years as Method 1, but each year takes its
                             ' own rate. If Duration + 1 exceeds the upper bound, the loop is empty
                             ' and the base value is kept.
-                            For TotYrsOffset = YMT.Duration + 1 To CInt(YMT.Term + TextUtilities.Max(0, i - MinDeathYear))
+                            For ThisYear = YMT.Duration + 1 To CInt(YMT.Term + TextUtilities.Max(0, i - MinDeathYear))
                                 ' Years before MinYear contribute no decrement.
-                                If TotYrsOffset < YMT.MinYear Then
+                                If ThisYear < YMT.MinYear Then
                                     'set w/d to zero
                                     qx = 0
                                 Else
@@ -275,8 +275,8 @@ ErrorHandler:
                                     ' columns only up to MaxYear. Example: Duration 4, Term 6 and
                                     ' MinYear 6 multiply by 1 for year 5 and by 1 −
                                     ' RateMatrix(i, min(6, MaxYear)) for year 6.
-                                    YearOffset = CInt(TextUtilities.Min(TotYrsOffset, YMT.MaxYear))
-                                    qx = YMT.RateMatrix(i, YearOffset)
+                                    RateYear = CInt(TextUtilities.Min(ThisYear, YMT.MaxYear))
+                                    qx = YMT.RateMatrix(i, RateYear)
                                 End If
                                 Factor = Factor * (1 - qx)
                             Next
