@@ -224,15 +224,12 @@ ErrorHandler:
             On Error GoTo ErrorHandler
 
             Dim i As Integer
-            Dim iTotal As Integer
 
             Dim YearCount As Integer
             Dim RateYear As Integer
             Dim ThisYear As Integer
             Dim Factor As Double
             Dim qx As Double
-
-            iTotal = StartSurrYear + StartWDYear
 
             If YMT.Method = 1 Or YMT.Method = 2 Then
 
