@@ -151,7 +151,7 @@ keyError:
                     vDbl(i) = vDbl(i + iNumPer)
                 Next
 
-                For i = CInt(TextUtilities.Max(k + 1, 0)) To ivMaxPmd
+                For i = TextUtilities.Max(k + 1, 0) To ivMaxPmd
                     vDbl(i) = vDbl(ivMaxPmd)
                 Next
 
@@ -247,7 +247,7 @@ ErrorHandler:
                             ' 8 years. With base 0.5 and rate 0.1 the result is 0.5 × 0.9^8 ≈
                             ' 0.2152. One flat rate per index applies for all of those years.
                             ' A span below 0 (Duration past Term) counts as no years, as in Method 2.
-                            YearCount = CInt(TextUtilities.Max(0, (YMT.Term - YMT.Duration) + TextUtilities.Max(0, i - MinDeathYear)))
+                            YearCount = TextUtilities.Max(0, (YMT.Term - YMT.Duration) + TextUtilities.Max(0, i - MinDeathYear))
                             vDblDthRts(i) = YMT.BaseProbabilities(i) * ((1 - YMT.Rates(i)) ^ YearCount)
                         End If
                     Next
@@ -262,7 +262,7 @@ ErrorHandler:
                             ' Covers the same span of years as Method 1, but each year takes its
                             ' own rate. If Duration + 1 exceeds the upper bound, the loop is empty
                             ' and the base value is kept.
-                            For ThisYear = YMT.Duration + 1 To CInt(YMT.Term + TextUtilities.Max(0, i - MinDeathYear))
+                            For ThisYear = YMT.Duration + 1 To YMT.Term + TextUtilities.Max(0, i - MinDeathYear)
                                 ' Years before MinYear contribute no decrement.
                                 If ThisYear < YMT.MinYear Then
                                     'set w/d to zero
@@ -272,7 +272,7 @@ ErrorHandler:
                                     ' columns only up to MaxYear. Example: Duration 4, Term 6 and
                                     ' MinYear 6 multiply by 1 for year 5 and by 1 −
                                     ' RateMatrix(i, min(6, MaxYear)) for year 6.
-                                    RateYear = CInt(TextUtilities.Min(ThisYear, YMT.MaxYear))
+                                    RateYear = TextUtilities.Min(ThisYear, YMT.MaxYear)
                                     qx = YMT.RateMatrix(i, RateYear)
                                 End If
                                 Factor = Factor * (1 - qx)
