@@ -968,8 +968,8 @@ ErrorHandler:
             If Lpt.ExistingQxRange Then Exit Sub
 
             Dim RangeName As String
-            Dim DecrementType As String
-            Dim SuffixLetter As String
+            Dim ImprovementName As String
+            Dim BaseName As String
 
             'set the range name
 
@@ -986,31 +986,31 @@ ErrorHandler:
                 xlRange.Offset(0, iColOffet).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
 
                 If Lpt.BaseStandard Then
-                    SuffixLetter = Lpt.BaseTable
+                    BaseName = Lpt.BaseTable
                 Else
-                    SuffixLetter = Lpt.BaseRange
+                    BaseName = Lpt.BaseRange
                 End If
 
                 ' ProjType 2 takes the decrement from ScaleTable or ScaleRange; any other ProjType takes it
                 ' from MaleProjTable or MaleProjRange.
                 If Lpt.ProjType = 2 Then
                     If Lpt.ScaleStandard Then
-                        DecrementType = Lpt.ScaleTable
+                        ImprovementName = Lpt.ScaleTable
                     Else
-                        DecrementType = Lpt.ScaleRange
+                        ImprovementName = Lpt.ScaleRange
                     End If
                 Else
                     If Lpt.MaleProj Then
-                        DecrementType = Lpt.MaleProjTable
+                        ImprovementName = Lpt.MaleProjTable
                     Else
-                        DecrementType = Lpt.MaleProjRange
+                        ImprovementName = Lpt.MaleProjRange
                     End If
                 End If
 
                 ' Rows 1–6 must stay in step with the labels written by WriteRowLabels.
                 xlRange.Offset(1, iColOffet).Value = Lpt.ProjType
-                xlRange.Offset(2, iColOffet).Value = SuffixLetter
-                xlRange.Offset(3, iColOffet).Value = DecrementType
+                xlRange.Offset(2, iColOffet).Value = BaseName
+                xlRange.Offset(3, iColOffet).Value = ImprovementName
                 xlRange.Offset(4, iColOffet).Value = Lpt.BaseYear
                 xlRange.Offset(5, iColOffet).Value = Lpt.ProjYear
                 xlRange.Offset(6, iColOffet).Value = Lpt.Round
