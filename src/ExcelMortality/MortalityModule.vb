@@ -929,7 +929,7 @@ keyError:
             WriteRowLabels(xlRange)
 
             ExcelReportWriter.ApplyOutlineBorders(xlWS, xlRange.Offset(1, 0), xlRange.Offset(6, OutputColumnCount))
-            ExcelReportWriter.SetBorderWeight(xlWS, xlRange.Offset(0, 0), xlRange.Offset(6, OutputColumnCount), 2)
+            ExcelReportWriter.SetBorderWeight(xlWS, xlRange.Offset(0, 0), xlRange.Offset(6, OutputColumnCount), Excel.XlBorderWeight.xlThin)
 
             ' For the label column and the first output column, widths only grow. The new width is
             ' the larger of the old width and the autofit width truncated plus 2. Example: old 10
