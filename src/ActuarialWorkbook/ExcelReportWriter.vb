@@ -425,7 +425,7 @@ ErrorHandler:
     ''' </summary>
     Public Sub BuildReportSheet(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range, ByVal sheetTitle As String, ByVal noteText As String)
       On Error GoTo ErrorHandler
-      Dim startTicks As Long = GlobalState.StartTicks
+      Dim labelRows As Long = GlobalState.StartTicks
       Dim lastRow As Long = 0
       Dim lastColumn As Long = 1
       Dim i As Integer
@@ -434,23 +434,23 @@ ErrorHandler:
         anchor.Value = sheetTitle
         anchor.Font.Bold = True
       End If
-      If startTicks > 0 Then
-        ApplyOutlineBorders(worksheet, anchor.Offset(1, 0), anchor.Offset(startTicks, 1))
-        FormatInputCells(worksheet, anchor.Offset(1, 1), anchor.Offset(startTicks, 1))
-        lastRow = startTicks
+      If labelRows > 0 Then
+        ApplyOutlineBorders(worksheet, anchor.Offset(1, 0), anchor.Offset(labelRows, 1))
+        FormatInputCells(worksheet, anchor.Offset(1, 1), anchor.Offset(labelRows, 1))
+        lastRow = labelRows
       End If
       If Len(noteText) > 0 Then
-        Dim resultCell As Excel.Range = anchor.Offset(startTicks + 1, 1)
+        Dim resultCell As Excel.Range = anchor.Offset(labelRows + 1, 1)
         resultCell.FormulaR1C1 = noteText
         resultCell.Font.Bold = True
         ApplyOutlineBorders(worksheet, resultCell, resultCell)
         resultCell.Calculate()
-        lastRow = startTicks + 1
+        lastRow = labelRows + 1
       End If
 
       Dim freeRows As Long = 0
-      If GlobalState.ElapsedTicks = anchor.Row And GlobalState.Deadline = anchor.Column Then freeRows = ClearedRows - (startTicks + 2)
-      Dim blockRow As Long = startTicks + 3
+      If GlobalState.ElapsedTicks = anchor.Row And GlobalState.Deadline = anchor.Column Then freeRows = ClearedRows - (labelRows + 2)
+      Dim blockRow As Long = labelRows + 3
 
       Dim hasNewProjection As Boolean = False
       For i = 1 To 4
