@@ -465,7 +465,7 @@ ErrorHandler:
         If columnOffset > 0 Then
           MortalityModule.WriteRowLabels(blockAnchor)
           ApplyOutlineBorders(worksheet, blockAnchor.Offset(1, 0), blockAnchor.Offset(6, columnOffset))
-          SetBorderWeight(worksheet, blockAnchor, blockAnchor.Offset(6, columnOffset), 2)
+          SetBorderWeight(worksheet, blockAnchor, blockAnchor.Offset(6, columnOffset), Excel.XlBorderWeight.xlThin)
           lastRow = blockRow + 6
           If columnOffset > lastColumn Then lastColumn = columnOffset
         End If

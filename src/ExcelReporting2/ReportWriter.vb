@@ -778,7 +778,7 @@ ErrorHandler:
                 destSheet.Range(destSheet.Cells(rowIndex + 1, firstColumn + 1), destSheet.Cells(rowIndex + ageCount, firstColumn + 1)).NumberFormat = StringTable.GetString(18236)
                 destSheet.Range(destSheet.Cells(rowIndex + 1, firstColumn + 2), destSheet.Cells(rowIndex + ageCount, firstColumn + 2)).NumberFormat = StringTable.GetString(20584)
                 borderRows = lastAge - firstAge + 1
-                ExcelReportWriter.SetBorderWeight(destSheet, CType(.Cells(5L, firstColumn + 1), Excel.Range), CType(.Cells(4L + borderRows, firstColumn + 2), Excel.Range), 2L)
+                ExcelReportWriter.SetBorderWeight(destSheet, CType(.Cells(5L, firstColumn + 1), Excel.Range), CType(.Cells(4L + borderRows, firstColumn + 2), Excel.Range), Excel.XlBorderWeight.xlThin)
                 .Columns(firstColumn + 0).ColumnWidth = 4
                 .Columns(firstColumn + 1).EntireColumn.AutoFit()
                 ' AutoFit width is rounded down and one is added, so 7.43 becomes 8.
@@ -792,7 +792,7 @@ ErrorHandler:
                 titleRange.Merge()
                 titleRange.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                 ActuarialHelpers.ApplyHighlightFill(titleRange, 2)
-                ExcelReportWriter.SetBorderWeight(destSheet, CType(.Cells(4L, firstColumn), Excel.Range), CType(.Cells(4L, firstColumn + 2), Excel.Range), 2L)
+                ExcelReportWriter.SetBorderWeight(destSheet, CType(.Cells(4L, firstColumn), Excel.Range), CType(.Cells(4L, firstColumn + 2), Excel.Range), Excel.XlBorderWeight.xlThin)
                 .Cells(5L, firstColumn).Value = MortalityModule.ActiveHeaders(i).Description
                 Dim ageRange As Excel.Range = destSheet.Range(.Cells(5L, firstColumn), .Cells(4L + ageCount, firstColumn))
                 ageRange.Merge()
@@ -800,7 +800,7 @@ ErrorHandler:
                 ageRange.VerticalAlignment = Excel.XlVAlign.xlVAlignTop
                 ' This runs the description vertically down the age rows.
                 ageRange.Orientation = 90
-                ExcelReportWriter.SetBorderWeight(destSheet, CType(.Cells(5L, firstColumn), Excel.Range), CType(.Cells(4L + ageCount, firstColumn), Excel.Range), 2L)
+                ExcelReportWriter.SetBorderWeight(destSheet, CType(.Cells(5L, firstColumn), Excel.Range), CType(.Cells(4L + ageCount, firstColumn), Excel.Range), Excel.XlBorderWeight.xlThin)
               End With
             End If
           Next i
