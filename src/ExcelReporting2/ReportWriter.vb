@@ -640,7 +640,7 @@ ErrorHandler:
       If MortalityModule.IsInitialized Then isProtected = workbook.ProtectStructure
       Dim line As String
       Dim age As Integer
-      Dim offset As Integer
+      Dim year As Integer
       Dim firstDataRow As Long
       Dim tableLength As Long
       Dim tableWidth As Long
@@ -649,7 +649,7 @@ ErrorHandler:
       Dim destSheet As Excel.Worksheet
       Dim tableValues(,) As Object
       Dim columnCount As Integer
-      Dim hasOffsets As Boolean
+      Dim hasYearColumns As Boolean
       Dim extraColumns As Integer
       Dim sourceLength As Integer
       Dim rowTotal As Long
@@ -709,7 +709,7 @@ ErrorHandler:
           destSheet = CType(workbook.Worksheets.Add(, workbook.Sheets(i)), Excel.Worksheet)
         End If
 
-        ' TableKind 3 tables have an offset dimension, so each one becomes a two-dimensional block
+        ' TableKind 3 tables have a year dimension, so each one becomes a two-dimensional block
         ' and the blocks are stacked down one sheet.
         If MortalityModule.TableKind = 3 Then
           line = StringTable.GetString(33026)
@@ -723,21 +723,21 @@ ErrorHandler:
               tableWidth = MortalityModule.ActiveHeaders(i).MaxYear - MortalityModule.ActiveHeaders(i).MinYear + 1
               Dim rowCount As Integer = CInt(tableLength + 4)
               columnCount = CInt(tableWidth + 1)
-              ' Block layout, by array row: description, short name, a blank row, offset headings,
+              ' Block layout, by array row: description, short name, a blank row, year headings,
               ' then one row per age. Column 0 holds the ages and columns 1 to tableWidth hold the
-              ' rates for each offset.
+              ' rates for each year.
               tableValues = New Object(rowCount - 1, columnCount - 1) {}
               tableValues(0, 0) = MortalityModule.ActiveHeaders(i).Description
               tableValues(1, 0) = MortalityModule.ActiveHeaders(i).Name
               For age = MortalityModule.ActiveHeaders(i).MinAge To MortalityModule.ActiveHeaders(i).MaxAge
                 tableValues(age - MortalityModule.ActiveHeaders(i).MinAge + 4, 0) = age
               Next age
-              For offset = MortalityModule.ActiveHeaders(i).MinYear To MortalityModule.ActiveHeaders(i).MaxYear
-                tableValues(3, offset - MortalityModule.ActiveHeaders(i).MinYear + 1) = offset
+              For year = MortalityModule.ActiveHeaders(i).MinYear To MortalityModule.ActiveHeaders(i).MaxYear
+                tableValues(3, year - MortalityModule.ActiveHeaders(i).MinYear + 1) = year
                 For age = MortalityModule.ActiveHeaders(i).MinAge To MortalityModule.ActiveHeaders(i).MaxAge
-                  tableValues(age - MortalityModule.ActiveHeaders(i).MinAge + 4, offset - MortalityModule.ActiveHeaders(i).MinYear + 1) = MortalityModule.ActiveHeaders(i).Matrix(age, offset)
+                  tableValues(age - MortalityModule.ActiveHeaders(i).MinAge + 4, year - MortalityModule.ActiveHeaders(i).MinYear + 1) = MortalityModule.ActiveHeaders(i).Matrix(age, year)
                 Next age
-              Next offset
+              Next year
               destSheet.Range(destSheet.Cells(rowIndex + 1, 2), destSheet.Cells(rowIndex + tableLength + 4, 2 + tableWidth)).Value = tableValues
               firstDataRow = rowIndex + 3
               destSheet.Range(destSheet.Cells(firstDataRow + 1, 2), destSheet.Cells(firstDataRow + 1 + tableLength, 2 + tableWidth)).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
@@ -822,10 +822,10 @@ ErrorHandler:
       Dim summaryBook As Excel.Workbook = app.Workbooks.Add()
       CType(summaryBook, Excel._Workbook).Activate()
       destSheet = CType(summaryBook.Worksheets(1), Excel.Worksheet)
-      ' Select-offset tables get two extra columns for the minimum and maximum offset. Source
+      ' Age-by-year tables get two extra columns for the minimum and maximum year. Source
       ' always stays in the last column, at index 5 or 7.
-      hasOffsets = MortalityModule.TableKind = 3
-      If hasOffsets Then
+      hasYearColumns = MortalityModule.TableKind = 3
+      If hasYearColumns Then
         extraColumns = 2
       Else
         extraColumns = 0
@@ -843,7 +843,7 @@ ErrorHandler:
       tableValues(CInt(rowIndex - 1), 2) = StringTable.GetString(23880)
       tableValues(CInt(rowIndex - 1), 3) = StringTable.GetString(33356)
       tableValues(CInt(rowIndex - 1), 4) = StringTable.GetString(33378)
-      If hasOffsets Then
+      If hasYearColumns Then
         tableValues(CInt(rowIndex - 1), 5) = StringTable.GetString(33398)
         tableValues(CInt(rowIndex - 1), 6) = StringTable.GetString(33418)
       End If
@@ -854,7 +854,7 @@ ErrorHandler:
         tableValues(CInt(rowIndex + i - 1), 2) = MortalityModule.ActiveHeaders(i).Description
         tableValues(CInt(rowIndex + i - 1), 3) = MortalityModule.ActiveHeaders(i).MinAge
         tableValues(CInt(rowIndex + i - 1), 4) = MortalityModule.ActiveHeaders(i).MaxAge
-        If hasOffsets Then
+        If hasYearColumns Then
           tableValues(CInt(rowIndex + i - 1), 5) = MortalityModule.ActiveHeaders(i).MinYear
           tableValues(CInt(rowIndex + i - 1), 6) = MortalityModule.ActiveHeaders(i).MaxYear
         End If
