@@ -644,14 +644,12 @@ ErrorHandler:
       Dim firstDataRow As Long
       Dim tableLength As Long
       Dim tableWidth As Long
-      Dim borderRows As Integer
       Dim maxLength As Integer = 0
       Dim destSheet As Excel.Worksheet
       Dim tableValues(,) As Object
       Dim columnCount As Integer
       Dim hasYearColumns As Boolean
       Dim extraColumns As Integer
-      Dim sourceLength As Integer
       Dim rowTotal As Long
 
       ' maxLength is the longest Name plus 3, so every list line gets at least three spaces
@@ -704,9 +702,8 @@ ErrorHandler:
           CType(newBook, Excel._Workbook).Activate()
           destSheet = CType(newBook.Worksheets(1), Excel.Worksheet)
         Else
-          i = workbook.Sheets.Count
           ' The new sheet is added after the last existing sheet.
-          destSheet = CType(workbook.Worksheets.Add(, workbook.Sheets(i)), Excel.Worksheet)
+          destSheet = CType(workbook.Worksheets.Add(, workbook.Sheets(workbook.Sheets.Count)), Excel.Worksheet)
         End If
 
         ' TableKind 3 tables have a year dimension, so each one becomes a two-dimensional block
@@ -777,9 +774,8 @@ ErrorHandler:
                 destSheet.Range(destSheet.Cells(rowIndex + 1, firstColumn + 1), destSheet.Cells(rowIndex + ageCount, firstColumn + 2)).Value = tableValues
                 destSheet.Range(destSheet.Cells(rowIndex + 1, firstColumn + 1), destSheet.Cells(rowIndex + ageCount, firstColumn + 1)).NumberFormat = StringTable.GetString(18236)
                 destSheet.Range(destSheet.Cells(rowIndex + 1, firstColumn + 2), destSheet.Cells(rowIndex + ageCount, firstColumn + 2)).NumberFormat = StringTable.GetString(20584)
-                borderRows = lastAge - firstAge + 1
-                ExcelReportWriter.SetBorderWeight(destSheet, CType(.Cells(5L, firstColumn + 1), Excel.Range), CType(.Cells(4L + borderRows, firstColumn + 2), Excel.Range), Excel.XlBorderWeight.xlThin)
-                .Columns(firstColumn + 0).ColumnWidth = 4
+                ExcelReportWriter.SetBorderWeight(destSheet, CType(.Cells(5L, firstColumn + 1), Excel.Range), CType(.Cells(4L + ageCount, firstColumn + 2), Excel.Range), Excel.XlBorderWeight.xlThin)
+                .Columns(firstColumn).ColumnWidth = 4
                 .Columns(firstColumn + 1).EntireColumn.AutoFit()
                 ' AutoFit width is rounded down and one is added, so 7.43 becomes 8.
                 .Columns(firstColumn + 1).ColumnWidth = Int(.Columns(firstColumn + 1).ColumnWidth) + 1
@@ -809,8 +805,7 @@ ErrorHandler:
         ' Here GlobalState.LastUpdate is compared with tablesPerLine. TableKind 3 is excluded
         ' because it stacks tables down the sheet with no per-line limit.
         If GlobalState.LastUpdate > tablesPerLine And MortalityModule.TableKind <> 3 Then
-          line = ""
-          line = line & StringTable.GetString(33136) & CStr(tablesPerLine)
+          line = StringTable.GetString(33136) & CStr(tablesPerLine)
           line &= StringTable.GetString(33170)
           line &= StringTable.GetString(33232)
           MsgBox(line, MsgBoxStyle.Information, StringTable.GetString(1182))
@@ -858,11 +853,10 @@ ErrorHandler:
           tableValues(CInt(rowIndex + i - 1), 5) = MortalityModule.ActiveHeaders(i).MinYear
           tableValues(CInt(rowIndex + i - 1), 6) = MortalityModule.ActiveHeaders(i).MaxYear
         End If
-        sourceLength = Len(MortalityModule.ActiveHeaders(i).Source)
         ' This drops the last four characters of Source. A Source shorter than four characters
         ' makes Left throw ArgumentException, which jumps to the handler before anything has been
         ' written to the new workbook.
-        tableValues(CInt(rowIndex + i - 1), 6 + extraColumns - 1) = Left(MortalityModule.ActiveHeaders(i).Source, sourceLength - 4)
+        tableValues(CInt(rowIndex + i - 1), 6 + extraColumns - 1) = Left(MortalityModule.ActiveHeaders(i).Source, Len(MortalityModule.ActiveHeaders(i).Source) - 4)
       Next i
 
       ' One blank row is left after the table rows.
