@@ -877,8 +877,6 @@ ErrorHandler:
       destSheet.Cells(2, 1).Font.Bold = True
       destSheet.Range(destSheet.Cells(1, 1), destSheet.Cells(1, 6 + extraColumns)).Merge()
       destSheet.Range(destSheet.Cells(2, 1), destSheet.Cells(2, 6 + extraColumns)).Merge()
-      destSheet.Range(destSheet.Cells(1, 1), destSheet.Cells(1, 6 + extraColumns)).Merge()
-      destSheet.Range(destSheet.Cells(2, 1), destSheet.Cells(2, 6 + extraColumns)).Merge()
 
       rowIndex = 4
       Dim headerRange As Excel.Range = destSheet.Range(destSheet.Cells(rowIndex, 1), destSheet.Cells(rowIndex, 6 + extraColumns))
