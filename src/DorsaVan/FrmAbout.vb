@@ -96,7 +96,7 @@ ErrorTrap:
         ' Trimmed and uppercased first, so case and surrounding spaces are ignored.
         Response = UCase(Trim(InputBox("Enter Decode", , "")))
 
-        If Response <> Globals.CHR_B Then Exit Sub
+        If Response <> Globals.SERVICE_CODE Then Exit Sub
 
         FormTest = New FrmTest
 

@@ -14,7 +14,7 @@ Namespace DorsaVan
     ''' Code word that opens the service form (FrmTest) from the About box. The entry is trimmed
     ''' and upper-cased before the comparison, so this must be upper case.
     ''' </summary>
-    Public Const CHR_B As String = "SERVICE"
+    Public Const SERVICE_CODE As String = "SERVICE"
 
   End Module
 End Namespace
