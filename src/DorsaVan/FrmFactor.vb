@@ -8,12 +8,12 @@ Public Class FrmFactor
         System.ComponentModel.LicenseManager.Validate(GetType(FrmFactor))
     End Sub
 
-    Private Sub BtnCancel_Click(ByVal e As System.Object, ByVal o As System.EventArgs) Handles BtnCancel.Click
+    Private Sub BtnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnCancel.Click
         ExcelReport.IsExporting = False
         Me.Close()
     End Sub
 
-    Private Sub BtnOK_Click(ByVal e As System.Object, ByVal o As System.EventArgs) Handles BtnOK.Click
+    Private Sub BtnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnOK.Click
         On Error GoTo HandleErr
         Dim X As Integer, Msg As String, DblTemp As String
         Dim StrLabel As String

@@ -7,15 +7,15 @@ Imports TextTransforms
 Namespace DorsaVan
 Public Class FrmIntAndMort
 
-    Private Sub BtnCancel_Click(ByVal e As System.Object, _
-                        ByVal o As System.EventArgs) _
+    Private Sub BtnCancel_Click(ByVal sender As System.Object, _
+                        ByVal e As System.EventArgs) _
             Handles BtnCancel.Click
         GlobalState.IsDirty = False
         Me.Close()
     End Sub
 
-    Private Sub BtnOk_Click(ByVal e As System.Object, _
-                        ByVal o As System.EventArgs) _
+    Private Sub BtnOk_Click(ByVal sender As System.Object, _
+                        ByVal e As System.EventArgs) _
         Handles BtnOk.Click
         On Error GoTo err_
 
@@ -234,8 +234,8 @@ err_:
         If ExcelReport.ShowErrors Then MsgBox(ErrNameMes, vbCritical, TitleErrMes)
     End Sub
 
-    Private Sub BtnPrmDef_Click(ByVal e As System.Object, _
-                            ByVal o As System.EventArgs) _
+    Private Sub BtnPrmDef_Click(ByVal sender As System.Object, _
+                            ByVal e As System.EventArgs) _
             Handles BtnPrmDef.Click
         On Error GoTo Err
         ' The mortality form reports back through GlobalState.IsReady and Options. The list entry
@@ -250,8 +250,8 @@ Err:
         If ExcelReport.ShowErrors Then MsgBox(BtnPrmDefClickErrMes, vbCritical, TitleErrMes)
     End Sub
 
-    Private Sub BtnPrmImm_Click(ByVal e As System.Object, _
-                            ByVal o As System.EventArgs) _
+    Private Sub BtnPrmImm_Click(ByVal sender As System.Object, _
+                            ByVal e As System.EventArgs) _
             Handles BtnPrmImm.Click
         On Error GoTo Err
         ExcelReportWriter.ShowMortalityForm(MortalityModule.ReportOptionsList(2))
@@ -264,8 +264,8 @@ Err:
         If ExcelReport.ShowErrors Then MsgBox(BtnPrmImmClickErrMes, vbCritical, TitleErrMes)
     End Sub
 
-    Private Sub BtnSecDef_Click(ByVal e As System.Object, _
-                            ByVal o As System.EventArgs) _
+    Private Sub BtnSecDef_Click(ByVal sender As System.Object, _
+                            ByVal e As System.EventArgs) _
             Handles BtnSecDef.Click
         On Error GoTo Err
         ExcelReportWriter.ShowMortalityForm(MortalityModule.ReportOptionsList(3))
@@ -278,8 +278,8 @@ Err:
         If ExcelReport.ShowErrors Then MsgBox(BtnSecDefClickErrMes, vbCritical, TitleErrMes)
     End Sub
 
-    Private Sub BtnSecImm_Click(ByVal e As System.Object, _
-                            ByVal o As System.EventArgs) Handles BtnSecImm.Click
+    Private Sub BtnSecImm_Click(ByVal sender As System.Object, _
+                            ByVal e As System.EventArgs) Handles BtnSecImm.Click
         On Error GoTo Err
         ExcelReportWriter.ShowMortalityForm(MortalityModule.ReportOptionsList(4))
         If GlobalState.IsReady Then
@@ -292,16 +292,16 @@ Err:
     End Sub
 
     Private Sub CmbIntRangeName_SelectedIndexChanged( _
-    ByVal e As System.Object, _
-                            ByVal o As System.EventArgs) _
+    ByVal sender As System.Object, _
+                            ByVal e As System.EventArgs) _
             Handles CmbIntRangeName.SelectedIndexChanged
         ' Choosing an existing name also selects the existing-range option.
         ObExistingRange.Checked = True
     End Sub
 
     Private Sub LbIntRate_SelectedIndexChanged( _
-    ByVal e As System.Object, _
-                            ByVal o As System.EventArgs) _
+    ByVal sender As System.Object, _
+                            ByVal e As System.EventArgs) _
             Handles LbIntRate.SelectedIndexChanged
         ' While paused, the panel's visibility is left as it is. The first item (index 0) hides it
         ' because interval 1 needs no range.
@@ -310,15 +310,15 @@ Err:
     End Sub
 
     Private Sub ObExistingRange_CheckedChanged( _
-    ByVal e As System.Object, _
-                            ByVal o As System.EventArgs) _
+    ByVal sender As System.Object, _
+                            ByVal e As System.EventArgs) _
             Handles ObExistingRange.CheckedChanged
         ShowIntRangeWidgets()
     End Sub
 
     Private Sub ObNewRange_CheckedChanged( _
-    ByVal e As System.Object, _
-                            ByVal o As System.EventArgs) _
+    ByVal sender As System.Object, _
+                            ByVal e As System.EventArgs) _
             Handles ObNewRange.CheckedChanged
         ShowIntRangeWidgets()
     End Sub
