@@ -28,8 +28,8 @@ Public Class FrmIntAndMort
 
         Dim i As Integer
         Dim i1 As Integer
-        Dim TCulc As Integer
-        Dim TDecr As Integer
+        Dim QxExtraColumns As Integer
+        Dim RateExtraColumns As Integer
         Dim hasT3 As Boolean
         Dim TableName1 As String
         Dim mortType1 As Integer
@@ -169,7 +169,7 @@ Public Class FrmIntAndMort
         ' at index 3, the total is 8 + 5 + 2 = 15.
         GlobalState.BytesRead = 0
 
-        TCulc = 0
+        QxExtraColumns = 0
 
         hasT3 = False
 
@@ -179,17 +179,17 @@ Public Class FrmIntAndMort
                   And Not MortalityModule.ReportOptionsList(i).ExistingQxRange Then
 
                 hasT3 = True
-                TCulc += 1
+                QxExtraColumns += 1
 
             End If
         Next i
 
         If hasT3 Then GlobalState.BytesRead = 8
 
-        ' TCulc becomes -1 when no such table is loaded.
-        TCulc -= 1
+        ' QxExtraColumns becomes -1 when no such table is loaded.
+        QxExtraColumns -= 1
 
-        TDecr = 0
+        RateExtraColumns = 0
         GlobalState.CachedValue = 0
         ' These defaults stand for interval 1. Other intervals replace them with the range name
         ' and "!C6".
@@ -206,7 +206,7 @@ Public Class FrmIntAndMort
             If GlobalState.Config.ExistRange Then
                 GlobalState.PendingValue = GlobalState.Config.ExistRangeName
             Else
-                TDecr = 1
+                RateExtraColumns = 1
                 GlobalState.PendingValue = GlobalState.Config.NewRangeName
 
                 Select Case GlobalState.Config.IntervalIndex
@@ -222,7 +222,7 @@ Public Class FrmIntAndMort
 
         ' With no type-3 table and a new range, this is Max(-1, 1) = 1. With two such tables and
         ' an existing range, it is Max(1, 0) = 1.
-        GlobalState.BytesWritten = CLng(TextUtilities.Max(TCulc, TDecr))
+        GlobalState.BytesWritten = CLng(TextUtilities.Max(QxExtraColumns, RateExtraColumns))
 
         ' IsDirty is set True only on this path. Cancel sets it False.
         GlobalState.IsDirty = True
