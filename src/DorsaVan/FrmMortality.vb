@@ -216,29 +216,29 @@ ErrHandler:
 
         On Error GoTo ErrHandler
 
-        Dim QxTableName As Boolean
-        Dim NewTableName As Boolean = ObCus.Checked
+        Dim UseExistingRange As Boolean
+        Dim IsCustomTable As Boolean = ObCus.Checked
 
-        QxTableName = ObExistingRange.Checked
+        UseExistingRange = ObExistingRange.Checked
 
-        CmbQxRangeName.Visible = QxTableName
-        TbQxRangeName.Visible = Not QxTableName
-        LblQxRangeName.Visible = Not QxTableName
+        CmbQxRangeName.Visible = UseExistingRange
+        TbQxRangeName.Visible = Not UseExistingRange
+        LblQxRangeName.Visible = Not UseExistingRange
 
         ' In VB, Not binds tighter than And, so the label shows only for a new custom table that
         ' takes a new name.
-        LblNewMortRangeMsg.Visible = Not QxTableName And NewTableName
+        LblNewMortRangeMsg.Visible = Not UseExistingRange And IsCustomTable
         ' Centers the message over the projection frame, which is hidden while it shows. Integer
         ' assignment rounds half to even: with Top 239, Height 290 and a label height of 23, 239 +
         ' 133.5 gives 372.
         LblNewMortRangeMsg.Left = FrameProjQx.Left + (FrameProjQx.Width - LblNewMortRangeMsg.Width) / 2
         LblNewMortRangeMsg.Top = FrameProjQx.Top + (FrameProjQx.Height - LblNewMortRangeMsg.Height) / 2
 
-        FrameProjQx.Visible = Not NewTableName And Not QxTableName
+        FrameProjQx.Visible = Not IsCustomTable And Not UseExistingRange
 
         Dim Msg As String
-        If NewTableName Then
-            If QxTableName Then
+        If IsCustomTable Then
+            If UseExistingRange Then
                 ' The list is filled only while it is empty. Items stay in place when the user
                 ' switches between existing and new names.
                 If CmbQxRangeName.Items.Count <= 0 Then
@@ -258,7 +258,7 @@ ErrHandler:
             Msg = "The name specifies the table on the Tables worksheet to be created."
             LblQxRangeName.Text = Msg
         Else
-            If QxTableName Then
+            If UseExistingRange Then
                 If CmbQxRangeName.Items.Count <= 0 Then
                     If MortalityModule.RateNameCount > 0 Then
                         For i As Integer = 1 To CInt(MortalityModule.RateNameCount)
@@ -277,7 +277,7 @@ ErrHandler:
 
         ' Restores the saved projection type: 0 is static, 1 is generational, and any other value
         ' is two-dimensional. Checking a button fires SetQxProj.
-        If Not NewTableName And Not QxTableName Then
+        If Not IsCustomTable And Not UseExistingRange Then
             If GlobalState.Options.ProjType = 0 Then
                 Me.ObStatic.Checked = True
             ElseIf GlobalState.Options.ProjType = 1 Then
@@ -298,7 +298,7 @@ ErrHandler:
 
     Private Sub SetQx()
 
-        Dim NewTableName As Boolean
+        Dim UseExistingRange As Boolean
 
         On Error GoTo ErrHandler
 
@@ -334,8 +334,8 @@ ErrHandler:
             ' "Existing" is offered only when at least one name exists. Otherwise the new-name
             ' option is forced.
             ObExistingRange.Enabled = (MortalityModule.TableNameCount > 0)
-            NewTableName = MortalityModule.TableNameCount > 0 And GlobalState.Options.ExistingRange
-            If NewTableName Then
+            UseExistingRange = MortalityModule.TableNameCount > 0 And GlobalState.Options.ExistingRange
+            If UseExistingRange Then
                 ' Setting False and then True makes sure CheckedChanged fires even when the option
                 ' was already checked, so SetQxNewRange always runs and shows or hides the name
                 ' controls for the current type.
@@ -348,8 +348,8 @@ ErrHandler:
         Else
             LblSpecifyRange.Text = "Specify the mortality table used to project biometric rates on the Tables worksheet"
             ObExistingRange.Enabled = (MortalityModule.RateNameCount > 0)
-            NewTableName = MortalityModule.RateNameCount > 0 And GlobalState.Options.ExistingQxRange
-            If NewTableName Then
+            UseExistingRange = MortalityModule.RateNameCount > 0 And GlobalState.Options.ExistingQxRange
+            If UseExistingRange Then
                 ObExistingRange.Checked = False
                 ObExistingRange.Checked = True
             Else
