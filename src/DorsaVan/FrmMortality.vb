@@ -35,18 +35,18 @@ Public Class FrmMortality
 
         Dim RangeName As String = ""
         Dim NewName As String = ""
-        Dim ProjType As Integer
+        Dim TableType As Integer
 
         ' Codes 1, 2 and 3 match the values stored in Options.Standard below.
         If ObCus.Checked Then
-            ProjType = 2
+            TableType = 2
         ElseIf ObPrj.Checked Then
-            ProjType = 3
+            TableType = 3
         Else
-            ProjType = 1
+            TableType = 1
         End If
 
-        If ProjType = 1 Then
+        If TableType = 1 Then
             'Standard mortality table
             If CmbStandard.SelectedIndex < 0 Then
                 MsgBox("Select the standard mortality table you want to use.", MsgBoxStyle.Exclamation, "DorsaVan")
@@ -55,7 +55,7 @@ Public Class FrmMortality
         Else
 
             Dim ProjMsg As String
-            If ProjType = 2 Then
+            If TableType = 2 Then
                 ProjMsg = ""
             Else
                 ProjMsg = " used to project biometric rates"
@@ -88,7 +88,7 @@ Public Class FrmMortality
                     End If
                 End If
                 ' The protected-structure check applies only to a new custom table.
-                If ProjType = 2 And ExcelReport.ReportWorkbook.ProtectStructure Then
+                If TableType = 2 And ExcelReport.ReportWorkbook.ProtectStructure Then
                     ProjMsg = "Tables cannot be defined on a protected workbook." &
                        vbLf & "Unprotect the workbook structure so that a single defined range can be created."
                     MsgBox(ProjMsg, MsgBoxStyle.Exclamation, "DorsaVan")
@@ -96,7 +96,7 @@ Public Class FrmMortality
                 End If
 
                 ' Projection details are validated only when a new table name is entered.
-                If ProjType = 3 Then
+                If TableType = 3 Then
                     If Not ObtainMortProj() Then
                         Exit Sub
                     End If
@@ -302,25 +302,25 @@ ErrHandler:
 
         On Error GoTo ErrHandler
 
-        Dim ProjType As Integer
+        Dim TableType As Integer
 
         If ObCus.Checked Then
-            ProjType = 2
+            TableType = 2
         ElseIf ObPrj.Checked Then
-            ProjType = 3
+            TableType = 3
         Else
-            ProjType = 1
+            TableType = 1
         End If
 
-        CmbStandard.Visible = ProjType = 1
-        FrameQxRange.Visible = ProjType = 2 Or ProjType = 3
-        FrameProjQx.Visible = ProjType = 3 And ObNewRange.Checked
-        LblNewMortRangeMsg.Visible = ProjType = 2
+        CmbStandard.Visible = TableType = 1
+        FrameQxRange.Visible = TableType = 2 Or TableType = 3
+        FrameProjQx.Visible = TableType = 3 And ObNewRange.Checked
+        LblNewMortRangeMsg.Visible = TableType = 2
         ' Custom tables and projection blocks list different names, so the existing-name list is
         ' refilled for the type now chosen.
         CmbQxRangeName.Items.Clear()
 
-        If ProjType = 1 Then
+        If TableType = 1 Then
             If CmbStandard.Items.Count <= 0 Then
                 ' Standard tables are Records 1 to RetryCount, added in order, so subtracting 1
                 ' from the found position gives the list index.
@@ -329,7 +329,7 @@ ErrHandler:
                 Next i
             End If
             CmbStandard.SelectedIndex = CurveSheetReader.FindTableIndex(GlobalState.Options.StandardTable) - 1
-        ElseIf ProjType = 2 Then
+        ElseIf TableType = 2 Then
             LblSpecifyRange.Text = "Specify the mortality table to be created on the Tables worksheet"
             ' "Existing" is offered only when at least one name exists. Otherwise the new-name
             ' option is forced.
