@@ -472,7 +472,7 @@ ErrHandler:
         'Set base
         Dim UseMortTable As Boolean = ObStandardBase.Checked
         Dim ListCtrl, RangeCtrl As ComboBox
-        Dim Lo, Hi, i, NRef As Integer
+        Dim i, NRef As Integer
 
         ListCtrl = CmbBaseTable
         RangeCtrl = CmbBaseRange
@@ -494,9 +494,7 @@ ErrHandler:
             ' With no names, the range list stays empty and ObtainMortProj reports the missing
             ' selection.
             If MortalityModule.TableNameCount <= 0 Then Exit Sub
-            Lo = 1
-            Hi = CInt(MortalityModule.TableNameCount)
-            For i = Lo To Hi
+            For i = 1 To CInt(MortalityModule.TableNameCount)
                 RangeCtrl.Items.Add(MortalityModule.TableNames(i))
             Next i
             RangeCtrl.SelectedIndex = MortalityModule.FindTableNameIndex(GlobalState.Options.BaseRange) - 1
@@ -519,7 +517,7 @@ ErrHandler:
         ' This is true for static and generational types, and false for two-dimensional ones.
         Dim Improvement As Boolean = ObStatic.Checked Or ObGenerational.Checked
         Dim ListCtrl, RangeCtrl As ComboBox
-        Dim Lo, Hi, i, NRef As Integer
+        Dim i, NRef As Integer
 
         ListCtrl = CmbScaleTable
         RangeCtrl = CmbScaleRange
@@ -561,9 +559,7 @@ ErrHandler:
                 If MortalityModule.ScaleNameCount <= 0 Then Exit Sub
                 NRef = CInt(MortalityModule.ScaleNameCount)
             End If
-            Lo = 1
-            Hi = NRef
-            For i = Lo To Hi
+            For i = 1 To NRef
                 If Improvement Then
                     RangeCtrl.Items.Add(MortalityModule.TableNames(i))
                 Else
