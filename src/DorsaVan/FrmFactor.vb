@@ -15,7 +15,7 @@ Public Class FrmFactor
 
     Private Sub BtnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnOK.Click
         On Error GoTo HandleErr
-        Dim X As Integer, Msg As String, DblTemp As String
+        Dim X As Integer, Msg As String, EntryText As String
         Dim StrLabel As String
 
         Dim NeedSecMort As Boolean = (ExcelReport.ColumnCount = 2 Or ExcelReport.ColumnCount = 3)
@@ -39,36 +39,36 @@ Public Class FrmFactor
         End If
 
         ' Interest Rate
-        DblTemp = Trim(TbIntRate.Text)
-        If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
+        EntryText = Trim(TbIntRate.Text)
+        If Len(EntryText) <= 0 Or Not IsNumeric(EntryText) Then
             Msg = Msg & "You must specify an interest rate..." & vbCrLf
         Else
             ' The rate is typed as a percentage and stored as a fraction, so 5 becomes 0.05.
-            ExcelReport.Layout.Rate = (CDbl(DblTemp)) / 100
+            ExcelReport.Layout.Rate = (CDbl(EntryText)) / 100
         End If
 
         ' Ages
         If ExcelReport.ColumnCount <> 6 And ExcelReport.ColumnCount <> 7 Then
-            DblTemp = Trim(TbPrmAge.Text)
-            If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
+            EntryText = Trim(TbPrmAge.Text)
+            If Len(EntryText) <= 0 Or Not IsNumeric(EntryText) Then
                 Msg = Msg & "Select a primary age" & StrLabel & vbCrLf
             Else
-                ExcelReport.Layout.Age = CSng(DblTemp)
+                ExcelReport.Layout.Age = CSng(EntryText)
             End If
         End If
 
         If NeedSecAge Then
-            DblTemp = Trim(TbSecAge.Text)
-            If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
+            EntryText = Trim(TbSecAge.Text)
+            If Len(EntryText) <= 0 Or Not IsNumeric(EntryText) Then
                 Msg = Msg & "Select a secondary age..." & vbCrLf
             Else
-                ExcelReport.Layout.JointAge = CSng(DblTemp)
+                ExcelReport.Layout.JointAge = CSng(EntryText)
             End If
         End If
 
         If ExcelReport.ColumnCount <> 1 And ExcelReport.ColumnCount <> 6 And ExcelReport.ColumnCount <> 7 Then
-            DblTemp = Trim(TbToAge.Text)
-            If Len(DblTemp) <= 0 Or Not IsNumeric(DblTemp) Then
+            EntryText = Trim(TbToAge.Text)
+            If Len(EntryText) <= 0 Or Not IsNumeric(EntryText) Then
                 If NeedSecMort Then
                     Msg = Msg & "Select a primary age to end valuation data..." & vbCrLf
                 Else
@@ -77,7 +77,7 @@ Public Class FrmFactor
             Else
                 ' The end age goes to Term when a secondary mortality is needed, otherwise to
                 ' StartYear.
-                If NeedSecMort Then ExcelReport.Layout.Term = CSng(DblTemp) Else ExcelReport.Layout.StartYear = CSng(DblTemp)
+                If NeedSecMort Then ExcelReport.Layout.Term = CSng(EntryText) Else ExcelReport.Layout.StartYear = CSng(EntryText)
             End If
         End If
 
