@@ -63,10 +63,9 @@ Partial Public Class AddinModule
 		Dim objApp = ExcelApp.Application
 		
 		'	Get WorkBook
-		Dim objBook As Excel.Workbook = WorkBook
 		' Shared side effect. The About, Qx table and scale table handlers read this flag without
 		' calling this function, so there it keeps the value from the last call made here.
-		MortalityModule.IsInitialized = ( Not objBook Is Nothing)
+		MortalityModule.IsInitialized = ( Not WorkBook Is Nothing)
 
 		'	make sure workbook is available
 		If ( MortalityModule.IsInitialized ) Then
