@@ -20,14 +20,14 @@ Public Class ExportAboutAdminTests
 
     ''' <summary>The data rows of a shipped table (the copy beside the assembly, where the loader reads it).</summary>
     Private Shared Function Shipped(ByVal file As String) As List(Of Double())
-        Return IO.File.ReadAllLines(Path.Combine(GlobalState.UserName, "Tables", file)) _
+        Return IO.File.ReadAllLines(Path.Combine(GlobalState.InstallFolder, "Tables", file)) _
             .Where(Function(l) l.Length > 0 AndAlso Char.IsDigit(l(0))) _
             .Select(Function(l) l.Split(","c).Select(Function(s) Double.Parse(s, CultureInfo.InvariantCulture)).ToArray()).ToList()
     End Function
 
     ''' <summary>File name, Kind and Name of each shipped table, in file-name order.</summary>
     Private Shared Function ShippedFiles() As List(Of String())
-        Return Directory.GetFiles(Path.Combine(GlobalState.UserName, "Tables"), "*.csv").OrderBy(Function(f) f, StringComparer.OrdinalIgnoreCase) _
+        Return Directory.GetFiles(Path.Combine(GlobalState.InstallFolder, "Tables"), "*.csv").OrderBy(Function(f) f, StringComparer.OrdinalIgnoreCase) _
             .Select(Function(f) {Path.GetFileName(f)}.Concat(IO.File.ReadAllLines(f).Where(Function(l) Not l.StartsWith("#") AndAlso l.Contains(",")) _
             .Take(2).Select(Function(l) l.Split(","c)(1).Trim())).ToArray()).ToList()
     End Function
@@ -75,7 +75,7 @@ Public Class ExportAboutAdminTests
 
     ''' <summary>Points the loader at a copy of the shipped tables plus the given files; reloads the shipped ones after.</summary>
     Private Shared Sub WithTables(ByVal extra As Dictionary(Of String, String), ByVal stepToRun As Action)
-        Dim installed As String = GlobalState.UserName
+        Dim installed As String = GlobalState.InstallFolder
         Dim temp As String = Path.Combine(Path.GetTempPath(), "dv" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Path.Combine(temp, "Tables"))
         For Each f As String In Directory.GetFiles(Path.Combine(installed, "Tables"))
@@ -84,11 +84,11 @@ Public Class ExportAboutAdminTests
         For Each kv In extra
             IO.File.WriteAllText(Path.Combine(temp, "Tables", kv.Key), kv.Value)
         Next
-        GlobalState.UserName = temp
+        GlobalState.InstallFolder = temp
         Try
             stepToRun()
         Finally
-            GlobalState.UserName = installed
+            GlobalState.InstallFolder = installed
             ReportModule.LoadDataFiles(False)
             Directory.Delete(temp, True)
         End Try
@@ -175,7 +175,7 @@ Public Class ExportAboutAdminTests
         Assert.Equal(books + 1, Session.ExcelApp.Workbooks.Count)
         Dim ws = CType(Session.ExcelApp.ActiveWorkbook.Worksheets(1), Excel.Worksheet)
         ' From row 5: #, name, description, ages, source without ".csv"; then, after a blank row, the data files.
-        For i As Integer = 1 To GlobalState.RetryCount
+        For i As Integer = 1 To GlobalState.RecordCount
             Dim row As Integer = 4 + i
             With GlobalState.Records(i)
                 Assert.Equal(New Object() {CDbl(i), .Name, .Description, CDbl(.MinAge), CDbl(.MaxAge), Path.GetFileNameWithoutExtension(.Source)},
@@ -183,7 +183,7 @@ Public Class ExportAboutAdminTests
             End With
         Next
         Assert.Equal(ShippedFiles().Select(Function(t) CObj(t(0))),
-                     Enumerable.Range(1, ExcelReport.StartRow).Select(Function(i) Cell(ws, 5 + GlobalState.RetryCount + i, 2)))
+                     Enumerable.Range(1, ExcelReport.StartRow).Select(Function(i) Cell(ws, 5 + GlobalState.RecordCount + i, 2)))
     End Sub
 
     <Fact>
@@ -259,7 +259,7 @@ Public Class ExportAboutAdminTests
         Assert.Equal({GlobalState.Token}.Concat(Enumerable.Range(1, 15).Select(Function(i) "Qx" & i.ToString("00") & ": " & GlobalState.Lines(i))), shown)
         Assert.Equal(books + 1, Session.ExcelApp.Workbooks.Count)
         Dim ws = CType(Session.ExcelApp.ActiveWorkbook.Worksheets(1), Excel.Worksheet)
-        Assert.Equal({GlobalState.LastError, GlobalState.Token}, {Cell(ws, 1, 1), Cell(ws, 7, 1)})
+        Assert.Equal({GlobalState.ProgramTitle, GlobalState.Token}, {Cell(ws, 1, 1), Cell(ws, 7, 1)})
         Assert.Equal(GlobalState.Lines.Skip(1), Enumerable.Range(9, 15).Select(Function(r) CStr("" & Cell(ws, r, 2))))
         Assert.Matches("^\d{1,8}$", CStr(Cell(ws, 27, 1)))
         Assert.True(ws.ProtectContents)
@@ -275,24 +275,24 @@ Public Class ExportAboutAdminTests
     <Fact>
     Public Sub ResetAsksThenReinitialisesAndReloadsTheTables()
         NewBook()
-        Dim loaded As Integer = GlobalState.RetryCount
+        Dim loaded As Integer = GlobalState.RecordCount
         Dim afterCancel As Integer = -1
         ExcelReport.ShowErrors = True
-        GlobalState.RetryCount = 0
+        GlobalState.RecordCount = 0
         Try
             Dim messages = Admin(
                 New Action(Of Form)(Sub(f)
                           CType(f, FrmTest).BtnReset.PerformClick()
-                          afterCancel = GlobalState.RetryCount
+                          afterCancel = GlobalState.RecordCount
                           CType(f, FrmTest).BtnReset.PerformClick()
                       End Sub), Reply(DialogResult.Cancel), Reply(DialogResult.OK))
             Assert.Equal(0, afterCancel)
-            Assert.Equal(Enumerable.Repeat(GlobalState.LastError & "|" & ReportModule.SERVICE_MESSAGES_ARRAY(3), 2), messages)
+            Assert.Equal(Enumerable.Repeat(GlobalState.ProgramTitle & "|" & ReportModule.SERVICE_MESSAGES_ARRAY(3), 2), messages)
             Assert.False(ExcelReport.ShowErrors)
-            Assert.Equal(loaded, GlobalState.RetryCount)
+            Assert.Equal(loaded, GlobalState.RecordCount)
         Finally
             ExcelReport.ShowErrors = False
-            If GlobalState.RetryCount = 0 Then ReportModule.LoadDataFiles(False)
+            If GlobalState.RecordCount = 0 Then ReportModule.LoadDataFiles(False)
         End Try
     End Sub
 
@@ -358,7 +358,7 @@ Public Class ExportAboutAdminTests
     Public Sub HelpTellsTheGuideIsMissing()
         NewBook()
         ' The file name is a hidden string: the guide looked for is <install folder>34234.
-        Assert.False(IO.File.Exists(GlobalState.UserName & "34234"))
+        Assert.False(IO.File.Exists(GlobalState.InstallFolder & "34234"))
         Assert.Equal({"1182|34264"}, Answer(Sub() Run("click XlaHelp"), Dismiss))
     End Sub
 
@@ -376,7 +376,7 @@ Public Class ExportAboutAdminTests
         NewBook()
         Dim files = ShippedFiles()
         Assert.Equal({Count("qx"), Count("scale"), Count("scale2d")},
-                     {GlobalState.RetryCount, MortalityModule.PrimaryHeaderCount, MortalityModule.SecondaryHeaderCount})
+                     {GlobalState.RecordCount, MortalityModule.PrimaryHeaderCount, MortalityModule.SecondaryHeaderCount})
         For Each t As String() In files
             Dim name As String = LCase(t(2))
             Dim found As GlobalState.ProfileRecord
@@ -405,7 +405,7 @@ Public Class ExportAboutAdminTests
             Sub()
                 Dim messages = Answer(Sub() ReportModule.LoadDataFiles(True), Dismiss)
                 Assert.EndsWith("Skipped:" & vbCrLf & "DV00BAD.csv", messages(0))
-                Assert.Equal(expected, {GlobalState.RetryCount, MortalityModule.PrimaryHeaderCount, MortalityModule.SecondaryHeaderCount, ExcelReport.StartRow})
+                Assert.Equal(expected, {GlobalState.RecordCount, MortalityModule.PrimaryHeaderCount, MortalityModule.SecondaryHeaderCount, ExcelReport.StartRow})
                 Assert.Equal(0, CurveSheetReader.FindTableIndex("BAD"))
             End Sub)
     End Sub

@@ -270,7 +270,7 @@ Public Class InterestTemplateTests
         Assert.Equal("C6=keep;E3=keep", String.Join(";", {"C6", "E3"}.Select(Function(a) a & "=" & Text(ws.Range(a).Value))))
         Assert.Null(ws.Range("D5").Value)
         Assert.Equal("General", CStr(ws.Range("D5").NumberFormat))
-        Assert.Equal("3 3", GlobalState.ElapsedTicks & " " & GlobalState.Deadline)
+        Assert.Equal("3 3", GlobalState.AnchorRow & " " & GlobalState.AnchorColumn)
         Assert.False(ExcelReportWriter.ValidateAndClearRange(ws.Range("C3"), 0, 2))
     End Sub
 
@@ -280,22 +280,22 @@ Public Class InterestTemplateTests
     <Fact>
     Public Sub BuildNoteTextPutsNamesForRangesAndReferencesForCells()
         Dim savedOptions() As GlobalState.ReportOptions = CType(MortalityModule.ReportOptionsList.Clone(), GlobalState.ReportOptions())
-        Dim savedCode As Object = GlobalState.CachedValue
-        Dim savedRate As Object = GlobalState.PendingValue
+        Dim savedCode As Object = GlobalState.InterestKind
+        Dim savedRate As Object = GlobalState.InterestArgument
         Try
             MortalityModule.ReportOptionsList(1) = New GlobalState.ReportOptions With {.Standard = 3, .ExistingQxRange = True, .QxRangeName = "ProjA"}
             MortalityModule.ReportOptionsList(3) = New GlobalState.ReportOptions With {.Standard = 1, .StandardTable = "DV24M"}
             MortalityModule.ReportOptionsList(2) = New GlobalState.ReportOptions With {.Standard = 2, .NewRangeName = "QxN"}
             MortalityModule.ReportOptionsList(4) = New GlobalState.ReportOptions With {.Standard = 3, .NewQxRangeName = "ProjN"}
-            GlobalState.CachedValue = 2
-            GlobalState.PendingValue = "IntS"
+            GlobalState.InterestKind = 2
+            GlobalState.InterestArgument = "IntS"
             Assert.Equal("=F(ProjA,R[-4]C,QxN,IntS,ProjN)", ExcelReportWriter.BuildNoteText("F", 5, 4, 1, 2, 3, 5))
-            GlobalState.CachedValue = 0
+            GlobalState.InterestKind = 0
             Assert.Equal("=F(ProjA,R[-4]C,QxN,R[-2]C,ProjN)", ExcelReportWriter.BuildNoteText("F", 5, 4, 1, 2, 3, 5))
         Finally
             MortalityModule.ReportOptionsList = savedOptions
-            GlobalState.CachedValue = savedCode
-            GlobalState.PendingValue = savedRate
+            GlobalState.InterestKind = savedCode
+            GlobalState.InterestArgument = savedRate
         End Try
     End Sub
 

@@ -7,7 +7,7 @@ Public Class StartTests
     Public Sub HostLoadsBothAddinsAndTheTables()
         Assert.NotNull(Session.AddinModule)
         Assert.NotNull(Session.Functions)
-        Assert.True(GlobalState.RetryCount > 0)
+        Assert.True(GlobalState.RecordCount > 0)
     End Sub
 
     <Fact>

@@ -71,7 +71,7 @@ Namespace ActuarialWorkbook
 
     ''' <summary>
     ''' Height of the area that ValidateAndClearRange last cleared. Its top-left cell is at
-    ''' GlobalState.ElapsedTicks and GlobalState.Deadline. BuildReportSheet writes blocks only into
+    ''' GlobalState.AnchorRow and GlobalState.AnchorColumn. BuildReportSheet writes blocks only into
     ''' rows of that area, so a template that cleared no block rows never gets a block left over
     ''' from an earlier run.
     ''' </summary>
@@ -199,7 +199,7 @@ ErrorHandler:
     ''' Tells the user that the standard tables or scales are missing, after
     ''' MortalityModule.HasInvalidParameters returned True.
     ''' </summary>
-    Public Sub ShowAboutMessage()
+    Public Sub ShowNotLoadedMessage()
       MsgBox(NotLoadedText, MsgBoxStyle.Exclamation, StringTable.GetString(1182))
     End Sub
 
@@ -238,7 +238,7 @@ ErrorHandler:
     ''' Checks the rowCount by columnCount area whose top-left cell is anchor, and clears it. False,
     ''' with nothing changed, when the area has no rows, runs past the sheet's last row or
     ''' column, or holds data the user does not want overwritten. On True the area is empty and
-    ''' unformatted, and GlobalState.ElapsedTicks and Deadline hold anchor's row and column, which
+    ''' unformatted, and GlobalState.AnchorRow and AnchorColumn hold anchor's row and column, which
     ''' BuildCalculationSheet uses for its absolute references.
     ''' </summary>
     Public Function ValidateAndClearRange(ByVal anchor As Excel.Range, ByVal rowCount As Long, ByVal columnCount As Long) As Boolean
@@ -263,8 +263,8 @@ ErrorHandler:
 
       ' Contents and formats both go; the callers apply their own formats and borders.
       area.Clear()
-      GlobalState.ElapsedTicks = anchor.Row
-      GlobalState.Deadline = anchor.Column
+      GlobalState.AnchorRow = anchor.Row
+      GlobalState.AnchorColumn = anchor.Column
       ClearedRows = rowCount
       Return True
 ErrorHandler:
@@ -301,7 +301,7 @@ ErrorHandler:
     ''' relative R1C1 references: value row k becomes R[k - argCount - 1]C. Two kinds of value cell
     ''' hold a name instead of the argument itself, and the function needs the named Range there, so
     ''' the name goes into the formula: the interest range at interestRow when
-    ''' GlobalState.CachedValue is not 0, and the custom table or projection block (Standard 2 or 3)
+    ''' GlobalState.InterestKind is not 0, and the custom table or projection block (Standard 2 or 3)
     ''' of ReportOptionsList(1), (3), (2) and (4) at prmDefRow, secDefRow, prmImmRow and secImmRow. A
     ''' row of 0 means the template has no such argument.
     ''' </summary>
@@ -312,7 +312,7 @@ ErrorHandler:
       Dim row As Long
       For row = 1 To argCount
         argument = "R[" & CStr(row - argCount - 1) & "]C"
-        If row = interestRow And GlobalState.CachedValue <> 0 Then argument = CStr(GlobalState.PendingValue)
+        If row = interestRow And GlobalState.InterestKind <> 0 Then argument = CStr(GlobalState.InterestArgument)
         If row = prmDefRow Then argument = TableArgument(MortalityModule.ReportOptionsList(1), argument)
         If row = secDefRow Then argument = TableArgument(MortalityModule.ReportOptionsList(3), argument)
         If row = prmImmRow Then argument = TableArgument(MortalityModule.ReportOptionsList(2), argument)
@@ -410,10 +410,10 @@ ErrorHandler:
 
     ''' <summary>
     ''' Fills in the template around the labels and values already written at anchor. Row 0 gets
-    ''' sheetTitle (bold) unless it is "". Rows 1 to StartTicks hold the labels (column 0) and values
-    ''' (column 1): they get borders, and the values the input format. noteText, unless "", is the
-    ''' formula of the result cell, at row StartTicks + 1 in column 1. Row StartTicks + 2 stays
-    ''' empty, and the blocks follow from row StartTicks + 3, each after one empty row:
+    ''' sheetTitle (bold) unless it is "". Rows 1 to LabelRowCount hold the labels (column 0) and
+    ''' values (column 1): they get borders, and the values the input format. noteText, unless "", is the
+    ''' formula of the result cell, at row LabelRowCount + 1 in column 1. Row LabelRowCount + 2 stays
+    ''' empty, and the blocks follow from row LabelRowCount + 3, each after one empty row:
     ''' - the new projection blocks of the entries this report uses (MortalityModule.WriteOutputColumn),
     '''   side by side right of their row labels, 7 rows;
     ''' - a new interest range when Config.IntervalIndex is not 1 and Config.ExistRange is False: its
@@ -425,7 +425,7 @@ ErrorHandler:
     ''' </summary>
     Public Sub BuildReportSheet(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range, ByVal sheetTitle As String, ByVal noteText As String)
       On Error GoTo ErrorHandler
-      Dim labelRows As Long = GlobalState.StartTicks
+      Dim labelRows As Long = GlobalState.LabelRowCount
       Dim lastRow As Long = 0
       Dim lastColumn As Long = 1
       Dim i As Integer
@@ -449,7 +449,7 @@ ErrorHandler:
       End If
 
       Dim freeRows As Long = 0
-      If GlobalState.ElapsedTicks = anchor.Row And GlobalState.Deadline = anchor.Column Then freeRows = ClearedRows - (labelRows + 2)
+      If GlobalState.AnchorRow = anchor.Row And GlobalState.AnchorColumn = anchor.Column Then freeRows = ClearedRows - (labelRows + 2)
       Dim blockRow As Long = labelRows + 3
 
       Dim hasNewProjection As Boolean = False

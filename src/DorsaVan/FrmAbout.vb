@@ -45,7 +45,7 @@ Partial Public Class FrmAbout
         ' About closes as well.
         GlobalState.IsCancelled = True
         GlobalState.IsVerbose = False
-        ExcelReport.EndRow = 1
+        ExcelReport.ListMode = 1
 
         StdMortForm = New FrmStdMortality
         With StdMortForm
@@ -101,7 +101,7 @@ ErrorTrap:
         FormTest = New FrmTest
 
         With FormTest
-            .Text = GlobalState.LastError
+            .Text = GlobalState.ProgramTitle
             .LblTelneren.Text = "ADMIN"
             .ShowDialog()
             .Dispose()

@@ -18,8 +18,8 @@ Public Class FrmFactor
         Dim X As Integer, Msg As String, EntryText As String
         Dim StrLabel As String
 
-        Dim NeedSecMort As Boolean = (ExcelReport.ColumnCount = 2 Or ExcelReport.ColumnCount = 3)
-        Dim NeedSecAge As Boolean = (ExcelReport.ColumnCount = 3 Or ExcelReport.ColumnCount = 5)
+        Dim NeedSecMort As Boolean = (ExcelReport.FactorFormMode = 2 Or ExcelReport.FactorFormMode = 3)
+        Dim NeedSecAge As Boolean = (ExcelReport.FactorFormMode = 3 Or ExcelReport.FactorFormMode = 5)
 
         Msg = ""
         StrLabel = IIf(NeedSecAge, "from", "end valuation data")
@@ -48,7 +48,7 @@ Public Class FrmFactor
         End If
 
         ' Ages
-        If ExcelReport.ColumnCount <> 6 And ExcelReport.ColumnCount <> 7 Then
+        If ExcelReport.FactorFormMode <> 6 And ExcelReport.FactorFormMode <> 7 Then
             EntryText = Trim(TbPrmAge.Text)
             If Len(EntryText) <= 0 Or Not IsNumeric(EntryText) Then
                 Msg = Msg & "Select a primary age" & StrLabel & vbCrLf
@@ -66,7 +66,7 @@ Public Class FrmFactor
             End If
         End If
 
-        If ExcelReport.ColumnCount <> 1 And ExcelReport.ColumnCount <> 6 And ExcelReport.ColumnCount <> 7 Then
+        If ExcelReport.FactorFormMode <> 1 And ExcelReport.FactorFormMode <> 6 And ExcelReport.FactorFormMode <> 7 Then
             EntryText = Trim(TbToAge.Text)
             If Len(EntryText) <= 0 Or Not IsNumeric(EntryText) Then
                 If NeedSecMort Then

@@ -164,10 +164,10 @@ Public Class FrmIntAndMort
             Next i
         End If
 
-        ' BytesRead is 8 when any loaded type-3 option has ExistingQxRange False. A new range then adds
-        ' 4, 5 or 3, plus 2, for index 2, 3 or 4. For example, with such a table and a new range
+        ' ExtraRowCount is 8 when any loaded type-3 option has ExistingQxRange False. A new range
+        ' then adds 4, 5 or 3, plus 2, for index 2, 3 or 4. For example, with such a table and a new range
         ' at index 3, the total is 8 + 5 + 2 = 15.
-        GlobalState.BytesRead = 0
+        GlobalState.ExtraRowCount = 0
 
         QxExtraColumns = 0
 
@@ -184,45 +184,45 @@ Public Class FrmIntAndMort
             End If
         Next i
 
-        If hasT3 Then GlobalState.BytesRead = 8
+        If hasT3 Then GlobalState.ExtraRowCount = 8
 
         ' QxExtraColumns becomes -1 when no such table is loaded.
         QxExtraColumns -= 1
 
         RateExtraColumns = 0
-        GlobalState.CachedValue = 0
+        GlobalState.InterestKind = 0
         ' These defaults stand for interval 1. Other intervals replace them with the range name
         ' and "!C6".
-        GlobalState.PendingValue = 0.045
-        GlobalState.BasePath = "!C2"
+        GlobalState.InterestArgument = 0.045
+        GlobalState.InterestFormat = "!C2"
 
         If GlobalState.Config.IntervalIndex <> 1 Then
-            GlobalState.CachedValue = 1
+            GlobalState.InterestKind = 1
 
-            ' CachedValue is 1 for index 2 or 3 and 2 for index 4.
-            If GlobalState.Config.IntervalIndex = 4 Then GlobalState.CachedValue = 2
+            ' InterestKind is 1 for index 2 or 3 and 2 for index 4.
+            If GlobalState.Config.IntervalIndex = 4 Then GlobalState.InterestKind = 2
 
-            GlobalState.BasePath = "!C6"
+            GlobalState.InterestFormat = "!C6"
             If GlobalState.Config.ExistRange Then
-                GlobalState.PendingValue = GlobalState.Config.ExistRangeName
+                GlobalState.InterestArgument = GlobalState.Config.ExistRangeName
             Else
                 RateExtraColumns = 1
-                GlobalState.PendingValue = GlobalState.Config.NewRangeName
+                GlobalState.InterestArgument = GlobalState.Config.NewRangeName
 
                 Select Case GlobalState.Config.IntervalIndex
                     Case 2
-                        GlobalState.BytesRead = GlobalState.BytesRead + 4 + 2
+                        GlobalState.ExtraRowCount = GlobalState.ExtraRowCount + 4 + 2
                     Case 3
-                        GlobalState.BytesRead = GlobalState.BytesRead + 5 + 2
+                        GlobalState.ExtraRowCount = GlobalState.ExtraRowCount + 5 + 2
                     Case 4
-                        GlobalState.BytesRead = GlobalState.BytesRead + 3 + 2
+                        GlobalState.ExtraRowCount = GlobalState.ExtraRowCount + 3 + 2
                 End Select
             End If
         End If
 
         ' With no type-3 table and a new range, this is Max(-1, 1) = 1. With two such tables and
         ' an existing range, it is Max(1, 0) = 1.
-        GlobalState.BytesWritten = CLng(TextUtilities.Max(QxExtraColumns, RateExtraColumns))
+        GlobalState.ExtraColumnCount = CLng(TextUtilities.Max(QxExtraColumns, RateExtraColumns))
 
         ' IsDirty is set True only on this path. Cancel sets it False.
         GlobalState.IsDirty = True

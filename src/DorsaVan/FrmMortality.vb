@@ -122,17 +122,17 @@ Public Class FrmMortality
             GlobalState.Options.QxRangeName = RangeName
             GlobalState.Options.NewQxRangeName = NewName
             ' These fields are read back from MortalityModule as ObtainMortProj last set them.
-            GlobalState.Options.ProjType = MortalityModule.SelectedIndex
+            GlobalState.Options.ProjType = MortalityModule.ProjType
             GlobalState.Options.BaseStandard = ObStandardBase.Checked
             GlobalState.Options.BaseTable = MortalityModule.BaseTableName
-            GlobalState.Options.BaseRange = MortalityModule.SecondarySheetName
+            GlobalState.Options.BaseRange = MortalityModule.BaseRange
             ' Only one group of scale fields is filled, and the other is reset to empty. This
             ' keeps values left over from the other projection type out of the stored options.
             ' Index 2 is two-dimensional.
-            If MortalityModule.SelectedIndex = 2 Then
+            If MortalityModule.ProjType = 2 Then
                 GlobalState.Options.ScaleStandard = ObStandardScale.Checked
-                GlobalState.Options.ScaleTable = MortalityModule.RangeTitle
-                GlobalState.Options.ScaleRange = MortalityModule.OutputSheetName
+                GlobalState.Options.ScaleTable = MortalityModule.ScaleTable
+                GlobalState.Options.ScaleRange = MortalityModule.ScaleRange
 
                 GlobalState.Options.MaleProj = False
                 GlobalState.Options.MaleProjTable = ""
@@ -145,13 +145,13 @@ Public Class FrmMortality
                 GlobalState.Options.ScaleRange = ""
 
                 GlobalState.Options.MaleProj = ObStandardScale.Checked
-                GlobalState.Options.MaleProjTable = MortalityModule.RangeTitle
-                GlobalState.Options.MaleProjRange = MortalityModule.OutputSheetName
+                GlobalState.Options.MaleProjTable = MortalityModule.ScaleTable
+                GlobalState.Options.MaleProjRange = MortalityModule.ScaleRange
             End If
             ' Years and rounding were range-checked in ObtainMortProj. Round holds 3 to 13.
-            GlobalState.Options.BaseYear = MortalityModule.SelectedColumnIndex
-            GlobalState.Options.ProjYear = MortalityModule.SelectedRowIndex
-            GlobalState.Options.Round = MortalityModule.ReportIndex
+            GlobalState.Options.BaseYear = MortalityModule.BaseYear
+            GlobalState.Options.ProjYear = MortalityModule.ProjYear
+            GlobalState.Options.Round = MortalityModule.Round
         End If
         GlobalState.IsReady = True
         Me.Close()
@@ -322,9 +322,9 @@ ErrHandler:
 
         If TableType = 1 Then
             If CmbStandard.Items.Count <= 0 Then
-                ' Standard tables are Records 1 to RetryCount, added in order, so subtracting 1
+                ' Standard tables are Records 1 to RecordCount, added in order, so subtracting 1
                 ' from the found position gives the list index.
-                For i As Integer = 1 To GlobalState.RetryCount
+                For i As Integer = 1 To GlobalState.RecordCount
                     CmbStandard.Items.Add(GlobalState.Records(i).Name)
                 Next i
             End If
@@ -373,7 +373,7 @@ ErrHandler:
 
         Dim ProjType As Integer
 
-        ' Values 0, 1 and 2 match Options.ProjType and MortalityModule.SelectedIndex.
+        ' Values 0, 1 and 2 match Options.ProjType and MortalityModule.ProjType.
         If ObStatic.Checked Then
             ProjType = 0
         ElseIf ObGenerational.Checked Then
@@ -481,12 +481,12 @@ ErrHandler:
 
         If UseMortTable Then
             If ListCtrl.Items.Count <= 0 Then
-                NRef = GlobalState.RetryCount
+                NRef = GlobalState.RecordCount
                 For i = 1 To NRef
                     ListCtrl.Items.Add(GlobalState.Records(i).Name)
                 Next i
                 ' A selection is made only when the list has entries.
-                If GlobalState.RetryCount > 0 Then
+                If GlobalState.RecordCount > 0 Then
                     ListCtrl.SelectedIndex = CurveSheetReader.FindTableIndex(GlobalState.Options.BaseTable) - 1
                 End If
             End If
@@ -596,23 +596,23 @@ ErrHandler:
 
         'Obtain specification for mortality projection
 
-        MortalityModule.SelectedIndex = -1
+        MortalityModule.ProjType = -1
         MortalityModule.BaseTableName = ""
-        MortalityModule.SecondarySheetName = ""
+        MortalityModule.BaseRange = ""
 
-        MortalityModule.RangeTitle = ""
-        MortalityModule.OutputSheetName = ""
-        MortalityModule.SelectedColumnIndex = 0
+        MortalityModule.ScaleTable = ""
+        MortalityModule.ScaleRange = ""
+        MortalityModule.BaseYear = 0
 
-        MortalityModule.SelectedRowIndex = 0
-        MortalityModule.ReportIndex = 0
+        MortalityModule.ProjYear = 0
+        MortalityModule.Round = 0
 
         If ObStatic.Checked Then
-            MortalityModule.SelectedIndex = 0
+            MortalityModule.ProjType = 0
         ElseIf ObGenerational.Checked Then
-            MortalityModule.SelectedIndex = 1
+            MortalityModule.ProjType = 1
         ElseIf Ob2Dimensional.Checked Then
-            MortalityModule.SelectedIndex = 2
+            MortalityModule.ProjType = 2
         Else
             AppendMsg(Msg, "Select the projection type.")
         End If
@@ -631,7 +631,7 @@ ErrHandler:
             If i <= 0 Then
                 AppendMsg(Msg, "Select the base mortality table (range).")
             Else
-                MortalityModule.SecondarySheetName = CmbBaseRange.SelectedItem
+                MortalityModule.BaseRange = CmbBaseRange.SelectedItem
             End If
         End If
 
@@ -640,14 +640,14 @@ ErrHandler:
             If i <= 0 Then
                 AppendMsg(Msg, "Select the mortality improvement scale.")
             Else
-                MortalityModule.RangeTitle = CmbScaleTable.SelectedItem
+                MortalityModule.ScaleTable = CmbScaleTable.SelectedItem
             End If
         Else
             i = CmbScaleRange.SelectedIndex + 1
             If i <= 0 Then
                 AppendMsg(Msg, "Select the mortality improvement scale (range).")
             Else
-                MortalityModule.OutputSheetName = CmbScaleRange.SelectedItem
+                MortalityModule.ScaleRange = CmbScaleRange.SelectedItem
             End If
         End If
 
@@ -657,8 +657,8 @@ ErrHandler:
         ' conversion error. An out-of-range year is still stored, but it adds a message, so the
         ' result is False.
         If MortalityModule.IsWholeNumber(Yr) Then
-            MortalityModule.SelectedColumnIndex = CInt(Yr)
-            If MortalityModule.SelectedColumnIndex < 1900 Or MortalityModule.SelectedColumnIndex > 2300 Then
+            MortalityModule.BaseYear = CInt(Yr)
+            If MortalityModule.BaseYear < 1900 Or MortalityModule.BaseYear > 2300 Then
                 Call AppendMsg(Msg, "The base year must range from " & CStr(1900) & " to " & CStr(2300) & ".")
             End If
         Else
@@ -667,8 +667,8 @@ ErrHandler:
 
         Yr = TbProjYear.Text
         If MortalityModule.IsWholeNumber(Yr) Then
-            MortalityModule.SelectedRowIndex = CInt(Yr)
-            If MortalityModule.SelectedRowIndex < 1900 Or MortalityModule.SelectedRowIndex > 2300 Then
+            MortalityModule.ProjYear = CInt(Yr)
+            If MortalityModule.ProjYear < 1900 Or MortalityModule.ProjYear > 2300 Then
                 Call AppendMsg(Msg, "The projection years must range from " & CStr(1900) & " to " & CStr(2300) & ".")
             End If
         Else
@@ -681,7 +681,7 @@ ErrHandler:
         Else
             ' List index 0 is "3" and index 9 is "12". "Interpolate" is index 10, so it is stored
             ' as 13.
-            MortalityModule.ReportIndex = i + 3
+            MortalityModule.Round = i + 3
         End If
 
         ' AppendMsg puts a line feed before each entry, so every problem appears on its own line

@@ -14,7 +14,7 @@ Public Class FrmStdMortality
     End Sub
 
     Private Sub BtnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnCancel.Click
-        ExcelReporting.ExcelReport.PageIndex = 0
+        ExcelReporting.ExcelReport.ExportChoice = 0
         Me.Close()
     End Sub
 
@@ -24,35 +24,35 @@ Public Class FrmStdMortality
         On Error GoTo ErrorHandler
         App.Runtime.GlobalState.UseNewWorkbook = Me.ObNewBook.Checked
 
-        App.Runtime.GlobalState.LastUpdate = Me.LbQxTables.SelectedItems.Count
+        App.Runtime.GlobalState.SelectedTableCount = Me.LbQxTables.SelectedItems.Count
 
-        ' ReDim also clears flags from an earlier run. Flags are 1-based: list index n sets
-        ' Flags(n + 1), so slot 0 stays unused.
-        ReDim App.Runtime.GlobalState.Flags(ExcelMortality.MortalityModule.ActiveHeaderCount)
+        ' ReDim also clears flags from an earlier run. SelectedTables is 1-based: list index n
+        ' sets SelectedTables(n + 1), so slot 0 stays unused.
+        ReDim App.Runtime.GlobalState.SelectedTables(ExcelMortality.MortalityModule.ActiveHeaderCount)
         Dim n As Integer
         Dim i As Integer
         ' With nothing selected this loop runs zero times, leaving every flag False before the
         ' check below rejects the click.
-        For i = 0 To CInt(App.Runtime.GlobalState.LastUpdate - 1)
+        For i = 0 To CInt(App.Runtime.GlobalState.SelectedTableCount - 1)
 
             n = Me.LbQxTables.SelectedIndices(i)
-            App.Runtime.GlobalState.Flags(n + 1) = True
+            App.Runtime.GlobalState.SelectedTables(n + 1) = True
 
         Next i
 
 
-        If App.Runtime.GlobalState.LastUpdate < 1 Then
+        If App.Runtime.GlobalState.SelectedTableCount < 1 Then
             MsgBox("Selection Error", MsgBoxStyle.Exclamation, "Error")
             Exit Sub
         End If
 
-        ' PageIndex tells the caller how the dialog ended: 0 cancel, 1 paste, 2 list.
-        ExcelReporting.ExcelReport.PageIndex = 1
+        ' ExportChoice tells the caller how the dialog ended: 0 cancel, 1 paste, 2 list.
+        ExcelReporting.ExcelReport.ExportChoice = 1
 
         Me.Close()
 
         Exit Sub
-' On an error the form stays open and PageIndex is left unchanged. The message shows only when
+' On an error the form stays open and ExportChoice is left unchanged. The message shows only when
 ' ShowErrors is on.
 ErrorHandler:
         If ExcelReporting.ExcelReport.ShowErrors = True Then
@@ -70,7 +70,7 @@ ErrorHandler:
             Exit Sub
         End If
 
-        ExcelReporting.ExcelReport.PageIndex = 2
+        ExcelReporting.ExcelReport.ExportChoice = 2
         Me.Close()
         Exit Sub
 ErrorHandler:
@@ -82,7 +82,7 @@ ErrorHandler:
     Private Sub LbQxTables_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles LbQxTables.MouseDown
         Dim n As Integer
         On Error GoTo ErrorHandler
-        If ExcelReporting.ExcelReport.EndRow = 1 Then Exit Sub
+        If ExcelReporting.ExcelReport.ListMode = 1 Then Exit Sub
 
         If e.Button <> System.Windows.Forms.MouseButtons.Right Then Exit Sub
 
@@ -91,7 +91,7 @@ ErrorHandler:
         n = Me.LbQxTables.SelectedIndex + 1
         If n < 1 Then Exit Sub
 
-        If ExcelReporting.ExcelReport.EndRow <> 2 And ExcelReporting.ExcelReport.EndRow <> 3 And ExcelReporting.ExcelReport.EndRow <> 4 Then Exit Sub
+        If ExcelReporting.ExcelReport.ListMode <> 2 And ExcelReporting.ExcelReport.ListMode <> 3 And ExcelReporting.ExcelReport.ListMode <> 4 Then Exit Sub
 
         Call ExcelActuarial.ActuarialHelpers.ShowEntryDetails(ExcelMortality.MortalityModule.TableKind, n)
 

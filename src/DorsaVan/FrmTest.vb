@@ -34,7 +34,7 @@ Partial Public Class FrmTest
 
     ' Cancel returns before anything is closed or reloaded, so the loaded estimate stays as it is.
     If MsgBox(SERVICE_MESSAGES_ARRAY(3), _
-              vbOKCancel, GlobalState.LastError) = vbCancel Then Return
+              vbOKCancel, GlobalState.ProgramTitle) = vbCancel Then Return
 
     Me.Close()
     ' Keep this order: reset the state, reload the data files, then check the expiry warnings.
@@ -73,7 +73,7 @@ ErrHandler:
 
     ' The lines are shown in this order: user, report title, source path, output path.
     MsgBox(SERVICE_MESSAGES_ARRAY(4) & vbCrLf & vbCrLf & _
-           GlobalState.UserName & vbCrLf & _
+           GlobalState.InstallFolder & vbCrLf & _
            ExcelReport.ReportTitle & vbCrLf & _
            ExcelReport.SourcePath & vbCrLf & _
            ExcelReport.OutputPath, _
@@ -125,7 +125,7 @@ ErrHandler:
     iLenK = iLenK + 2
 
     ' The export below is called with the same number 6, so change both together.
-    ExcelReport.EndRow = 6
+    ExcelReport.ListMode = 6
     Dim FrmShowList As New FrmList()
     FrmShowList.Text = "ИНФОРМАЦИЯ"
 
@@ -182,7 +182,7 @@ ErrHandler:
                           Handles BtnClientInfo.Click
 
     MsgBox(SERVICE_MESSAGES_ARRAY(11), vbInformation, _
-           GlobalState.LastError)
+           GlobalState.ProgramTitle)
 
     Exit Sub
 
@@ -216,7 +216,7 @@ ErrHandler:
     iLenL = iLenL + 6
 
     ' This must match the number 7 passed to ExportWorkbookReport below.
-    ExcelReport.EndRow = 7
+    ExcelReport.ListMode = 7
     Dim FrmShowList As New FrmList()
     FrmShowList.Text = "ИНФОРМАЦИЯ"
 

@@ -445,7 +445,7 @@ ErrHandler:
             value = 0
 
             If Not CurveSheetReader.IsAtLeastOne(payPeriodCount) Then GoTo ErrHandler
-            If Not CurveSheetReader.IsCompoundingModeName(whenPaid) Then GoTo ErrHandler
+            If Not CurveSheetReader.IsPaymentTimingName(whenPaid) Then GoTo ErrHandler
             If Not CurveSheetReader.IsNonNegativeSpread(yrsDeferred) Then GoTo ErrHandler
             If Not CurveSheetReader.IsNonNegativeSpread(benPeriod) Then GoTo ErrHandler
             If Not CurveSheetReader.IsNonNegativeIndex(numberOfDigits) Then GoTo ErrHandler
@@ -1109,10 +1109,10 @@ ErrHandler:
 
 #Region "Test"
         ''' <summary>
-        ''' Returns the last recorded error, with no enabled check and no error handler.
+        ''' Returns the program title (name and version), with no enabled check and no error handler.
         ''' </summary>
         Public Function PVTest() As Object
-            Return GlobalState.LastError
+            Return GlobalState.ProgramTitle
         End Function
 #End Region
 

@@ -162,15 +162,15 @@ ErrorHandler:
         Dim i As Integer
 
         On Error GoTo ErrorHandler
-        ' ColumnCount (1..7) picks the dialog mode. A value of 3 sets both hasSecondLife and toAgeFromTerm,
-        ' giving a second life and a to-age taken from Term.
-        hasSecondLife = (ExcelReport.ColumnCount = 3 Or ExcelReport.ColumnCount = 5)
-        toAgeFromTerm = (ExcelReport.ColumnCount = 2 Or ExcelReport.ColumnCount = 3)
-        hideAges = (ExcelReport.ColumnCount = 6 Or ExcelReport.ColumnCount = 7)
+        ' FactorFormMode (1..7) picks the dialog mode. A value of 3 sets both hasSecondLife and
+        ' toAgeFromTerm, giving a second life and a to-age taken from Term.
+        hasSecondLife = (ExcelReport.FactorFormMode = 3 Or ExcelReport.FactorFormMode = 5)
+        toAgeFromTerm = (ExcelReport.FactorFormMode = 2 Or ExcelReport.FactorFormMode = 3)
+        hideAges = (ExcelReport.FactorFormMode = 6 Or ExcelReport.FactorFormMode = 7)
 
         With New DorsaVan.FrmFactor
 
-            Select Case ExcelReport.ColumnCount
+            Select Case ExcelReport.FactorFormMode
                 Case 1
                     .Text = StringTable.GetString(21206)
                 Case 2
@@ -195,13 +195,13 @@ ErrorHandler:
             .FrameAges.Visible = Not (hideAges)
             .LblPrmAge.Visible = Not (hideAges)
             .LblSecAge.Visible = hasSecondLife
-            .LblToAge.Visible = (ExcelReport.ColumnCount <> 1) And Not (hideAges)
+            .LblToAge.Visible = (ExcelReport.FactorFormMode <> 1) And Not (hideAges)
             .TbPrmAge.Visible = Not (hideAges)
             .TbSecAge.Visible = hasSecondLife
-            .TbToAge.Visible = (ExcelReport.ColumnCount <> 1) And Not (hideAges)
-            .LblIntRate.Visible = (ExcelReport.ColumnCount <> 1)
-            .PercentLabel.Visible = (ExcelReport.ColumnCount <> 1)
-            .TbIntRate.Visible = (ExcelReport.ColumnCount <> 1)
+            .TbToAge.Visible = (ExcelReport.FactorFormMode <> 1) And Not (hideAges)
+            .LblIntRate.Visible = (ExcelReport.FactorFormMode <> 1)
+            .PercentLabel.Visible = (ExcelReport.FactorFormMode <> 1)
+            .TbIntRate.Visible = (ExcelReport.FactorFormMode <> 1)
             If hasSecondLife Then
                 .LblPrmMort.Text = StringTable.GetString(8190)
                 .LblSecMort.Text = StringTable.GetString(8264)
@@ -217,9 +217,9 @@ ErrorHandler:
                 .LblToAge.Text = StringTable.GetString(8564)
             End If
             .CmbPrmMort.Items.Clear()
-            ' Records is read from index 1 up to RetryCount, so the combo order matches the
+            ' Records is read from index 1 up to RecordCount, so the combo order matches the
             ' 1-based table index.
-            For i = 1 To GlobalState.RetryCount
+            For i = 1 To GlobalState.RecordCount
                 .CmbPrmMort.Items.Add(GlobalState.Records(i).Name)
             Next i
             ' FindTableIndex counts from 1, while SelectedIndex counts from 0. A result of 0 gives
@@ -227,7 +227,7 @@ ErrorHandler:
             .CmbPrmMort.SelectedIndex = CurveSheetReader.FindTableIndex(ExcelReport.Layout.TableName) - 1
             If hasSecondLife Then
                 .CmbSecMort.Items.Clear()
-                For i = 1 To GlobalState.RetryCount
+                For i = 1 To GlobalState.RecordCount
                     .CmbSecMort.Items.Add(GlobalState.Records(i).Name)
                 Next i
                 .CmbSecMort.SelectedIndex = CurveSheetReader.FindTableIndex(ExcelReport.Layout.JointTableName) - 1

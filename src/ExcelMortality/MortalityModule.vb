@@ -31,14 +31,14 @@ Namespace ExcelMortality
         Public TableNameCount As Long
         Public RateNameCount As Long
         Public ScaleNameCount As Long
-        Public SelectedIndex As Integer
+        Public ProjType As Integer
         Public BaseTableName As String
-        Public SecondarySheetName As String
-        Public RangeTitle As String
-        Public OutputSheetName As String
-        Public SelectedColumnIndex As Integer
-        Public SelectedRowIndex As Integer
-        Public ReportIndex As Integer
+        Public BaseRange As String
+        Public ScaleTable As String
+        Public ScaleRange As String
+        Public BaseYear As Integer
+        Public ProjYear As Integer
+        Public Round As Integer
         Public ReportOptionsList() As GlobalState.ReportOptions
         Public CurrentReportOptions As GlobalState.ReportOptions
         Public OutputColumnCount As Integer
@@ -320,7 +320,7 @@ ErrorHandler:
             ' PrimaryHeaders, 3 uses SecondaryHeaders.
             TableKind = 1
 
-            ActiveHeaderCount = GlobalState.RetryCount
+            ActiveHeaderCount = GlobalState.RecordCount
             ' Assigning an array copies the reference, so ActiveHeaders shares its elements with
             ' the source list.
             ActiveHeaders = GlobalState.Records
@@ -626,7 +626,7 @@ ErrorHandler:
 
             ' True when any of the three header lists is empty; BuildMortalityReport then stops
             ' before the dialog.
-            HasInvalidParameters = (GlobalState.RetryCount <= 0) Or (PrimaryHeaderCount <= 0) Or (SecondaryHeaderCount <= 0)
+            HasInvalidParameters = (GlobalState.RecordCount <= 0) Or (PrimaryHeaderCount <= 0) Or (SecondaryHeaderCount <= 0)
 
         End Function
 
@@ -723,7 +723,7 @@ keyError:
             ThisPolicy.ProjType = 1
             ThisPolicy.BaseStandard = True
 
-            If GlobalState.RetryCount > 0 Then
+            If GlobalState.RecordCount > 0 Then
                 ThisPolicy.BaseTable = GlobalState.Records(1).Name
             Else
                 ThisPolicy.BaseTable = ""
@@ -867,14 +867,14 @@ keyError:
             ExcelReport.SelectedRange = xlRange
 
             If HasInvalidParameters() Then
-                ExcelReportWriter.ShowAboutMessage()
+                ExcelReportWriter.ShowNotLoadedMessage()
                 Exit Sub
             End If
 
-            ' StartTicks + 1 = 7 rows and 2 columns match the block written below: offsets 0–6
+            ' LabelRowCount + 1 = 7 rows and 2 columns match the block written below: offsets 0–6
             ' down, plus the label column and one output column.
-            GlobalState.StartTicks = 6
-            If Not ExcelReportWriter.ValidateAndClearRange(xlRange, GlobalState.StartTicks + 1, 2) Then
+            GlobalState.LabelRowCount = 6
+            If Not ExcelReportWriter.ValidateAndClearRange(xlRange, GlobalState.LabelRowCount + 1, 2) Then
                 Exit Sub
             End If
 

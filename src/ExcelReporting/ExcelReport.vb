@@ -83,17 +83,17 @@ Module ExcelReport
 
     Public RowCount As Integer
     Public Layout As LayoutSettings
-    Public ColumnCount As Integer
+    Public FactorFormMode As Integer
     Public IsExporting As Boolean
 
-    Public PageIndex As Integer
+    Public ExportChoice As Integer
     Public PageCount As Integer
     Public HeaderNames() As String
     Public HasHeader As Boolean
     Public IsCancelled As Boolean
     Public StartRow As Integer
     Public Entries() As ReportRow
-    Public EndRow As Integer
+    Public ListMode As Integer
     Public ReportTitle As String
     Public SourcePath As String
     Public OutputPath As String

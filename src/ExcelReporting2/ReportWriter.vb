@@ -41,31 +41,31 @@ Namespace ExcelReporting2
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
       ExcelReportWriter.ShowIntRateForm(workbook, worksheet, True, False, True, False, True, MortalityModule.OutputTitle)
       If Not GlobalState.IsDirty Then Exit Sub
-      ' StartTicks is the number of label/value rows written below, and it sets the height of the
+      ' LabelRowCount is the number of label/value rows written below, and it sets the height of the
       ' cleared area. It must change together with the three arrays. Here 12 rows give 12 + 2 +
-      ' GlobalState.BytesRead rows by 2 + GlobalState.BytesWritten columns. With BytesRead 5 and
-      ' BytesWritten 1 that is 19 rows by 3 columns.
-      GlobalState.StartTicks = 12
+      ' GlobalState.ExtraRowCount rows by 2 + GlobalState.ExtraColumnCount columns. With
+      ' ExtraRowCount 5 and ExtraColumnCount 1 that is 19 rows by 3 columns.
+      GlobalState.LabelRowCount = 12
       ' This procedure has written nothing yet, so leaving here adds no output of its own.
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2 + GlobalState.BytesRead, 2 + GlobalState.BytesWritten) Then Exit Sub
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2 + GlobalState.ExtraRowCount, 2 + GlobalState.ExtraColumnCount) Then Exit Sub
       ' Labels start one row below the anchor in its column. Values and number formats start one
       ' column to the right. The three arrays therefore pair up by position and must keep the same
-      ' length and order. In every report, the entry that is GlobalState.PendingValue in the value
-      ' array has GlobalState.BasePath at the same position in the format array.
+      ' length and order. In every report, the entry that is GlobalState.InterestArgument in the value
+      ' array has GlobalState.InterestFormat at the same position in the format array.
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(27210), StringTable.GetString(27262), StringTable.GetString(27338), StringTable.GetString(27392),
         StringTable.GetString(27470), StringTable.GetString(27522), StringTable.GetString(27580), StringTable.GetString(21670),
         StringTable.GetString(27652), StringTable.GetString(27702), StringTable.GetString(27772), StringTable.GetString(27854)})
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(1)), 0, ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(2)), 0,
-        GlobalState.CachedValue, GlobalState.PendingValue, 12, 58, 65, 999L, 0, 4})
+        GlobalState.InterestKind, GlobalState.InterestArgument, 12, 58, 65, 999L, 0, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236),
-        StringTable.GetString(18236), GlobalState.BasePath, StringTable.GetString(18236), StringTable.GetString(11158),
+        StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.StartTicks, 6, 1, 0, 3, 0)
+      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 6, 1, 0, 3, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
       ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(27922), noteText)
       Exit Sub
@@ -87,14 +87,14 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
       ExcelReportWriter.ShowIntRateForm(workbook, worksheet, True, True, True, True, True, MortalityModule.OutputTitle)
       If Not GlobalState.IsDirty Then Exit Sub
       ' 20 here equals the twenty entries in each row array below.
-      GlobalState.StartTicks = 20
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2 + GlobalState.BytesRead, 2 + GlobalState.BytesWritten) Then Exit Sub
+      GlobalState.LabelRowCount = 20
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2 + GlobalState.ExtraRowCount, 2 + GlobalState.ExtraColumnCount) Then Exit Sub
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(28052), StringTable.GetString(28120), StringTable.GetString(28212), StringTable.GetString(28284),
         StringTable.GetString(28380), StringTable.GetString(28450), StringTable.GetString(28544), StringTable.GetString(28618),
         StringTable.GetString(27470), StringTable.GetString(27522), StringTable.GetString(27580), StringTable.GetString(28716),
@@ -102,13 +102,13 @@ ErrorHandler:
         StringTable.GetString(27652), StringTable.GetString(27702), StringTable.GetString(27772), StringTable.GetString(27854)})
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(1)), 0, ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(3)), 0,
         ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(2)), 0, ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(4)), 0,
-        GlobalState.CachedValue, GlobalState.PendingValue, 12, 1, 0.5, 0, 58, 55, 65, 999L, 0, 4})
+        GlobalState.InterestKind, GlobalState.InterestArgument, 12, 1, 0.5, 0, 58, 55, 65, 999L, 0, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236),
         StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236),
-        StringTable.GetString(18236), GlobalState.BasePath, StringTable.GetString(18236), StringTable.GetString(18236),
+        StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(18236),
         StringTable.GetString(28982), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.StartTicks, 10, 1, 3, 5, 7)
+      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 10, 1, 3, 5, 7)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
       ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(28990), noteText)
       Exit Sub
@@ -130,14 +130,14 @@ ErrorHandler:
       ExcelReportWriter.ShowIntRateForm(workbook, worksheet, False, False, False, False, True, MortalityModule.OutputTitle)
       If Not GlobalState.IsDirty Then Exit Sub
       ' 7 here equals the seven entries in each row array below.
-      GlobalState.StartTicks = 7
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2 + GlobalState.BytesRead, 2 + GlobalState.BytesWritten) Then Exit Sub
+      GlobalState.LabelRowCount = 7
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2 + GlobalState.ExtraRowCount, 2 + GlobalState.ExtraColumnCount) Then Exit Sub
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(27470), StringTable.GetString(27522), StringTable.GetString(27580), StringTable.GetString(29138),
         StringTable.GetString(29202), StringTable.GetString(27702), StringTable.GetString(27854)})
-      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {GlobalState.CachedValue, GlobalState.PendingValue, 12, StringTable.GetString(18092), 5, 20, 4})
-      ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(18236), GlobalState.BasePath, StringTable.GetString(18236), StringTable.GetString(11158),
+      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {GlobalState.InterestKind, GlobalState.InterestArgument, 12, StringTable.GetString(18092), 5, 20, 4})
+      ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(11158), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.StartTicks, 2, 0, 0, 0, 0)
+      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 2, 0, 0, 0, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
       ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(29286), noteText)
       Exit Sub
@@ -157,22 +157,22 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
       ExcelReportWriter.ShowIntRateForm(workbook, worksheet, False, False, True, False, True, MortalityModule.OutputTitle)
       If Not GlobalState.IsDirty Then Exit Sub
       ' 9 here equals the nine entries in each row array below.
-      GlobalState.StartTicks = 9
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2 + GlobalState.BytesRead, 2 + GlobalState.BytesWritten) Then Exit Sub
+      GlobalState.LabelRowCount = 9
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2 + GlobalState.ExtraRowCount, 2 + GlobalState.ExtraColumnCount) Then Exit Sub
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(27470), StringTable.GetString(27522),
         StringTable.GetString(27580), StringTable.GetString(29470), StringTable.GetString(29570), StringTable.GetString(21670),
         StringTable.GetString(27854)})
-      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(2)), 0, GlobalState.CachedValue, GlobalState.PendingValue, 12, 0, 5, 58, 4})
-      ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236), GlobalState.BasePath,
+      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(2)), 0, GlobalState.InterestKind, GlobalState.InterestArgument, 12, 0, 5, 58, 4})
+      ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236), GlobalState.InterestFormat,
         StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.StartTicks, 4, 0, 0, 1, 0)
+      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 4, 0, 0, 1, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
       ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(29660), noteText)
       Exit Sub
@@ -192,25 +192,25 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
       ExcelReportWriter.ShowIntRateForm(workbook, worksheet, False, False, True, True, True, MortalityModule.OutputTitle)
       If Not GlobalState.IsDirty Then Exit Sub
       ' 14 here equals the fourteen entries in each row array below.
-      GlobalState.StartTicks = 14
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2 + GlobalState.BytesRead, 2 + GlobalState.BytesWritten) Then Exit Sub
+      GlobalState.LabelRowCount = 14
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2 + GlobalState.ExtraRowCount, 2 + GlobalState.ExtraColumnCount) Then Exit Sub
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(8190), StringTable.GetString(29820), StringTable.GetString(8264), StringTable.GetString(29894),
         StringTable.GetString(27470), StringTable.GetString(27522), StringTable.GetString(27580), StringTable.GetString(28716),
         StringTable.GetString(28744), StringTable.GetString(29470), StringTable.GetString(29570), StringTable.GetString(28878),
         StringTable.GetString(28928), StringTable.GetString(27854)})
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(2)), 0, ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(4)), 0,
-        GlobalState.CachedValue, GlobalState.PendingValue, 12, 1, 0.5, 0, 0, 58, 55, 4})
+        GlobalState.InterestKind, GlobalState.InterestArgument, 12, 1, 0.5, 0, 0, 58, 55, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236),
-        StringTable.GetString(18236), GlobalState.BasePath, StringTable.GetString(18236), StringTable.GetString(18236),
+        StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(18236),
         StringTable.GetString(28982), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.StartTicks, 6, 0, 0, 1, 3)
+      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 6, 0, 0, 1, 3)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
       ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(29972), noteText)
       Exit Sub
@@ -230,25 +230,25 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
       ExcelReportWriter.ShowIntRateForm(workbook, worksheet, False, False, True, False, True, MortalityModule.OutputTitle)
       If Not GlobalState.IsDirty Then Exit Sub
       ' 13 here equals the thirteen entries in each row array below.
-      GlobalState.StartTicks = 13
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2 + GlobalState.BytesRead, 2 + GlobalState.BytesWritten) Then Exit Sub
+      GlobalState.LabelRowCount = 13
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2 + GlobalState.ExtraRowCount, 2 + GlobalState.ExtraColumnCount) Then Exit Sub
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(27470), StringTable.GetString(27522),
         StringTable.GetString(27580), StringTable.GetString(29470), StringTable.GetString(29570), StringTable.GetString(30124),
         StringTable.GetString(30196), StringTable.GetString(21670), StringTable.GetString(30268), StringTable.GetString(30324),
         StringTable.GetString(27854)})
-      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(2)), 0, GlobalState.CachedValue, GlobalState.PendingValue,
+      ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(2)), 0, GlobalState.InterestKind, GlobalState.InterestArgument,
         12, 0, 0, 1, 62, 58, 1000, 200, 4})
-      ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236), GlobalState.BasePath,
+      ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236), GlobalState.InterestFormat,
         StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236),
         StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(30382), StringTable.GetString(30382),
         StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.StartTicks, 4, 0, 0, 1, 0)
+      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 4, 0, 0, 1, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
       ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(30402), noteText)
       Exit Sub
@@ -268,23 +268,23 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
       ExcelReportWriter.ShowIntRateForm(workbook, worksheet, True, False, True, False, True, MortalityModule.OutputTitle)
       If Not GlobalState.IsDirty Then Exit Sub
       ' 10 here equals the ten entries in each row array below.
-      GlobalState.StartTicks = 10
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2 + GlobalState.BytesRead, 2 + GlobalState.BytesWritten) Then Exit Sub
+      GlobalState.LabelRowCount = 10
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2 + GlobalState.ExtraRowCount, 2 + GlobalState.ExtraColumnCount) Then Exit Sub
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(27210), StringTable.GetString(27262), StringTable.GetString(27338), StringTable.GetString(27392),
         StringTable.GetString(27470), StringTable.GetString(27522), StringTable.GetString(27580), StringTable.GetString(30542),
         StringTable.GetString(30570), StringTable.GetString(27854)})
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(1)), 0, ExcelReportWriter.GetRateLabel(MortalityModule.ReportOptionsList(2)), 0,
-        GlobalState.CachedValue, GlobalState.PendingValue, 12, 65, 55, 4})
+        GlobalState.InterestKind, GlobalState.InterestArgument, 12, 65, 55, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236),
-        StringTable.GetString(18236), GlobalState.BasePath, StringTable.GetString(18236), StringTable.GetString(11158),
+        StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.StartTicks, 6, 1, 0, 3, 0)
+      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 6, 1, 0, 3, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
       ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(30588), noteText)
       Exit Sub
@@ -293,7 +293,7 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' No form runs here, so the cleared area has no extra rows or columns: StartTicks + 2 = 9 rows
+    ''' No form runs here, so the cleared area has no extra rows or columns: LabelRowCount + 2 = 9 rows
     ''' by 2 columns. The first entry of GlobalState.Records supplies the table name.
     ''' </summary>
     Public Sub WriteSelectedTableReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
@@ -308,11 +308,11 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
-      GlobalState.StartTicks = 7
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
+      GlobalState.LabelRowCount = 7
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2, 2) Then Exit Sub
       ' GlobalState.Config changes only after the range check passes, so a rejected range leaves
       ' it as it was.
       GlobalState.Config.IntervalIndex = 1
@@ -331,7 +331,7 @@ ErrorHandler:
 
     ''' <summary>
     ''' Sets up WriteReportSection. IntervalIndex picks the base sheet name and page text there,
-    ''' and BytesRead adds rows to the cleared area: 7 + 2 + 6 = 15 rows by 3 columns. There is no
+    ''' and ExtraRowCount adds rows to the cleared area: 7 + 2 + 6 = 15 rows by 3 columns. There is no
     ''' error handler here, so errors before the call reach the caller.
     ''' </summary>
     Public Sub WriteVariantTwoReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
@@ -341,7 +341,7 @@ ErrorHandler:
       End If
       ActuarialHelpers.CheckInstanceLimit()
       GlobalState.Config.IntervalIndex = 2
-      GlobalState.BytesRead = 6
+      GlobalState.ExtraRowCount = 6
       WriteReportSection(workbook, worksheet, anchor, StringTable.GetString(30966))
     End Sub
 
@@ -355,7 +355,7 @@ ErrorHandler:
       End If
       ActuarialHelpers.CheckInstanceLimit()
       GlobalState.Config.IntervalIndex = 3
-      GlobalState.BytesRead = 7
+      GlobalState.ExtraRowCount = 7
       WriteReportSection(workbook, worksheet, anchor, StringTable.GetString(31052))
     End Sub
 
@@ -370,13 +370,13 @@ ErrorHandler:
       End If
       ActuarialHelpers.CheckInstanceLimit()
       GlobalState.Config.IntervalIndex = 4
-      GlobalState.BytesRead = 5
+      GlobalState.ExtraRowCount = 5
       WriteReportSection(workbook, worksheet, anchor, StringTable.GetString(31144))
     End Sub
 
     ''' <summary>
     ''' Shared body of the three variant reports. It does not check ExcelReport.IsEnabled or the
-    ''' instance limit itself. Callers must do that and set IntervalIndex and BytesRead first.
+    ''' instance limit itself. Callers must do that and set IntervalIndex and ExtraRowCount first.
     ''' </summary>
     Public Sub WriteReportSection(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range, ByVal sheetTitle As String)
       On Error GoTo ErrorHandler
@@ -385,13 +385,13 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
-      GlobalState.StartTicks = 7
-      ' BytesWritten is fixed at 1 here, giving a cleared width of 3 columns.
-      GlobalState.BytesWritten = 1
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2 + GlobalState.BytesRead, 2 + GlobalState.BytesWritten) Then Exit Sub
+      GlobalState.LabelRowCount = 7
+      ' ExtraColumnCount is fixed at 1 here, giving a cleared width of 3 columns.
+      GlobalState.ExtraColumnCount = 1
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2 + GlobalState.ExtraRowCount, 2 + GlobalState.ExtraColumnCount) Then Exit Sub
       GlobalState.Config.ExistRange = False
       Dim textValue As String = ""
       ' Only values 2, 3 and 4 select a base name.
@@ -443,17 +443,17 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
-      ' ColumnCount is set before the form is shown. Each entry point in this module uses its own
+      ' FactorFormMode is set before the form is shown. Each entry point in this module uses its own
       ' value, from 1 to 7.
-      ExcelReport.ColumnCount = 2
+      ExcelReport.FactorFormMode = 2
       ActuarialHelpers.ShowMortalityFactorForm()
       ' Nothing is written unless ExcelReport.IsExporting is True once the form returns.
       If Not ExcelReport.IsExporting Then Exit Sub
-      GlobalState.StartTicks = 6
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
+      GlobalState.LabelRowCount = 6
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2, 2) Then Exit Sub
       GlobalState.Config.IntervalIndex = 1
       GlobalState.Config.ExistRange = False
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(8342), StringTable.GetString(30542),
@@ -484,14 +484,14 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
-      ExcelReport.ColumnCount = 3
+      ExcelReport.FactorFormMode = 3
       ActuarialHelpers.ShowMortalityFactorForm()
       If Not ExcelReport.IsExporting Then Exit Sub
-      GlobalState.StartTicks = 9
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
+      GlobalState.LabelRowCount = 9
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2, 2) Then Exit Sub
       GlobalState.Config.IntervalIndex = 1
       GlobalState.Config.ExistRange = False
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(8190), StringTable.GetString(29820), StringTable.GetString(8264), StringTable.GetString(29894),
@@ -524,14 +524,14 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
-      ExcelReport.ColumnCount = 4
+      ExcelReport.FactorFormMode = 4
       ActuarialHelpers.ShowMortalityFactorForm()
       If Not ExcelReport.IsExporting Then Exit Sub
-      GlobalState.StartTicks = 6
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
+      GlobalState.LabelRowCount = 6
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2, 2) Then Exit Sub
       GlobalState.Config.IntervalIndex = 1
       GlobalState.Config.ExistRange = False
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(8342), StringTable.GetString(30542),
@@ -561,14 +561,14 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
-      ExcelReport.ColumnCount = 5
+      ExcelReport.FactorFormMode = 5
       ActuarialHelpers.ShowMortalityFactorForm()
       If Not ExcelReport.IsExporting Then Exit Sub
-      GlobalState.StartTicks = 9
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
+      GlobalState.LabelRowCount = 9
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2, 2) Then Exit Sub
       GlobalState.Config.IntervalIndex = 1
       GlobalState.Config.ExistRange = False
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(8190), StringTable.GetString(29820), StringTable.GetString(8264), StringTable.GetString(29894),
@@ -601,10 +601,10 @@ ErrorHandler:
       ExcelReport.SelectedRange = anchor
       ExcelReportWriter.ShowIntRateForm(workbook, worksheet, False, False, False, False, False, "")
       If Not GlobalState.IsDirty Then Exit Sub
-      ' With StartTicks at -3, the usual height StartTicks + 2 + BytesRead reduces to BytesRead -
-      ' 1, which is the value passed below.
-      GlobalState.StartTicks = -3
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.BytesRead - 1, 2 + GlobalState.BytesWritten) Then Exit Sub
+      ' With LabelRowCount at -3, the usual height LabelRowCount + 2 + ExtraRowCount reduces to
+      ' ExtraRowCount - 1, which is the value passed below.
+      GlobalState.LabelRowCount = -3
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.ExtraRowCount - 1, 2 + GlobalState.ExtraColumnCount) Then Exit Sub
       ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, "", "")
       MortalityModule.ShowCompletionMessage(MortalityModule.LastWrittenName)
       Exit Sub
@@ -620,7 +620,7 @@ ErrorHandler:
       Dim tablesPerLine As Long
       On Error GoTo ErrorHandler
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
       ' The cancel flag is reset on every run so a previous run cannot carry it over.
@@ -660,14 +660,14 @@ ErrorHandler:
         maxLength = CInt(TextUtilities.Max(maxLength, Len(MortalityModule.ActiveHeaders(i).Name)))
       Next i
       maxLength = maxLength + 3
-      ' Only TableKind 1 to 3 set EndRow. Any other value leaves the previous EndRow in place.
+      ' Only TableKind 1 to 3 set ListMode. Any other value leaves the previous ListMode in place.
       Select Case MortalityModule.TableKind
         Case 1
-          ExcelReport.EndRow = 2
+          ExcelReport.ListMode = 2
         Case 2
-          ExcelReport.EndRow = 3
+          ExcelReport.ListMode = 3
         Case 3
-          ExcelReport.EndRow = 4
+          ExcelReport.ListMode = 4
       End Select
 
       Dim tableForm As New DorsaVan.FrmStdMortality()
@@ -692,11 +692,11 @@ ErrorHandler:
       tableForm.Dispose()
       tableForm = Nothing
 
-      ' After the dialog, ExcelReport.PageIndex decides the output. A value of 0 writes nothing, 2
+      ' After the dialog, ExcelReport.ExportChoice decides the output. A value of 0 writes nothing, 2
       ' builds the summary workbook, and any other value writes the tables.
-      If ExcelReport.PageIndex = 0 Then Exit Sub
+      If ExcelReport.ExportChoice = 0 Then Exit Sub
 
-      If ExcelReport.PageIndex <> 2 Then
+      If ExcelReport.ExportChoice <> 2 Then
         If GlobalState.UseNewWorkbook Then
           Dim newBook As Excel.Workbook = app.Workbooks.Add()
           CType(newBook, Excel._Workbook).Activate()
@@ -710,12 +710,12 @@ ErrorHandler:
         ' and the blocks are stacked down one sheet.
         If MortalityModule.TableKind = 3 Then
           line = StringTable.GetString(33026)
-          If GlobalState.LastUpdate > 1 Then line = StringTable.GetString(33080)
+          If GlobalState.SelectedTableCount > 1 Then line = StringTable.GetString(33080)
           destSheet.Cells(1, 1).Value = line
           destSheet.Columns(1).ColumnWidth = 3
           rowIndex = 2
           For i = 1 To MortalityModule.ActiveHeaderCount
-            If GlobalState.Flags(i) Then
+            If GlobalState.SelectedTables(i) Then
               tableLength = MortalityModule.ActiveHeaders(i).MaxAge - MortalityModule.ActiveHeaders(i).MinAge + 1
               tableWidth = MortalityModule.ActiveHeaders(i).MaxYear - MortalityModule.ActiveHeaders(i).MinYear + 1
               Dim rowCount As Integer = CInt(tableLength + 4)
@@ -753,7 +753,7 @@ ErrorHandler:
           For i = 1 To MortalityModule.ActiveHeaderCount
             ' Once tablesPerLine tables are placed, the remaining selected tables are skipped.
             If tableCount >= tablesPerLine Then Exit For
-            If GlobalState.Flags(i) Then
+            If GlobalState.SelectedTables(i) Then
               tableCount = tableCount + 1
               ' Table 1 starts at column 2, table 2 at column 6, and so on. The columns are the
               ' vertical description, then ages, then rates, then an empty gap. Column 1 is a
@@ -802,9 +802,9 @@ ErrorHandler:
           Next i
         End If
 
-        ' Here GlobalState.LastUpdate is compared with tablesPerLine. TableKind 3 is excluded
+        ' Here GlobalState.SelectedTableCount is compared with tablesPerLine. TableKind 3 is excluded
         ' because it stacks tables down the sheet with no per-line limit.
-        If GlobalState.LastUpdate > tablesPerLine And MortalityModule.TableKind <> 3 Then
+        If GlobalState.SelectedTableCount > tablesPerLine And MortalityModule.TableKind <> 3 Then
           line = StringTable.GetString(33136) & CStr(tablesPerLine)
           line &= StringTable.GetString(33170)
           line &= StringTable.GetString(33232)
@@ -919,13 +919,13 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
       If mode = 1 Then
-        ExcelReport.ColumnCount = 6
+        ExcelReport.FactorFormMode = 6
       Else
-        ExcelReport.ColumnCount = 7
+        ExcelReport.FactorFormMode = 7
       End If
       ActuarialHelpers.ShowMortalityFactorForm()
       If Not ExcelReport.IsExporting Then Exit Sub
@@ -943,7 +943,7 @@ ErrorHandler:
       lastAge = GlobalState.Records(tableIndex).MaxAge
       ageCount = lastAge - firstAge + 1
 
-      GlobalState.StartTicks = 0
+      GlobalState.LabelRowCount = 0
       ' The area is ageCount + 7 rows: header rows at offsets 0 to 6, then one row per age from
       ' offset 7. Ages 20 to 110 give 91 ages, so 98 rows by 6 columns.
       If Not ExcelReportWriter.ValidateAndClearRange(anchor, ageCount + 7, 6) Then Exit Sub
@@ -972,18 +972,18 @@ ErrorHandler:
           .Offset(6, 3).Value = StringTable.GetString(33568)
           .Offset(6, 4).Value = StringTable.GetString(33576)
           .Offset(6, 5).FormulaR1C1 = StringTable.GetString(33584)
-          .Offset(7, 3).FormulaR1C1 = StringTable.GetString(33630) & CStr(GlobalState.ElapsedTicks + 4) & StringTable.GetString(18368) & CStr(GlobalState.Deadline + 5) & StringTable.GetString(33642)
-          .Offset(7, 4).FormulaR1C1 = StringTable.GetString(33686) & CStr(GlobalState.ElapsedTicks + ageCount + 6) & StringTable.GetString(33718)
-          .Offset(7, 5).FormulaR1C1 = StringTable.GetString(33736) & CStr(GlobalState.ElapsedTicks + 3) & StringTable.GetString(18368) & CStr(GlobalState.Deadline + 5) &
-            StringTable.GetString(33786) & CStr(GlobalState.ElapsedTicks + 3) & StringTable.GetString(18368) & CStr(GlobalState.Deadline + 5) & StringTable.GetString(33810)
+          .Offset(7, 3).FormulaR1C1 = StringTable.GetString(33630) & CStr(GlobalState.AnchorRow + 4) & StringTable.GetString(18368) & CStr(GlobalState.AnchorColumn + 5) & StringTable.GetString(33642)
+          .Offset(7, 4).FormulaR1C1 = StringTable.GetString(33686) & CStr(GlobalState.AnchorRow + ageCount + 6) & StringTable.GetString(33718)
+          .Offset(7, 5).FormulaR1C1 = StringTable.GetString(33736) & CStr(GlobalState.AnchorRow + 3) & StringTable.GetString(18368) & CStr(GlobalState.AnchorColumn + 5) &
+            StringTable.GetString(33786) & CStr(GlobalState.AnchorRow + 3) & StringTable.GetString(18368) & CStr(GlobalState.AnchorColumn + 5) & StringTable.GetString(33810)
         Else
           .Offset(3, 5).FormulaR1C1 = StringTable.GetString(33820)
           .Offset(6, 3).Value = StringTable.GetString(33854)
           .Offset(6, 4).Value = StringTable.GetString(33862)
           .Offset(6, 5).Value = StringTable.GetString(33870)
           .Offset(7, 3).FormulaR1C1 = StringTable.GetString(33878)
-          .Offset(7, 4).FormulaR1C1 = StringTable.GetString(33630) & CStr(GlobalState.ElapsedTicks + 3) & StringTable.GetString(18368) & CStr(GlobalState.Deadline + 5) & StringTable.GetString(33914)
-          .Offset(7, 5).FormulaR1C1 = StringTable.GetString(33686) & CStr(GlobalState.ElapsedTicks + ageCount + 6) & StringTable.GetString(33718)
+          .Offset(7, 4).FormulaR1C1 = StringTable.GetString(33630) & CStr(GlobalState.AnchorRow + 3) & StringTable.GetString(18368) & CStr(GlobalState.AnchorColumn + 5) & StringTable.GetString(33914)
+          .Offset(7, 5).FormulaR1C1 = StringTable.GetString(33686) & CStr(GlobalState.AnchorRow + ageCount + 6) & StringTable.GetString(33718)
         End If
 
         ' The order here matters. Row 7, columns 2 to 5, is copied to row 8. Row 8, column 2, is
@@ -1083,7 +1083,7 @@ ErrorHandler:
     ''' </summary>
     Public Sub OpenUserGuide()
       On Error GoTo FileNotFound
-      Dim helpFile As String = GlobalState.UserName & StringTable.GetString(34234)
+      Dim helpFile As String = GlobalState.InstallFolder & StringTable.GetString(34234)
       If Len(Dir(helpFile, FileAttribute.Normal)) > 0 Then
         Process.Start(helpFile)
         Exit Sub
@@ -1111,7 +1111,7 @@ FileNotFound:
       Dim aboutForm As New DorsaVan.FrmAbout()
       With aboutForm
         .Text = StringTable.GetString(7676)
-        .LblSoftwareName.Text = GlobalState.LastError
+        .LblSoftwareName.Text = GlobalState.ProgramTitle
         .LblCopyright.Text = StringTable.GetString(34548)
         .LblTelnerenName.Text = StringTable.GetString(7874)
         .LblLicenseLine.Text = StringTable.GetString(7240)
@@ -1155,7 +1155,7 @@ FileNotFound:
       Dim licenseSheet As Excel.Worksheet = CType(newBook.Worksheets(1), Excel.Worksheet)
 
       Dim titleCell As Excel.Range = CType(licenseSheet.Cells(1, 1), Excel.Range)
-      titleCell.Value = GlobalState.LastError
+      titleCell.Value = GlobalState.ProgramTitle
       titleCell.Font.Bold = True
 
       Dim titleRow As Excel.Range = CType(licenseSheet.Rows(1), Excel.Range)
@@ -1204,7 +1204,7 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' Single-table check report with four rows, matching StartTicks 4.
+    ''' Single-table check report with four rows, matching LabelRowCount 4.
     ''' </summary>
     Public Sub WriteLifeExpectancyReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
       On Error GoTo ErrorHandler
@@ -1218,14 +1218,14 @@ ErrorHandler:
       ExcelReport.ReportSheet = worksheet
       ExcelReport.SelectedRange = anchor
       If MortalityModule.HasInvalidParameters() Then
-        ExcelReportWriter.ShowAboutMessage()
+        ExcelReportWriter.ShowNotLoadedMessage()
         Exit Sub
       End If
-      ExcelReport.ColumnCount = 1
+      ExcelReport.FactorFormMode = 1
       ActuarialHelpers.ShowMortalityFactorForm()
       If Not ExcelReport.IsExporting Then Exit Sub
-      GlobalState.StartTicks = 4
-      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.StartTicks + 2, 2) Then Exit Sub
+      GlobalState.LabelRowCount = 4
+      If Not ExcelReportWriter.ValidateAndClearRange(anchor, GlobalState.LabelRowCount + 2, 2) Then Exit Sub
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(21670), StringTable.GetString(27854)})
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReport.Layout.TableName, 0, ExcelReport.Layout.Age, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236)})

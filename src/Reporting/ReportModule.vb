@@ -58,24 +58,24 @@ Module ReportModule
             ExcelReport.ShowErrors = False
 
             ' Name and version of this assembly.
-            GlobalState.LastError = GetProgramIdentity()
+            GlobalState.ProgramTitle = GetProgramIdentity()
 
             ' The add-in's assembly file. CodeBase is used rather than Location because the host may
             ' run a shadow copy of the assembly, and the data files are not copied with it.
             Dim assemblyFile As String = New Uri(GetType(ReportModule).Assembly.CodeBase).LocalPath
 
             ' The folder the add-in was installed in. The help file and the data files are looked up there.
-            GlobalState.UserName = Path.GetDirectoryName(assemblyFile)
+            GlobalState.InstallFolder = Path.GetDirectoryName(assemblyFile)
 
             ' The paths the admin panel lists after the install folder: the data-file folder, the key
             ' file the licence check looks for, and the help file.
-            ExcelReport.ReportTitle = Path.Combine(GlobalState.UserName, TABLES_FOLDER)
+            ExcelReport.ReportTitle = Path.Combine(GlobalState.InstallFolder, TABLES_FOLDER)
             ExcelReport.SourcePath = StringTable.GetString(24754)
             Try
                 ExcelReport.SourcePath = Path.GetFullPath(ExcelReport.SourcePath)
             Catch
             End Try
-            ExcelReport.OutputPath = GlobalState.UserName & StringTable.GetString(34234)
+            ExcelReport.OutputPath = GlobalState.InstallFolder & StringTable.GetString(34234)
 
             ' Install date (the assembly file's time) and the time of this start.
             ExcelReport.CreatedAt = File.GetLastWriteTime(assemblyFile)
@@ -100,7 +100,7 @@ Module ReportModule
             ActuarialHelpers.CheckKeyFileExists()
 
         Catch ex As Exception
-            If ExcelReport.ShowErrors Then MsgBox(ex.Message, MsgBoxStyle.Critical, GlobalState.LastError)
+            If ExcelReport.ShowErrors Then MsgBox(ex.Message, MsgBoxStyle.Critical, GlobalState.ProgramTitle)
         End Try
     End Sub
 
@@ -115,12 +115,12 @@ Module ReportModule
         ReDim GlobalState.Lines(15)
         GlobalState.Token = ExcelReport.Author
 
-        GlobalState.Lines(1) = GlobalState.LastError
+        GlobalState.Lines(1) = GlobalState.ProgramTitle
         GlobalState.Lines(2) = ExcelReport.Region
         GlobalState.Lines(3) = ExcelReport.Notes
         GlobalState.Lines(4) = ExcelReport.Author
         GlobalState.Lines(5) = Environment.MachineName
-        GlobalState.Lines(6) = GlobalState.UserName
+        GlobalState.Lines(6) = GlobalState.InstallFolder
         GlobalState.Lines(7) = FormatLineDate(ExcelReport.CreatedAt)
         GlobalState.Lines(8) = FormatLineDate(ExcelReport.ExpiryDate)
         GlobalState.Lines(9) = CStr(ExcelReport.FileSize)
@@ -140,7 +140,7 @@ Module ReportModule
         Exit Sub
 
 ErrorHandler:
-        If ExcelReport.ShowErrors Then MsgBox(Err.Description, MsgBoxStyle.Critical, GlobalState.LastError)
+        If ExcelReport.ShowErrors Then MsgBox(Err.Description, MsgBoxStyle.Critical, GlobalState.ProgramTitle)
     End Sub
 
     ''' <summary>
@@ -170,7 +170,7 @@ ErrorHandler:
         Dim i As Integer
 
         ' Empty lists first, so an error below never leaves the previous load in place.
-        GlobalState.RetryCount = 0
+        GlobalState.RecordCount = 0
         ReDim GlobalState.Records(0)
         MortalityModule.PrimaryHeaderCount = 0
         ReDim MortalityModule.PrimaryHeaders(0)
@@ -179,7 +179,7 @@ ErrorHandler:
         ExcelReport.StartRow = 0
         ReDim ExcelReport.Entries(0)
 
-        folder = Path.Combine(GlobalState.UserName, TABLES_FOLDER)
+        folder = Path.Combine(GlobalState.InstallFolder, TABLES_FOLDER)
         If Directory.Exists(folder) Then
             files = Directory.GetFiles(folder, "*.csv")
         Else
@@ -206,7 +206,7 @@ ErrorHandler:
 
         ' Element 0 stays unused in every list: the readers index them from 1 to their counts.
         GlobalState.Records = OneBased(qxTables)
-        GlobalState.RetryCount = qxTables.Count
+        GlobalState.RecordCount = qxTables.Count
         MortalityModule.PrimaryHeaders = OneBased(scales)
         MortalityModule.PrimaryHeaderCount = scales.Count
         MortalityModule.SecondaryHeaders = OneBased(scales2d)
@@ -218,24 +218,24 @@ ErrorHandler:
         ' The defaults read Records(1), so without a qx table the options are only cleared.
         For i = 0 To UBound(MortalityModule.ReportOptionsList)
             MortalityModule.ReportOptionsList(i) = New GlobalState.ReportOptions
-            If GlobalState.RetryCount > 0 Then MortalityModule.InitializeReportOptions(MortalityModule.ReportOptionsList(i))
+            If GlobalState.RecordCount > 0 Then MortalityModule.InitializeReportOptions(MortalityModule.ReportOptionsList(i))
         Next i
         MortalityModule.CurrentReportOptions = New GlobalState.ReportOptions
-        If GlobalState.RetryCount > 0 Then MortalityModule.InitializeReportOptions(MortalityModule.CurrentReportOptions)
+        If GlobalState.RecordCount > 0 Then MortalityModule.InitializeReportOptions(MortalityModule.CurrentReportOptions)
         GlobalState.Options = MortalityModule.CurrentReportOptions
 
         If verbose Then
-            MsgBox("qx tables: " & GlobalState.RetryCount & vbCrLf & _
+            MsgBox("qx tables: " & GlobalState.RecordCount & vbCrLf & _
                    "Improvement scales: " & MortalityModule.PrimaryHeaderCount & vbCrLf & _
                    "Projection scales: " & MortalityModule.SecondaryHeaderCount & _
                    If(Len(skipped) > 0, vbCrLf & vbCrLf & "Skipped:" & skipped, ""), _
-                   MsgBoxStyle.Information, GlobalState.LastError)
+                   MsgBoxStyle.Information, GlobalState.ProgramTitle)
         End If
 
         Exit Sub
 
 ErrorHandler:
-        If ExcelReport.ShowErrors Or verbose Then MsgBox(Err.Description, MsgBoxStyle.Critical, GlobalState.LastError)
+        If ExcelReport.ShowErrors Or verbose Then MsgBox(Err.Description, MsgBoxStyle.Critical, GlobalState.ProgramTitle)
     End Sub
 
     ''' <summary>

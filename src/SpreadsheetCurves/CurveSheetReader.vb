@@ -403,7 +403,7 @@ L2:
     Public Function FindTableIndex(ByVal name As String) As Integer
         On Error GoTo L0
         Dim i As Integer
-        For i = 1 To RetryCount
+        For i = 1 To RecordCount
             If UCase(name) = UCase(Records(i).Name) Then
                 Return i
             End If
@@ -622,7 +622,7 @@ L0:
     End Function
 
 
-    Public Function IsCompoundingModeName(ByVal value As String) As Boolean
+    Public Function IsPaymentTimingName(ByVal value As String) As Boolean
         Return UCase(value) = "BEGIN" Or UCase(value) = "? ???????"
     End Function
 

@@ -67,30 +67,30 @@ Module GlobalState
         Dim Y As Double
     End Structure
 
-    Public LastError As String
-    Public UserName As String
+    Public ProgramTitle As String
+    Public InstallFolder As String
     Public Token As String
     ''' <summary>
     ''' Nothing until sized with ReDim.
     ''' </summary>
     Public Records() As ProfileRecord
-    Public RetryCount As Integer
+    Public RecordCount As Integer
     Public LastMessage As String
-    Public StartTicks As Long
-    Public ElapsedTicks As Long
-    Public Deadline As Long
+    Public LabelRowCount As Long
+    Public AnchorRow As Long
+    Public AnchorColumn As Long
     Public IsDirty As Boolean
     Public IsReady As Boolean
     Public Options As ReportOptions
     Public Config As ConfigEntry
-    Public CachedValue As Object
-    Public PendingValue As Object
-    Public BasePath As String
-    Public BytesRead As Long
-    Public BytesWritten As Long
+    Public InterestKind As Object
+    Public InterestArgument As Object
+    Public InterestFormat As String
+    Public ExtraRowCount As Long
+    Public ExtraColumnCount As Long
     Public IsPaused As Boolean
-    Public Flags() As Boolean
-    Public LastUpdate As Int64
+    Public SelectedTables() As Boolean
+    Public SelectedTableCount As Int64
     Public UseNewWorkbook As Boolean
     Public IsCancelled As Boolean
     Public IsVerbose As Boolean
