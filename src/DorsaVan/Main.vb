@@ -100,10 +100,10 @@ Namespace DorsaVan
                                                              defBenEndAge, defMort, defV) AndAlso Not benStartAge > defBenEndAge) Then
                 If Not CurveSheetReader.TryLoadPoints(interestCode, interestRange, interestRates, NYears, interestTableCount) Then GoTo ErrHandler
 
-                Dim interpolation As Integer
+                Dim guaranteedYears As Integer
                 ' The guarantee passed on never exceeds the benefit period. For example, 10
                 ' guaranteed years with a 5-year period passes 5.
-                interpolation = TextUtilities.Min(iYrsGuaranteed, iBenPeriod)
+                guaranteedYears = TextUtilities.Min(iYrsGuaranteed, iBenPeriod)
 
                 t4 = benStartAge - calcAge
                 t2 = Int(t4)
@@ -126,41 +126,41 @@ Namespace DorsaVan
                     ' keeps each corner's calculation age, start age and deferral consistent. With
                     ' start 65.5 and calc 60.5 it is 65 - 5 = 60.
                     Call ActuarialHelpers.ComputeFirstActuarialValue(t3 - t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, interpolation, _
+                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, guaranteedYears, _
                             numberOfDigits, ix1)
 
                 ElseIf (t4 <> t2 And t1 = t3) Then
                     Call ActuarialHelpers.ComputeFirstActuarialValue(t3 - t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, interpolation, _
+                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, guaranteedYears, _
                             numberOfDigits, ix1)
                     ' This is the corner with one more whole year of deferral at the same whole
                     ' start age, so the calculation age passed is one lower.
                     Call ActuarialHelpers.ComputeFirstActuarialValue(t3 - t5, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, interpolation, _
+                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, guaranteedYears, _
                             numberOfDigits, ix2)
 
                 ElseIf (t4 = t2 And t1 <> t3) Then
                     Call ActuarialHelpers.ComputeFirstActuarialValue(t3 - t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, interpolation, _
+                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, guaranteedYears, _
                             numberOfDigits, ix1)
                     ' This is the corner with the next whole start age and the same whole
                     ' deferral.
                     Call ActuarialHelpers.ComputeFirstActuarialValue(t6 - t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t6, iBenPeriod, interpolation, _
+                            interestRates, NYears, interestTableCount, payPeriodCount, t6, iBenPeriod, guaranteedYears, _
                             numberOfDigits, ix3)
 
                 Else
                     Call ActuarialHelpers.ComputeFirstActuarialValue(t3 - t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, interpolation, _
+                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, guaranteedYears, _
                             numberOfDigits, ix1)
                     Call ActuarialHelpers.ComputeFirstActuarialValue(t3 - t5, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, interpolation, _
+                            interestRates, NYears, interestTableCount, payPeriodCount, t3, iBenPeriod, guaranteedYears, _
                             numberOfDigits, ix2)
                     Call ActuarialHelpers.ComputeFirstActuarialValue(t6 - t2, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t6, iBenPeriod, interpolation, _
+                            interestRates, NYears, interestTableCount, payPeriodCount, t6, iBenPeriod, guaranteedYears, _
                             numberOfDigits, ix3)
                     Call ActuarialHelpers.ComputeFirstActuarialValue(t6 - t5, vars, immV, immMortAgeShift, immBenEndAge, immMort, defV, defMortAgeShift, defBenEndAge, defMort, interestCode, _
-                            interestRates, NYears, interestTableCount, payPeriodCount, t6, iBenPeriod, interpolation, _
+                            interestRates, NYears, interestTableCount, payPeriodCount, t6, iBenPeriod, guaranteedYears, _
                             numberOfDigits, ix4)
                 End If
 
@@ -280,8 +280,8 @@ ErrHandler:
             If Not CurveSheetReader.TryLoadPoints(interestCode, interestRange, interestRates, NYears, interestTableCount) Then GoTo ErrHandler
 
             Dim sAge As Double
-            Dim interpolation As Integer
-            interpolation = TextUtilities.Min(iYrsGuaranteed, iBenPeriod)
+            Dim guaranteedYears As Integer
+            guaranteedYears = TextUtilities.Min(iYrsGuaranteed, iBenPeriod)
             sAge = benStartAge + (secCalcAge - prmCalcAge)
 
             t4 = benStartAge - prmCalcAge
@@ -311,96 +311,96 @@ ErrHandler:
             If t4 = t2 And t6 = t3 And t10 = t8 Then
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix1)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix1)
             ElseIf t4 <> t2 And t6 = t3 And t10 = t8 Then
                 ' ix5 is the corner one whole year further deferred. Both the primary and
                 ' secondary ages passed drop by one.
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix1)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix1)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t5, t8 - t5, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix5)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix5)
             ElseIf t4 = t2 And t6 <> t3 And t10 = t8 Then
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix1)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix1)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t7 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, interpolation, numberOfDigits, ix3)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, guaranteedYears, numberOfDigits, ix3)
             ElseIf t4 = t2 And t6 = t3 And t10 <> t8 Then
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix1)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix1)
                 ' ix2 is the corner with the next whole secondary start age. It is passed relative
                 ' to the same whole deferral.
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t11 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix2)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix2)
             ElseIf t4 <> t2 And t6 <> t3 And t10 = t8 Then
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix1)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix1)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t7 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, interpolation, numberOfDigits, ix3)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, guaranteedYears, numberOfDigits, ix3)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t5, t8 - t5, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix5)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix5)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t7 - t5, t8 - t5, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, interpolation, numberOfDigits, ix7)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, guaranteedYears, numberOfDigits, ix7)
             ElseIf t4 <> t2 And t6 = t3 And t10 <> t8 Then
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix1)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix1)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t11 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix2)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix2)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t5, t8 - t5, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix5)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix5)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t5, t11 - t5, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix6)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix6)
             ElseIf t4 = t2 And t6 <> t3 And t10 <> t8 Then
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix1)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix1)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t11 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix2)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix2)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t7 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, interpolation, numberOfDigits, ix3)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, guaranteedYears, numberOfDigits, ix3)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t7 - t2, t11 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, interpolation, numberOfDigits, ix4)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, guaranteedYears, numberOfDigits, ix4)
             Else
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix1)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix1)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t5, t8 - t5, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix5)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix5)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t7 - t2, t8 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, interpolation, numberOfDigits, ix3)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, guaranteedYears, numberOfDigits, ix3)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t2, t11 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix2)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix2)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t7 - t5, t8 - t5, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, interpolation, numberOfDigits, ix7)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, guaranteedYears, numberOfDigits, ix7)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t3 - t5, t11 - t5, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, interpolation, numberOfDigits, ix6)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t3, iBenPeriod, guaranteedYears, numberOfDigits, ix6)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t7 - t2, t11 - t2, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, interpolation, numberOfDigits, ix4)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, guaranteedYears, numberOfDigits, ix4)
                 Call ActuarialHelpers.ComputeJointActuarialValue(t7 - t5, t11 - t5, vars1, vars2, prmImmV, prmImmMortAgeShift, prmImmBenEndAge, prmImmMort, prmDefV, prmDefMortAgeShift, prmDefBenEndAge, prmDefMort, _
                         secImmV, secImmMortAgeShift, secImmBenEndAge, secImmMort, secDefV, secDefMortAgeShift, secDefBenEndAge, secDefMort, interestCode, interestRates, NYears, interestTableCount, _
-                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, interpolation, numberOfDigits, ix8)
+                        payPeriodCount, annuityType, pctContinued, iOrigGuarantee, t7, iBenPeriod, guaranteedYears, numberOfDigits, ix8)
             End If
 
             ' The weights are products of the three fractional distances and sum to 1. Corner
