@@ -178,7 +178,7 @@ Public Class FactorTemplateTests
         Assert.True(CurveSheetReader.TryLoadCurve(ws.Range("D4:D9"), 0, maxAge, values, input))
         Dim table As GlobalState.ProfileRecord = GlobalState.Records(CurveSheetReader.FindTableIndex("DV24M"))
         ' The loader closes the table with a qx of 1 one age above its last.
-        Assert.Equal({2, 2024, 2030, 8, table.MaxAge + 1}, {input.Method, input.Duration, input.Term, input.RoundDigits, maxAge})
+        Assert.Equal({2, 2024, 2030, 8, table.MaxAge + 1}, {input.Method, input.BaseYear, input.ProjYear, input.RoundDigits, maxAge})
         Assert.Equal(table.Rates(65), input.BaseProbabilities(65))
         Assert.Equal(MortalityModule.SecondaryHeaders(MortalityModule.FindSecondaryHeaderIndex("DVPS24")).Matrix(65, 2025), input.RateMatrix(65, 2025))
 

@@ -215,7 +215,7 @@ ErrorHandler:
 
         ''' <summary>
         ''' Fills vDblDthRts(0..MaxAge) with base probabilities reduced by one decrement per year.
-        ''' The years run from Duration + 1 through Term, plus the number of years by which index i
+        ''' The years run from BaseYear + 1 through ProjYear, plus the number of years by which index i
         ''' exceeds MinDeathYear. Only Methods 1 and 2 are handled; any other Method leaves
         ''' vDblDthRts as passed in.
         ''' </summary>
@@ -243,11 +243,11 @@ ErrorHandler:
                         If YMT.BaseProbabilities(i) >= 1 Then
                             vDblDthRts(i) = YMT.BaseProbabilities(i)
                         Else
-                            ' Example: Term 10, Duration 4, MinDeathYear 5 and i = 7 give 6 + 2 =
+                            ' Example: ProjYear 10, BaseYear 4, MinDeathYear 5 and i = 7 give 6 + 2 =
                             ' 8 years. With base 0.5 and rate 0.1 the result is 0.5 × 0.9^8 ≈
                             ' 0.2152. One flat rate per index applies for all of those years.
-                            ' A span below 0 (Duration past Term) counts as no years, as in Method 2.
-                            YearCount = TextUtilities.Max(0, (YMT.Term - YMT.Duration) + TextUtilities.Max(0, i - MinDeathYear))
+                            ' A span below 0 (BaseYear past ProjYear) counts as no years, as in Method 2.
+                            YearCount = TextUtilities.Max(0, (YMT.ProjYear - YMT.BaseYear) + TextUtilities.Max(0, i - MinDeathYear))
                             vDblDthRts(i) = YMT.BaseProbabilities(i) * ((1 - YMT.Rates(i)) ^ YearCount)
                         End If
                     Next
@@ -260,16 +260,16 @@ ErrorHandler:
                         Else
                             Factor = 1
                             ' Covers the same span of years as Method 1, but each year takes its
-                            ' own rate. If Duration + 1 exceeds the upper bound, the loop is empty
+                            ' own rate. If BaseYear + 1 exceeds the upper bound, the loop is empty
                             ' and the base value is kept.
-                            For ThisYear = YMT.Duration + 1 To YMT.Term + TextUtilities.Max(0, i - MinDeathYear)
+                            For ThisYear = YMT.BaseYear + 1 To YMT.ProjYear + TextUtilities.Max(0, i - MinDeathYear)
                                 ' Years before MinYear contribute no decrement.
                                 If ThisYear < YMT.MinYear Then
                                     'set w/d to zero
                                     qx = 0
                                 Else
                                     ' Years past MaxYear reuse column MaxYear, so RateMatrix needs
-                                    ' columns only up to MaxYear. Example: Duration 4, Term 6 and
+                                    ' columns only up to MaxYear. Example: BaseYear 4, ProjYear 6 and
                                     ' MinYear 6 multiply by 1 for year 5 and by 1 −
                                     ' RateMatrix(i, min(6, MaxYear)) for year 6.
                                     RateYear = TextUtilities.Min(ThisYear, YMT.MaxYear)
@@ -1196,8 +1196,8 @@ ErrorHandler:
         ''' </summary>
         Public Structure DecrementInput
             Dim Method As Integer
-            Dim Duration As Integer
-            Dim Term As Integer
+            Dim BaseYear As Integer
+            Dim ProjYear As Integer
             Dim BaseProbabilities() As Double
             Dim MaxAge As Integer
             Dim Rates() As Double

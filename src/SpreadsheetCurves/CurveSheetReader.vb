@@ -59,8 +59,8 @@ Module CurveSheetReader
                 Dim isVertical As Boolean
                 isVertical = (rowCount = 6 And colCount = 1)
                 ' The parameter block holds, in order: method, base table name, improvement name,
-                ' Duration year, Term year and rounding digits. Both years must lie from 1900 to
-                ' 2300, with Term no earlier than Duration.
+                ' base year, projection year and rounding digits. Both years must lie from 1900 to
+                ' 2300, with ProjYear no earlier than BaseYear.
                 mode = 3
                 sourceRange = source
                 cellText = sourceRange.Cells(1, 1).Value
@@ -92,8 +92,8 @@ Module CurveSheetReader
                 End If
 
                 If Not IsWholeNumber(cellText) Then GoTo L2
-                input.Duration = CInt(cellText)
-                If input.Duration < 1900 Or input.Duration > 2300 Then GoTo L2
+                input.BaseYear = CInt(cellText)
+                If input.BaseYear < 1900 Or input.BaseYear > 2300 Then GoTo L2
 
                 If isVertical Then
                     cellText = sourceRange.Cells(5, 1).Value
@@ -102,8 +102,8 @@ Module CurveSheetReader
                 End If
 
                 If Not IsWholeNumber(cellText) Then GoTo L2
-                input.Term = CInt(cellText)
-                If input.Term < 1900 Or input.Term > 2300 Or input.Term < input.Duration Then GoTo L2
+                input.ProjYear = CInt(cellText)
+                If input.ProjYear < 1900 Or input.ProjYear > 2300 Or input.ProjYear < input.BaseYear Then GoTo L2
 
                 If isVertical Then
                     cellText = sourceRange.Cells(6, 1).Value
@@ -354,14 +354,14 @@ Module CurveSheetReader
             ' values is filled here only for method 0. For methods 1 and 2 the loaded data is
             ' returned through input.
             If input.Method = 0 Then
-                yearSpan = input.Term - input.Duration
+                yearSpan = input.ProjYear - input.BaseYear
                 ReDim values(maxIndex)
                 For i = 0 To maxIndex
                     If input.BaseProbabilities(i) >= 1 Then
                         values(i) = input.BaseProbabilities(i)
                     Else
-                        ' This applies improvement over Term - Duration years. For example, q
-                        ' 0.01, rate 0.02, Duration 2020 and Term 2030 give 0.01 * 0.98^10 =
+                        ' This applies improvement over ProjYear - BaseYear years. For example, q
+                        ' 0.01, rate 0.02, BaseYear 2020 and ProjYear 2030 give 0.01 * 0.98^10 =
                         ' 0.0081707. Probabilities of 1 or more are kept as they are.
                         values(i) = input.BaseProbabilities(i) * (1 - input.Rates(i)) ^ yearSpan
                     End If
