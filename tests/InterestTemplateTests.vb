@@ -278,7 +278,7 @@ Public Class InterestTemplateTests
     ' block (prmDef), a standard table (secDef), a new custom table (prmImm), the interest range
     ' and a new projection block (secImm). With interest code 0 the interest cell is referenced.
     <Fact>
-    Public Sub BuildNoteTextPutsNamesForRangesAndReferencesForCells()
+    Public Sub BuildResultFormulaPutsNamesForRangesAndReferencesForCells()
         Dim savedOptions() As GlobalState.ReportOptions = CType(MortalityModule.ReportOptionsList.Clone(), GlobalState.ReportOptions())
         Dim savedCode As Object = GlobalState.InterestKind
         Dim savedRate As Object = GlobalState.InterestArgument
@@ -289,9 +289,9 @@ Public Class InterestTemplateTests
             MortalityModule.ReportOptionsList(4) = New GlobalState.ReportOptions With {.Standard = 3, .NewQxRangeName = "ProjN"}
             GlobalState.InterestKind = 2
             GlobalState.InterestArgument = "IntS"
-            Assert.Equal("=F(ProjA,R[-4]C,QxN,IntS,ProjN)", ExcelReportWriter.BuildNoteText("F", 5, 4, 1, 2, 3, 5))
+            Assert.Equal("=F(ProjA,R[-4]C,QxN,IntS,ProjN)", ExcelReportWriter.BuildResultFormula("F", 5, 4, 1, 2, 3, 5))
             GlobalState.InterestKind = 0
-            Assert.Equal("=F(ProjA,R[-4]C,QxN,R[-2]C,ProjN)", ExcelReportWriter.BuildNoteText("F", 5, 4, 1, 2, 3, 5))
+            Assert.Equal("=F(ProjA,R[-4]C,QxN,R[-2]C,ProjN)", ExcelReportWriter.BuildResultFormula("F", 5, 4, 1, 2, 3, 5))
         Finally
             MortalityModule.ReportOptionsList = savedOptions
             GlobalState.InterestKind = savedCode

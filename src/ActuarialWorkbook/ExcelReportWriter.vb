@@ -305,7 +305,7 @@ ErrorHandler:
     ''' of ReportOptionsList(1), (3), (2) and (4) at prmDefRow, secDefRow, prmImmRow and secImmRow. A
     ''' row of 0 means the template has no such argument.
     ''' </summary>
-    Public Function BuildNoteText(ByVal functionName As String, ByVal argCount As Long, ByVal interestRow As Integer, ByVal prmDefRow As Integer,
+    Public Function BuildResultFormula(ByVal functionName As String, ByVal argCount As Long, ByVal interestRow As Integer, ByVal prmDefRow As Integer,
                                   ByVal secDefRow As Integer, ByVal prmImmRow As Integer, ByVal secImmRow As Integer) As String
       Dim arguments As String = ""
       Dim argument As String
@@ -411,9 +411,9 @@ ErrorHandler:
     ''' <summary>
     ''' Fills in the template around the labels and values already written at anchor. Row 0 gets
     ''' sheetTitle (bold) unless it is "". Rows 1 to LabelRowCount hold the labels (column 0) and
-    ''' values (column 1): they get borders, and the values the input format. noteText, unless "", is the
-    ''' formula of the result cell, at row LabelRowCount + 1 in column 1. Row LabelRowCount + 2 stays
-    ''' empty, and the blocks follow from row LabelRowCount + 3, each after one empty row:
+    ''' values (column 1): they get borders, and the values the input format. resultFormula, unless
+    ''' "", is the formula of the result cell, at row LabelRowCount + 1 in column 1. Row
+    ''' LabelRowCount + 2 stays empty, and the blocks follow from row LabelRowCount + 3, each after one empty row:
     ''' - the new projection blocks of the entries this report uses (MortalityModule.WriteOutputColumn),
     '''   side by side right of their row labels, 7 rows;
     ''' - a new interest range when Config.IntervalIndex is not 1 and Config.ExistRange is False: its
@@ -423,7 +423,7 @@ ErrorHandler:
     '''   makes LoadNamedRanges list the range as an interest range.
     ''' A block is written only inside the rows that ValidateAndClearRange cleared for anchor.
     ''' </summary>
-    Public Sub BuildReportSheet(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range, ByVal sheetTitle As String, ByVal noteText As String)
+    Public Sub BuildReportSheet(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range, ByVal sheetTitle As String, ByVal resultFormula As String)
       On Error GoTo ErrorHandler
       Dim labelRows As Long = GlobalState.LabelRowCount
       Dim lastRow As Long = 0
@@ -439,9 +439,9 @@ ErrorHandler:
         FormatInputCells(worksheet, anchor.Offset(1, 1), anchor.Offset(labelRows, 1))
         lastRow = labelRows
       End If
-      If Len(noteText) > 0 Then
+      If Len(resultFormula) > 0 Then
         Dim resultCell As Excel.Range = anchor.Offset(labelRows + 1, 1)
-        resultCell.FormulaR1C1 = noteText
+        resultCell.FormulaR1C1 = resultFormula
         resultCell.Font.Bold = True
         ApplyOutlineBorders(worksheet, resultCell, resultCell)
         resultCell.Calculate()

@@ -65,9 +65,9 @@ Namespace ExcelReporting2
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236),
         StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 6, 1, 0, 3, 0)
+      Dim resultFormula As String = ExcelReportWriter.BuildResultFormula(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 6, 1, 0, 3, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(27922), noteText)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(27922), resultFormula)
       Exit Sub
 ' Anything already written before the error stays on the sheet. When ExcelReport.ShowErrors is
 ' False the failure passes without a message.
@@ -108,9 +108,9 @@ ErrorHandler:
         StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(18236),
         StringTable.GetString(28982), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 10, 1, 3, 5, 7)
+      Dim resultFormula As String = ExcelReportWriter.BuildResultFormula(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 10, 1, 3, 5, 7)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(28990), noteText)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(28990), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(29078), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -137,9 +137,9 @@ ErrorHandler:
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {GlobalState.InterestKind, GlobalState.InterestArgument, 12, StringTable.GetString(18092), 5, 20, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(11158), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 2, 0, 0, 0, 0)
+      Dim resultFormula As String = ExcelReportWriter.BuildResultFormula(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 2, 0, 0, 0, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(29286), noteText)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(29286), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(29360), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -172,9 +172,9 @@ ErrorHandler:
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236), GlobalState.InterestFormat,
         StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 4, 0, 0, 1, 0)
+      Dim resultFormula As String = ExcelReportWriter.BuildResultFormula(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 4, 0, 0, 1, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(29660), noteText)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(29660), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(29768), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -210,9 +210,9 @@ ErrorHandler:
         StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(18236),
         StringTable.GetString(28982), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 6, 0, 0, 1, 3)
+      Dim resultFormula As String = ExcelReportWriter.BuildResultFormula(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 6, 0, 0, 1, 3)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(29972), noteText)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(29972), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(30072), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -248,9 +248,9 @@ ErrorHandler:
         StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236), StringTable.GetString(18236),
         StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(30382), StringTable.GetString(30382),
         StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 4, 0, 0, 1, 0)
+      Dim resultFormula As String = ExcelReportWriter.BuildResultFormula(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 4, 0, 0, 1, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(30402), noteText)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(30402), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(30490), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -284,9 +284,9 @@ ErrorHandler:
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236),
         StringTable.GetString(18236), GlobalState.InterestFormat, StringTable.GetString(18236), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236)})
-      Dim noteText As String = ExcelReportWriter.BuildNoteText(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 6, 1, 0, 3, 0)
+      Dim resultFormula As String = ExcelReportWriter.BuildResultFormula(MortalityModule.OutputTitle, GlobalState.LabelRowCount, 6, 1, 0, 3, 0)
       ExcelReportWriter.ArrangeRateSheets(workbook, worksheet)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(30588), noteText)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(30588), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(30648), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -322,8 +322,8 @@ ErrorHandler:
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {GlobalState.Records(1).Name, 0, 0.045, 58, 65, 0, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11144), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(18236)})
-      Dim noteText As String = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(30680) & CStr(999L) & StringTable.GetString(30814)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(30854), noteText)
+      Dim resultFormula As String = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(30680) & CStr(999L) & StringTable.GetString(30814)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(30854), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(30934), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -419,7 +419,7 @@ ErrorHandler:
       Else
         pageText = StringTable.GetString(31340)
       End If
-      ' textValue is reused for the note text. The base name it held has already been consumed.
+      ' textValue is reused for the result formula. The base name it held has already been consumed.
       textValue = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(31346) & pageText & StringTable.GetString(31418) & CStr(999L) & StringTable.GetString(30814)
       ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, sheetTitle, textValue)
       Exit Sub
@@ -461,8 +461,8 @@ ErrorHandler:
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReport.Layout.TableName, 0, ExcelReport.Layout.Rate, ExcelReport.Layout.Age, ExcelReport.Layout.Term, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11144), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236)})
-      Dim noteText As String = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(31534)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(31684), noteText)
+      Dim resultFormula As String = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(31534)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(31684), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(31746), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -502,8 +502,8 @@ ErrorHandler:
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236),
         StringTable.GetString(11144), StringTable.GetString(11158), StringTable.GetString(11158), StringTable.GetString(11158),
         StringTable.GetString(18236)})
-      Dim noteText As String = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(31938)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(32216), noteText)
+      Dim resultFormula As String = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(31938)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(32216), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(32276), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -539,8 +539,8 @@ ErrorHandler:
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReport.Layout.TableName, 0, ExcelReport.Layout.Rate, ExcelReport.Layout.Age, ExcelReport.Layout.StartYear, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11144), StringTable.GetString(11158),
         StringTable.GetString(11158), StringTable.GetString(18236)})
-      Dim noteText As String = StringTable.GetString(32308) & MortalityModule.OutputTitle & StringTable.GetString(32336) & Format(13, StringTable.GetString(18236)) & StringTable.GetString(32470)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(32498), noteText)
+      Dim resultFormula As String = StringTable.GetString(32308) & MortalityModule.OutputTitle & StringTable.GetString(32336) & Format(13, StringTable.GetString(18236)) & StringTable.GetString(32470)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(32498), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(32568), MsgBoxStyle.Critical, StringTable.GetString(1182))
@@ -579,15 +579,15 @@ ErrorHandler:
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236),
         StringTable.GetString(11144), StringTable.GetString(11158), StringTable.GetString(11158), StringTable.GetString(11158),
         StringTable.GetString(18236)})
-      Dim noteText As String = StringTable.GetString(32308) & MortalityModule.OutputTitle & StringTable.GetString(32672) & Format(13, StringTable.GetString(18236)) & StringTable.GetString(32470)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(32894), noteText)
+      Dim resultFormula As String = StringTable.GetString(32308) & MortalityModule.OutputTitle & StringTable.GetString(32672) & Format(13, StringTable.GetString(18236)) & StringTable.GetString(32470)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(32894), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(32962), MsgBoxStyle.Critical, StringTable.GetString(1182))
     End Sub
 
     ''' <summary>
-    ''' Only runs the interest-rate form and the sheet build. No labels, values or note are written.
+    ''' Only runs the interest-rate form and the sheet build. No labels, values or result formula are written.
     ''' </summary>
     Public Sub WriteInterestRateReport(ByVal workbook As Excel.Workbook, ByVal worksheet As Excel.Worksheet, ByVal anchor As Excel.Range)
       On Error GoTo ErrorHandler
@@ -1229,8 +1229,8 @@ ErrorHandler:
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 0), New Object() {StringTable.GetString(21636), StringTable.GetString(29412), StringTable.GetString(21670), StringTable.GetString(27854)})
       ExcelReportWriter.WriteRowValues(anchor.Offset(1, 1), New Object() {ExcelReport.Layout.TableName, 0, ExcelReport.Layout.Age, 4})
       ExcelReportWriter.WriteRowNumberFormats(anchor.Offset(1, 1), New Object() {StringTable.GetString(11158), StringTable.GetString(18236), StringTable.GetString(11158), StringTable.GetString(18236)})
-      Dim noteText As String = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(34856)
-      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(21206), noteText)
+      Dim resultFormula As String = StringTable.GetString(20050) & MortalityModule.OutputTitle & StringTable.GetString(34856)
+      ExcelReportWriter.BuildReportSheet(workbook, worksheet, anchor, StringTable.GetString(21206), resultFormula)
       Exit Sub
 ErrorHandler:
       If ExcelReport.ShowErrors Then MsgBox(StringTable.GetString(34928), MsgBoxStyle.Critical, StringTable.GetString(1182))
