@@ -165,8 +165,8 @@ Public Class FrmIntAndMort
         End If
 
         ' ExtraRowCount is 8 when any loaded type-3 option has ExistingQxRange False. A new range
-        ' then adds 4, 5 or 3, plus 2, for index 2, 3 or 4. For example, with such a table and a new range
-        ' at index 3, the total is 8 + 5 + 2 = 15.
+        ' then adds 4, 5 or 3, plus 2, for index 2, 3 or 4. For example, with such a table and a
+        ' new range at index 3, the total is 8 + 5 + 2 = 15.
         GlobalState.ExtraRowCount = 0
 
         QxExtraColumns = 0
